@@ -1,0 +1,43 @@
+using Android.Content;
+using Android.OS;
+using Android.Runtime;
+using Android.Views;
+using System;
+using Android.Widget;
+using BelroVan.Pcl.Dto;
+using BelroVan.Pcl;
+using System.Threading.Tasks;
+
+namespace com.obvovio.droid.agent
+{
+    /// <summary>
+    /// Customer lookup for the fantasy endpoint. The phone is adjusted with false here, while
+    /// Cliente passes true.
+    /// </summary>
+    public class Fantasy
+    {
+        /// <summary>
+        /// Hides the progress dialog on both success and failure, then rethrows. Note that throw ex
+        /// resets the stack trace.
+        /// </summary>
+        public static async Task<SaldoClienteFantasy> GetClienteByTelefone(string tel)
+        {
+            SaldoClienteFantasy r = null;
+            try
+            {
+                Contexto.TopActivity.ShowProgressDialog("", true);
+                TelefoneDto tex = new TelefoneDto();
+                tex.Telefone = Utils.AjusteTelefone(tel, false);
+                var rx = await Contexto.Ctx.RestClient.Post<TelefoneDto, SaldoClienteFantasy>("api/v1/fantasy/cliente/telefone", tex);
+                r = rx;
+                Contexto.TopActivity.HideProgressDialog();
+            }
+            catch (Exception ex)
+            {
+                Contexto.TopActivity.HideProgressDialog();
+                throw ex;
+            }
+            return r;
+        }
+    }
+}

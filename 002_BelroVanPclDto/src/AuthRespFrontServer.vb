@@ -1,0 +1,8 @@
+''' <summary>
+''' Adds only the session to the shared login response fields.
+''' </summary>
+Public Class AuthRespFrontServer
+    Inherits AuthRespBase
+    Public Property Sessao As Sessao
+
+End Class

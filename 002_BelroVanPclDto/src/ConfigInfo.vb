@@ -1,0 +1,10 @@
+''' <summary>
+''' Carries the Config fields without TStamp, Alteracao and Observacao.
+''' </summary>
+Public Class ConfigInfo
+
+    Property ConfigId As String
+    Property Nome As String
+    Property Config As String
+
+End Class

@@ -1,0 +1,15 @@
+''' <summary>
+''' Batch reply; only its Detalhes entries implement IEmitirApostaResp, not this class.
+''' </summary>
+Public Class EmitirSuperManiaResp
+
+    #Region " Properties "
+
+    Property LoteCriacaoId As Long
+    Property SaldoLimite As Decimal
+    Property Detalhes As List(Of EmitirSuperManiaRespDetalhe)
+    Property RetornoProcessamento As RetornoProcessamento
+
+    #End Region
+
+End Class

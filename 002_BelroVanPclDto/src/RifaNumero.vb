@@ -1,0 +1,9 @@
+Public Class RifaNumero
+
+    Enum ENStatus
+        Disponivel
+        Utilizado
+        Ambos
+    End Enum
+
+End Class
