@@ -1,7 +1,7 @@
 Imports BelroVan.Pcl.Dto.PrestacaoContas
 
 ''' <summary> Representa as informações da prestação de contas de uma agência.</summary>
-Public Class AgenciaDetalhePrestacaoContas
+Partial Public Class AgenciaDetalhePrestacaoContas
 
     ''' <summary>
     ''' Sets nothing. Amounts start at zero and dates at Date.MinValue, so an unset date reads

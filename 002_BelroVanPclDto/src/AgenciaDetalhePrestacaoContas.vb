@@ -1,9 +1,8 @@
 ''' <summary>
 ''' Histórico da prestações de contas de uma agencia bancária.
 ''' </summary>
-Public Class AgenciaDetalhePrestacaoContas
+Partial Public Class AgenciaDetalhePrestacaoContas
 
-	Public Property PrestacaoContasId As Long
 	Public Property Emissao As Date
 	Public Property VlSaldoInicial As Decimal
 	''' <summary>

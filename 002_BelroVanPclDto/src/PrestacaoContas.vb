@@ -110,4 +110,20 @@ Public Class PrestacaoContas
 
     Public Property SupervisorNome As String
     Public Property Bags As String
+
+    Enum ENIdentificador As Long
+        Nenhum = 0
+    End Enum
+
+    Enum ENSituacao
+        Criada = 0
+        Fechada = 1
+        Transmitida = 2
+        Finalizada = 3
+    End Enum
+
+    Enum ENTipoPrestacao
+        Interno = 0
+        TeleSena = 1
+    End Enum
 End Class
