@@ -16,7 +16,6 @@ using Newtonsoft.Json;
 using System.Net.Http;
 using Java.Util;
 using Android.Text;
-using BelroVan.Pcl.Deps;
 using BelroVan.Pcl.Dto;
 
 namespace com.obvovio.droid.agent

@@ -5,7 +5,7 @@ using System.Threading.Tasks;
 using Android.Views;
 using Android.Widget;
 using BelroVan.Pcl.Dto;
-using BelroVan.Pcl.Dto.Impressora;
+using static BelroVan.Pcl.Dto.Impressora;
 
 namespace com.obvovio.droid.agent
 {

@@ -13,14 +13,11 @@ using Android.Util;
 using Android.Webkit;
 
 using BelroVan.Pcl.Dto;
-using BelroVan.Pcl.Dto.Iframes;
 
-using PubNubMessaging.Core;
 
 
 using Android;
 
-using com.obvovio.droid.agent.Activities;
 
 
 using Android.Runtime;

@@ -12,7 +12,7 @@ using Android.Views;
 using Android.Widget;
 using Java.Lang;
 using BelroVan.Pcl.Dto;
-using RestClient = BelroVan.Pcl.RestClient;
+using RestClient = com.obvovio.droid.agent.RestClient;
 
 namespace com.obvovio.droid.agent {
   [Activity(Label = "Show de Centena", ScreenOrientation = ScreenOrientation.Portrait, ConfigurationChanges = Android.Content.PM.ConfigChanges.Orientation)]

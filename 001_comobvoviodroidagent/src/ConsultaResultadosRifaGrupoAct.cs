@@ -11,8 +11,6 @@ using Android.Views;
 using Android.Widget;
 using Newtonsoft.Json;
 using BelroVan.Pcl.Dto;
-using BelroVan.Pcl.Dto.TipoAposta;
-using BelroVan.Pcl.Dto.Web;
 
 
 namespace com.obvovio.droid.agent

@@ -5,11 +5,8 @@ using Android.Graphics;
 using Android.OS;
 using Android.Views;
 using Android.Widget;
-using ICSharpCode.SharpZipLib.Zip;
 using Newtonsoft.Json;
 using BelroVan.Pcl.Dto;
-using Pushwoosh;
-using Pushwoosh.Tags;
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -385,7 +382,7 @@ namespace com.obvovio.droid.agent
                 () => { RegistroCliente.Show((act)); }, () => { return Utils.ViewStateTrueVisibleFalseGone(Ctx.HasAgente && Ctx.PadraoAgenteLogado!.PermitidoRegistroCliente); }, true, null));
             // Cancellation shows only for agents whose agency has a cancellation type other than
             // Nenhum.
-            itens.Add(new GDispatcher(ENCategoriaMenu.Funcionalidade, "Cancelamento de Aposta", Resource.Drawable.cancelamento, "CANCELAMENTOAPOSTA_WF", () => { Utils.ShowActivity(act, typeof(CancelamentoApostaAct)); }, () => { return Utils.ViewStateTrueVisibleFalseGone(Ctx.HasAgente && Ctx.AuthResp!.ConfigsAgente!.Agencia!.TipoCancelamentoAposta != TipoAposta.ENTipoCancelamentoAposta.Nenhum); }, true, null));
+            itens.Add(new GDispatcher(ENCategoriaMenu.Funcionalidade, "Cancelamento de Aposta", Resource.Drawable.cancelamento, "CANCELAMENTOAPOSTA_WF", () => { Utils.ShowActivity(act, typeof(CancelamentoApostaAct)); }, () => { return Utils.ViewStateTrueVisibleFalseGone(Ctx.HasAgente && Ctx.AuthResp!.ConfigsAgente!.Agencia!.TipoCancelamentoAposta != BelroVan.Pcl.Dto.Agencia.ENTipoCancelamentoAposta.Nenhum); }, true, null));
         }
 
         #endregion

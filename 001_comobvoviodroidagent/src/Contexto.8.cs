@@ -9,7 +9,6 @@ using System.Linq;
 using Android.App;
 using System.Threading;
 using BelroVan.Pcl.Dto;
-using ICSharpCode.SharpZipLib.Zip;
 using Android;
 using Newtonsoft.Json.Linq;
 using static com.obvovio.droid.agent.EmitirRalroZaAct;
@@ -18,8 +17,6 @@ using static BelroVan.Pcl.Dto.TabelaZoo;
 using Android.OS;
 using Android.Runtime;
 using Javax.Net.Ssl;
-using Xamarin.Android.Net;
-using com.pushwoosh.plugin.pushnotifications;
 
 namespace com.obvovio.droid.agent{
 	public partial class Contexto{   

@@ -10,7 +10,6 @@ using Android.Widget;
 using Android.Text;
 using BelroVan.Pcl.Dto;
 using Newtonsoft.Json;
-using PubnubPCL.Dto;
 
 namespace com.obvovio.droid.agent
 {

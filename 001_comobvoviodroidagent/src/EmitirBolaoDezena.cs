@@ -11,7 +11,6 @@ using System.Collections.Generic;
 using System.Linq;
 using BelroVan.Pcl.Dto;
 using Newtonsoft.Json;
-using ScanditSDK;
 using Android.Net.Wifi.P2p;
 using System.Security.Cryptography;
 

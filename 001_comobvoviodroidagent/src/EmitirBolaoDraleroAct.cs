@@ -22,8 +22,6 @@ using Android.Views.Animations;
 using Android.Provider;
 using Android.Net;
 using TextAlignment = Android.Views.TextAlignment;
-using BelroVan.Pcl.Dto.MSG;
-using com.obvovio.droid.agent.nativo;
 
 using Pco = BelroVan.Pcl.Dto;
 using AndroidX.ViewPager.Widget;

@@ -1,11 +1,11 @@
 using Android.Widget;
 using BelroVan.Pcl.Dto;
-using BelroVan.Pcl.Dto.TipoAposta;
+using static BelroVan.Pcl.Dto.TipoAposta;
 using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Threading.Tasks;
-using BelroVan.Pcl.Dto.Aposta;
+using static BelroVan.Pcl.Dto.Aposta;
 
 namespace com.obvovio.droid.agent
 {

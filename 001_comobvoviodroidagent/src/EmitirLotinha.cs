@@ -11,8 +11,8 @@ using Android.Views;
 using Android.Widget;
 using Newtonsoft.Json;
 using BelroVan.Pcl.Dto;
-using BelroVan.Pcl.Dto.Aposta;
-using BelroVan.Pcl.Dto.Impressora;
+using static BelroVan.Pcl.Dto.Aposta;
+using static BelroVan.Pcl.Dto.Impressora;
 
 namespace com.obvovio.droid.agent
 {

@@ -15,10 +15,9 @@ using Android.Content.PM;
 using Android.Text;
 using Android.Views.InputMethods;
 
-using Xamarin.Android.Net;
 using BelroVan.Pcl.Dto;
-using BelroVan.Pcl.Dto.Mercado;
-using static com.obvovio.droid.GDispatcher;
+using static BelroVan.Pcl.Dto.Mercado;
+using static com.obvovio.droid.agent.GDispatcher;
 
 namespace com.obvovio.droid.agent
 {

@@ -6,7 +6,7 @@ using Android.Content;
 using Android.Views;
 using Android.Widget;
 using BelroVan.Pcl.Dto;
-using BelroVan.Pcl.Dto.Mercado;
+using static BelroVan.Pcl.Dto.Mercado;
 using Android.Text;
 using Android.Views.InputMethods;
 

@@ -7,6 +7,8 @@ using Android.Views;
 using Android.Widget;
 
 using BelroVan.Pcl.Dto;
+using static BelroVan.Pcl.Dto.Aposta;
+using static BelroVan.Pcl.Dto.TipoAposta;
 
 namespace com.obvovio.droid.agent
 {

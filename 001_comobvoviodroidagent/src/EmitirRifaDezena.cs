@@ -6,8 +6,8 @@ using Android.Widget;
 using Android.Views;
 using System.Threading.Tasks;
 using Android.App;
-using BelroVan.Pcl.Dto.Aposta;
-using BelroVan.Pcl.Dto.TipoAposta;
+using static BelroVan.Pcl.Dto.Aposta;
+using static BelroVan.Pcl.Dto.TipoAposta;
 using Newtonsoft.Json;
 
 namespace com.obvovio.droid.agent

@@ -5,14 +5,14 @@ using Android.Runtime;
 using Android.Views;
 using Android.Widget;
 using BelroVan.Pcl.Dto;
-using BelroVan.Pcl.Dto.Aposta;
-using BelroVan.Pcl.Dto.TipoAposta;
+using static BelroVan.Pcl.Dto.Aposta;
+using static BelroVan.Pcl.Dto.TipoAposta;
 using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Threading.Tasks;
 using Android.App;
-using BelroVan.Pcl.Dto.Impressora;
+using static BelroVan.Pcl.Dto.Impressora;
 
 namespace com.obvovio.droid.agent
 {

@@ -6,12 +6,10 @@ using System.Net.Http.Headers;
 using Android.Content;
 using Newtonsoft.Json;
 using BelroVan.Pcl.Dto;
-using BelroVan.Pcl.Dto.Jogo.Baseball;
 using System.Threading.Tasks;
 using Android.Widget;
-using Com.ObvoVio.Droid.Agent;
-using BelroVan.Pcl.Dto.Impressora;
-using BelroVan.Pcl.Dto.Aposta;
+using static BelroVan.Pcl.Dto.Aposta;
+using static BelroVan.Pcl.Dto.TipoAposta;
 using Android.Views;
 
 namespace com.obvovio.droid.agent

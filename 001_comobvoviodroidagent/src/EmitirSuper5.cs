@@ -1,6 +1,6 @@
 using BelroVan.Pcl.Dto;
-using BelroVan.Pcl.Dto.Aposta;
-using BelroVan.Pcl.Dto.Impressora;
+using static BelroVan.Pcl.Dto.Aposta;
+using static BelroVan.Pcl.Dto.Impressora;
 using System;
 using System.Collections.Generic;
 using System.Linq;

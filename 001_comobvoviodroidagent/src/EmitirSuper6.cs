@@ -2,14 +2,11 @@ using Android.Graphics;
 using Android.OS;
 using Android.Views;
 using Android.Widget;
-using com.obvovio.droid.agent.model;
 
 using Java.Interop;
-using Journeyapps.Barcode;
 using Newtonsoft.Json;
-using nsoftware.IPWorksEncrypt;
 using BelroVan.Pcl.Dto;
-using BelroVan.Pcl.Dto.Impressora;
+using static BelroVan.Pcl.Dto.Impressora;
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -18,8 +15,6 @@ using System.Net.Sockets;
 using System.Security.Cryptography;
 using System.Threading.Tasks;
 using static Android.Content.ClipData;
-using static BelroVan.Pcl.Dto.Feriado;
-using static BelroVan.Pcl.Dto.VideoAlerta;
 
 
 namespace com.obvovio.droid.agent

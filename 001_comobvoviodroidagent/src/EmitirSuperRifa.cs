@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using BelroVan.Pcl;
-using BelroVan.Droid;
 using BelroVan.Pcl.Dto;
 using System.Threading.Tasks;
 using Android.Views;

@@ -5,8 +5,7 @@ using Android.Graphics.Drawables;
 using Android.OS;
 using Android.Views;
 using Android.Widget;
-using GComponents;
-using GDispatcher;
+using static com.obvovio.droid.agent.GDispatcher;
 using BelroVan.Pcl.Dto;
 using System;
 using System.Collections.Generic;
@@ -254,16 +253,16 @@ namespace com.obvovio.droid.agent
 
 		}
 
-		private List<GDispatcher.GDispatcher> GetRightMenu()
+		private List<GDispatcher> GetRightMenu()
 		{
-			var lstmenu = new List<GDispatcher.GDispatcher>();
+			var lstmenu = new List<GDispatcher>();
 
-			lstmenu.Add(new GDispatcher.GDispatcher(ENCategoriaMenu.Funcionalidade, "Reimpressão", Resource.Drawable.ic_reimpressao_white_24dp, "REIMPRESSAO_WF", () =>
+			lstmenu.Add(new GDispatcher(ENCategoriaMenu.Funcionalidade, "Reimpressão", Resource.Drawable.ic_reimpressao_white_24dp, "REIMPRESSAO_WF", () =>
 			{
 				SolicitarReimpressao(this);
 				return;
 			}, null, true, ""));
-			lstmenu.Add(new GDispatcher.GDispatcher(ENCategoriaMenu.Funcionalidade, "Consultar Resultados", Resource.Drawable.ic_chart_arc_24_white, "CONSULTARESULTADOS_WF", () =>
+			lstmenu.Add(new GDispatcher(ENCategoriaMenu.Funcionalidade, "Consultar Resultados", Resource.Drawable.ic_chart_arc_24_white, "CONSULTARESULTADOS_WF", () =>
 			{
 				Resultado.ConsultarResultadosGeral(this, TipoAposta.ENTipo.SUPERRIFA);
 				return;

@@ -13,8 +13,7 @@ using BelroVan.Pcl.Dto;
 using Newtonsoft.Json;
 using Android.Graphics.Drawables;
 using System.Threading.Tasks;
-using static BelroVan.Pcl.Dto.Impressora.GPrinterBase;
-using BelroVan.Pcl.Dto.Impressora;
+using static BelroVan.Pcl.Dto.Impressora;
 using Android.Util;
 using Android.Content.Res;
 

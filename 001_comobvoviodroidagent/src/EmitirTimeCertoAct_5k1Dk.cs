@@ -14,7 +14,6 @@ using Android.Text;
 using Android.Graphics;
 using Android.Graphics.Drawables;
 using BelroVan.Pcl.Dto;
-using ICSharpCode.SharpZipLib.Zip;
 using System.Net.Http;
 using System.Runtime.CompilerServices;
 using Java.Util.Zip;

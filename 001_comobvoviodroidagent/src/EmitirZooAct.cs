@@ -12,8 +12,6 @@ using Android.Runtime;
 using Android.Views;
 using Android.Widget;
 using BelroVan.Pcl.Dto;
-using BelroVan.Pcl.Service;
-using BelroVan.Pcl.Helper;
 
 
 

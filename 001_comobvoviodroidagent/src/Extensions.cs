@@ -9,7 +9,7 @@ using Java.Text;
 using Java.Util;
 using BelroVan.Pcl.Dto;
 using com.obvovio.droid.agent;
-using com.obvovio.droid.agent.Contexto;
+using static com.obvovio.droid.agent.Contexto;
 using static com.obvovio.droid.agent.Utils;
 
 namespace com.obvovio.droid.agent

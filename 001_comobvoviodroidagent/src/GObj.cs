@@ -13,14 +13,11 @@ using Android.Views;
 using Android.Widget;
 using Android.Util;
 
-using ICSharpCode.SharpZipLib.Zip;    
 using AndroidX.ViewPager.Widget;
-using nsoftware.IPWorksEncrypt;
 
 using BelroVan.Pcl.Dto;
 using System.Threading;
 using Java.Util.Concurrent;
-using Com.Scandit.Barcodepicker;
 using System.Timers;
 using AndroidX.Work;
 using System.Net.Http.Headers;

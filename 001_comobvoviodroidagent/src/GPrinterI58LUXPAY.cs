@@ -1,7 +1,5 @@
-using dotnetas;
 using System.Text;
 using BelroVan.Pcl.Dto;
-using com.obvovio.droid.agent.Activities;
 using System.Threading.Tasks;
 using System;
 

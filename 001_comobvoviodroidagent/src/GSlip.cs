@@ -4,7 +4,6 @@ using Android.OS;
 using Android.Runtime;
 using Android.Views;
 using Android.Widget;
-using com.obvovio.droid.agent.Activities;
 using Newtonsoft.Json;
 using BelroVan.Pcl.Dto;
 using System;

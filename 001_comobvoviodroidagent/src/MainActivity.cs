@@ -19,8 +19,6 @@ using com.obvovio.droid.agent;
 using Java.Util;
 using Newtonsoft.Json;
 using BelroVan.Pcl;
-using BelroVan.Pcl.Dao;
-using BelroVan.Pcl.WF;
 using Pushwoosh;
 using Pushwoosh.Notification;
 using Pushwoosh.Tags;

@@ -13,19 +13,6 @@ using Android.Views;
 using Android.Webkit;
 using Android.Widget;
 using BelroVan.Pcl.Dto;
-using BelroVan.Pcl.Dto.ModalidadeInterna;
-using BelroVan.Pcl.Dto.ModalidadeInterna.HF;
-using BelroVan.Pcl.Dto.ModalidadeInterna.INV;
-using BelroVan.Pcl.Dto.ModalidadeInterna.LFP;
-using BelroVan.Pcl.Dto.ModalidadeInterna.SSV;
-using BelroVan.Pcl.Dto.ModalidadeInterna.Turf;
-using BelroVan.Pcl.Dto.ModalidadeInterna.UNO;
-using BelroVan.Pcl.Dto.ModalidadeInterna.VMIX;
-using BelroVan.Pcl.Dto.ModalidadeInterna.VOO;
-using BelroVan.Pcl.Dto.ModalidadeZoo;
-using BelroVan.Pcl.Dto.ModalidadeZoo.InBoxDummys;
-using BelroVan.Pcl.Dto.Rel;
-using BelroVan.Pcl.Sys;
 using Newtonsoft.Json;
 
 namespace com.obvovio.droid.agent

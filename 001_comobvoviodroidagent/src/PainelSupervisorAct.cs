@@ -16,7 +16,6 @@ using Android.Widget;
 using Newtonsoft.Json;
 
 using BelroVan.Pcl.Dto;
-using BelroVan.Pcl.Responses;
 
 namespace com.obvovio.droid.agent
 {

@@ -1,6 +1,6 @@
 namespace com.obvovio.droid.agent
 {
-    using BelroVan.Pcl.Dto.Impressora;
+    using static BelroVan.Pcl.Dto.Impressora;
     using System;
     using System.Collections.Generic;
     using System.Linq;

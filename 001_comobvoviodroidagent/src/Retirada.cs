@@ -7,7 +7,6 @@ using Android.Util;
 using Android.Views;
 using Android.Widget;
 using com.obvovio.droid.agent;
-using Extensions = BelroVan.Pcl.Dto.Extensions;
 
 namespace com.obvovio.droid.agent
 {

@@ -10,9 +10,8 @@ using Android.Runtime;
 using Android.Views;
 using Android.Widget;
 using BelroVan.Pcl.Dto;
-using BelroVan.Pcl.Dto.Jogos;
 using static Android.Widget.ExpandableListView;
-using BelroVan.Pcl.Dto.Aposta;
+using static BelroVan.Pcl.Dto.Aposta;
 using static Android.Location.GnssMeasurement;
 using DT = BelroVan.Pcl.Dto;
 

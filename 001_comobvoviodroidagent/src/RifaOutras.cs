@@ -9,12 +9,8 @@ using Android.Runtime;
 using Android.Views;
 using Android.Widget;
 using BelroVan.Pcl.Dto;
-using BelroVan.Pcl.Dto.Aposta;
-using BelroVan.Pcl.Dto.Dispositivo;
-using BelroVan.Pcl.Dto.Impressora;
-using BelroVan.Pcl.Dto.Insert;
-using BelroVan.Pcl.Dto.Select;
-using BelroVan.Pcl.Dto.TipoAposta;
+using static BelroVan.Pcl.Dto.Aposta;
+using static BelroVan.Pcl.Dto.Impressora;
 using Newtonsoft.Json;
 
 namespace com.obvovio.droid.agent

@@ -11,7 +11,6 @@ using Android.Views;
 using Android.Widget;
 using Newtonsoft.Json;
 using BelroVan.Pcl.Dto;
-using BelroVan.Pcl.Responses;
 
 namespace com.obvovio.droid.agent
 {

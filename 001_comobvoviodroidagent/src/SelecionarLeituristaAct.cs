@@ -6,7 +6,6 @@ using Android.Views.InputMethods;
 using Android.Content.PM;
 using System.Linq;
 using System;
-using GDispatcher;
 using Android.Graphics.Drawables;
 using Android.Graphics;
 using Android.Views;

@@ -7,8 +7,8 @@ using Android.Graphics;
 using Android.Widget;
 
 using BelroVan.Pcl.Dto;
-using BelroVan.Pcl.Dto.Extracao;
-using BelroVan.Pcl.Dto.Aposta;
+using ENTipo = BelroVan.Pcl.Dto.Extracao.ENTipo;
+using static BelroVan.Pcl.Dto.Aposta;
 
 namespace com.obvovio.droid.agent {
 	/// <summary>

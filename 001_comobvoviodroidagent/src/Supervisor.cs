@@ -8,7 +8,7 @@ using Android.Util;
 using Android.Views;
 using Android.Widget;
 using com.obvovio.droid.agent;
-using Extensions = BelroVan.Pcl.Dto.Extensions;
+using Extensions = com.obvovio.droid.agent.Extensions;
 using Thread = System.Threading.Thread;
 
 namespace com.obvovio.droid.agent
@@ -17,7 +17,6 @@ namespace com.obvovio.droid.agent
 
 	using BelroVan.Pcl.Dto;
 
-	using PubnubApi;
 
 	/// <summary>
 	/// The chosen period is kept in static fields, so it persists across openings of the popup

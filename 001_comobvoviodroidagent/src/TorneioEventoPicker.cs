@@ -5,7 +5,6 @@ using Android.Views;
 using Android.Graphics;
 using Android.Widget;
 using BelroVan.Pcl.Dto;
-using BelroVan.Pcl.Dto.Extracao;
 
 namespace com.obvovio.droid.agent {
     /// <summary>

@@ -1,6 +1,6 @@
 using System.Collections.Generic;
 using System.Linq;
-using BelroVan.Pcl.Dto.ModalidadeZoo;
+using static BelroVan.Pcl.Dto.ModalidadeZoo;
 
 namespace com.obvovio.droid.agent
 {

@@ -8,7 +8,6 @@ using Android.Views;
 using Android.Widget;
 using BelroVan.Pcl;
 using BelroVan.Pcl.Dto;
-using BelroVan.Pcl.BaseDriver;
 using Java.Util;
 using Newtonsoft.Json;
 using Android.Graphics;

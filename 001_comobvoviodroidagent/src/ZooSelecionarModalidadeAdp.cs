@@ -8,7 +8,7 @@ using Android.Runtime;
 using Android.Views;
 using Android.Widget;
 using BelroVan.Pcl.Dto;
-using BelroVan.Pcl.Dto.ModalidadeZoo;
+using static BelroVan.Pcl.Dto.ModalidadeZoo;
 
 namespace com.obvovio.droid.agent
 {

@@ -173,7 +173,7 @@ Public Class EventoOddRootWorkForce
         ' The group name is passed as nmm, the market name as nmf and " " as fx, so fx is
         ' never empty here. The market suffix is dropped only when NmM equals NmG. Example:
         ' NmG "Gols", NmM "Total", Nm "Mais" gives "Gols: Mais Total".
-        Return GetLabel(NmG, NmM, Nm, separadormercado, separadordefaixa, " ")
+        Return GetLabel(NmG, NmM, Nm, " ", separadormercado, separadordefaixa)
     End Function
 
     Public Overloads Shared Function GetLabel(nmm As String, nmf As String, nmodd As String, fx As String, Optional separadormercado As String = ": ", Optional separadordefaixa As String = " ") As String

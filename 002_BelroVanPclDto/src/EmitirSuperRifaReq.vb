@@ -4,9 +4,10 @@ Public Class EmitirSuperRifaReq
     #Region " Properties "
 
     ''' <summary>
-    ''' Only draw ids are sent; this request carries no selection list.
+    ''' Draw ids, and in Selecoes the chosen milhares.
     ''' </summary>
     Property Extracoes() As List(Of Long)
+    Property Selecoes() As List(Of Integer)
 
     #End Region
 

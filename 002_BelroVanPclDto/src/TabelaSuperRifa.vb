@@ -9,5 +9,6 @@ Public Class TabelaSuperRifa
     Public Property VlAposta As Decimal = 0
     Public Property VlPremioPrincipal As Decimal
     Public Property VlPremioSecundario As Decimal
+    Public Property FtPremio As Decimal
     Public Property UrlConsultaAposta As String = ""
 End Class

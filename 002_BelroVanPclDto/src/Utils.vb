@@ -47,7 +47,7 @@ Public Module Utils
         Dim result As Decimal
         Dim power As Decimal = 10 ^ precision
         ' Don't change power to an integer or you may get overflow errors.
-        result = CInt(Decimal.Truncate(power * value))
+        result = Decimal.Truncate(power * value)
         Return result / power
     End Function
 

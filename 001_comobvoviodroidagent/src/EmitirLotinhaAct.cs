@@ -1,0 +1,67 @@
+using Android.App;
+using Android.Content.PM;
+using Android.OS;
+using Android.Views;
+using BelroVan.Pcl.Dto;
+
+namespace com.obvovio.droid.agent
+{
+	[Activity(Label = "Lotinha", ScreenOrientation = ScreenOrientation.Portrait, LaunchMode = LaunchMode.SingleTask, ConfigurationChanges = ConfigChanges.KeyboardHidden)]
+	public class EmitirLotinhaAct : EmitirLoteriaAct
+	{
+		public static EmitirLotinhaAct Currentx;
+		public EmitirLotinha Aposta;
+		public EmitirLoteriaFaixasAdp<FaixaLotinha> FaixasAdp;
+
+		protected override void OnCreate(Bundle bundle)
+		{
+			base.OnCreate(bundle);
+			Currentx = this;
+			Montar("Lotinha", "#00838f", TipoAposta.ENTipo.LT, () => Contexto.Ctx.ExtracoesLotinhax, 1, 25, new EmitirLoteriaTela
+			{
+				Act = this,
+				Dezenasx = () => Aposta?.Dezenasx,
+				Preferidas = () => Aposta?.Preferidas,
+				UltimaDezena = d => Aposta.UltimaDezena(d),
+				SelecionarDezena = d => Aposta.SelecionarDezena(d),
+				SelecionarPreferida = d => Aposta.SelecionarPreferida(d),
+				ContemExtracao = e => Aposta.ContemExtracao(e),
+				SelecionarExtracao = e => Aposta.SelecionarExtracao(e),
+				SetSurpresinhas = q => Aposta.SetSurpresinhas(q),
+				VlApostaBruta = () => Aposta.VlApostaBruta,
+				SetValorEspecie = v => Aposta.SetValorEspecie(v),
+				SolicitarConfirmacaox = a => Aposta.SolicitarConfirmacaox(a),
+			}, SolicitarReimpressao, () =>
+			{
+				// The bet starts on the first tier, so the table must hold one.
+				if (Contexto.Ctx.PadraoAgenteLogado.TabelaLotinha.Faixas.Count == 0)
+				{
+					Finish();
+					throw new FieldAccessException("Nenhuma Faixa Liberada");
+				}
+				FaixasAdp = new EmitirLoteriaFaixasAdp<FaixaLotinha>(Tela, () => Contexto.Ctx.PadraoAgenteLogado.TabelaLotinha.Faixas, f => f.QtDezenas,
+					f => Aposta.Faixa?.QtDezenas == f.QtDezenas, f => Aposta.SelecionarFaixa(f));
+				gvfaixas.Adapter = FaixasAdp;
+				EmitirAposta();
+			});
+		}
+
+		public override void OnBackPressed()
+		{
+			Aposta = null;
+			base.OnBackPressed();
+		}
+
+		public override void EmitirAposta()
+		{
+			llsurpresinhas.Visibility = ViewStates.Gone;
+			Aposta = new EmitirLotinha(this);
+			DezenasAdp.NotifyDataSetChanged();
+		}
+
+		public static void SolicitarReimpressao(GActivity act)
+		{
+			SolicitarReimpressao<EmitirLotinhaResp>(act, "lt", "ultimaltresp", EmitirLotinha.DirecionarSlip);
+		}
+	}
+}
