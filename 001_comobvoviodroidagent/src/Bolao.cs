@@ -198,7 +198,7 @@ namespace com.obvovio.droid.agent
             Button btmfechar = v.FindViewById<Button>(Resource.Id.btm_sair);
             // The print button is shown only for a pool whose status is Faturado. Otherwise it is
             // gone.
-            btmimprimir.Visibility = Utils.ViewStateTrueVisibleFalseGone(st == BelroVan.Pcl.Dto.Bolao.ENStatus.Faturado);
+            btmimprimir.Visibility = Utils.ViewStateTrueVisibleFalseGone(st == BelroVan.Pcl.Dto.Bolao.ENStatus.Finalizado);
             tv_titulo.Text = titulo;
             btmimprimir.Click += async delegate
             {
@@ -362,7 +362,7 @@ namespace com.obvovio.droid.agent
                         // This closes the summary first. The send then uses evtadp.Itens, the live
                         // edited rows, not the clone, and the name as it stands when the
                         // confirmation runs.
-                        Aposta.SolicitarConfirmacaox(BelroVan.Pcl.Dto.TipoAposta.ENTipo.ApostaEventoBolao, act, "", 0, 0, async delegate (ConfigConfirmacaoAposta c)
+                        Aposta.SolicitarConfirmacaox(BelroVan.Pcl.Dto.TipoAposta.ENTipo.BO, act, "", 0, 0, async delegate (ConfigConfirmacaoAposta c)
                         {
                             await EnviarRequisicao(act, c, orig, tv_cliente2.Text, rif, evtadp.Itens, false);
 
@@ -422,7 +422,7 @@ namespace com.obvovio.droid.agent
                 {
                     GToast.Show("Aposta Em MODO TREINAMENTO", false);
                 }
-                if (cfgconf.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.Impresso)
+                if (cfgconf.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.Impressao)
                 {
 
                     GToast.Show("Testando Impressora...", true);
@@ -432,7 +432,7 @@ namespace com.obvovio.droid.agent
                 }
                 else
                 {
-                    Req.ModeloImpressora = ENModelo.Virtual;
+                    Req.ModeloImpressora = ENModelo.Nenhuma;
                 }
 
                 Req.Localizacao = Utils.CriarLocalizacao();
@@ -442,7 +442,7 @@ namespace com.obvovio.droid.agent
                 Req.UsuarioId = Contexto.Ctx.AuthResp.Identidade.UsuarioId;
                 Req.Observacao = "";
                 Req.ModoOperacao = Contexto.Ctx.ModoOperacao;
-                Req.TipoApostaId = BelroVan.Pcl.Dto.TipoAposta.ENTipo.ApostaEventoBolao;
+                Req.TipoApostaId = BelroVan.Pcl.Dto.TipoAposta.ENTipo.BO;
                 Req.DestinoSlip = cfgconf.DestinoSlip;
                 Req.Referencia = refe;
                 Req.VlRecebido = bol.VlB;
@@ -660,15 +660,15 @@ namespace com.obvovio.droid.agent
         {
             // A destination that matches none of the three branches leaves the slip undelivered,
             // with no error.
-            if (rs.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.Impresso)
+            if (rs.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.Impressao)
             {
                 await Imprimir(act, rs.ApostaId, rs.Slip, reimprimindo, "");
             }
-            else if (rs.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.ImagemArquivo)
+            else if (rs.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.CompartilhamentoImagem)
             {
                 await CompartilharImagem(act, rs, reimprimindo, "");
             }
-            else if (rs.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.CompartilharLink)
+            else if (rs.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.CompartilhamentoLink)
             {
                 await Aposta.CompartilharLinkx(act, new List<long>() { rs.ApostaId }, "Bolão\n" + rs.UrlConsulta + "\n\n", reimprimindo, "");
             }

@@ -134,7 +134,7 @@ namespace com.obvovio.droid.agent
 
 				ivrecuperar.Click += (s, e) =>
 				{
-					Aposta.RecuperarAposta(act, TipoAposta.ENTipo.BolaoDezena, tvcliente.Text);
+					Aposta.RecuperarAposta(act, TipoAposta.ENTipo.BD, tvcliente.Text);
 				};
 
 				parte = "d";
@@ -241,7 +241,7 @@ namespace com.obvovio.droid.agent
 			}
 			msg += selecao;
 
-			Aposta.SolicitarConfirmacaox(TipoAposta.ENTipo.BolaoDezena, Act, msg, 0, 0, async (c) =>
+			Aposta.SolicitarConfirmacaox(TipoAposta.ENTipo.BD, Act, msg, 0, 0, async (c) =>
 			{
 				await EnviarRequisicao(c);
 			}, "");
@@ -264,7 +264,7 @@ namespace com.obvovio.droid.agent
 
 				// Only the printer destination tests the printer first, so a missing printer fails
 				// before the bet is sent rather than after it is charged.
-				if (cfgconf.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.IMPRESSORA_SLIP)
+				if (cfgconf.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.Impressao)
 				{
 					GToast.Show("Testando Impressora...");
 					await GPrinter.Criar().TesteConexaoz();
@@ -272,7 +272,7 @@ namespace com.obvovio.droid.agent
                 }
 				else
 				{
-					Req.ModeloImpressora = Impressora.ENModelo.Wap310P;
+					Req.ModeloImpressora = Impressora.ENModelo.Nenhuma;
 				}
 
 				GToast.Show("Testando Internet...");
@@ -289,7 +289,7 @@ namespace com.obvovio.droid.agent
 				Req.UsuarioId = Contexto.Ctx.AuthResp.Identidade.UsuarioId;
 				Req.Observacao = "";
 				Req.ModoOperacao = Contexto.Ctx.ModoOperacao;
-				Req.TipoApostaId = TipoAposta.ENTipo.BolaoDezena;
+				Req.TipoApostaId = TipoAposta.ENTipo.BD;
 
 				Req.DestinoSlip = cfgconf.DestinoSlip;
 				Req.Referencia = tvcliente.Text;
@@ -326,7 +326,7 @@ namespace com.obvovio.droid.agent
 				// exists by definition.
 				if (Req.Referencia.Contains("...") && referenciarecuperada != Req.Referencia)
 				{
-					var existe = await Aposta.ReferenciaExiste(Req.Referencia, TipoAposta.ENTipo.BolaoDezena);
+					var existe = await Aposta.ReferenciaExiste(Req.Referencia, TipoAposta.ENTipo.BD);
 					if (existe)
 					{
 						throw new Exception("Cliente...Perfil Já Existe!!!");
@@ -360,7 +360,7 @@ namespace com.obvovio.droid.agent
 					}
 				}
 
-				if (Contexto.Ctx.ModoOperacao == ENModoOperacao.TREINAMENTO)
+				if (Contexto.Ctx.ModoOperacao == ENModoOperacao.Treinamento)
 				{
 					GToast.Show("Aposta Em MODO TREINAMENTO", false);
 				}
@@ -494,15 +494,15 @@ namespace com.obvovio.droid.agent
 		/// </summary>
 		public static async Task DirecionarSlip(GActivity act, EmitirBolaoDezenaResp rs, bool reimprimindo, string motivo)
 		{
-			if (rs.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.IMPRESSORA_SLIP)
+			if (rs.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.Impressao)
 			{
 				await Imprimir(act, rs.ApostaId, rs.Slip, reimprimindo, "");
 			}
-			else if (rs.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.IMAGEM_SLIP)
+			else if (rs.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.CompartilhamentoImagem)
 			{
 				await CompartilharImagem(act, rs, reimprimindo, "");
 			}
-			else if (rs.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.LINK_SLIP)
+			else if (rs.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.CompartilhamentoLink)
 			{
 				var apostas = new List<long>
 				{

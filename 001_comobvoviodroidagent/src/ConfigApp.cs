@@ -88,7 +88,7 @@ namespace com.obvovio.droid.agent
             return def;
         }
 
-        public string Load(string setting, string def, bool cryp = true)
+        public string Load(string setting, string def = "", bool cryp = true)
         {
             return this.LoadBase(setting, def, cryp);
         }

@@ -86,7 +86,7 @@ namespace com.obvovio.droid.agent
                 }
                 // The group is taken from the first event's modality only. The column loops below
                 // filter again by each event's own MI.
-                this.GrupoOdd = Contexto.Ctx.AuthResp.GruposOdd.FirstOrDefault(x => x.ModalidadeId == ls[0].MI && x.SequenciaGrupo==1 && x.Cobertura==Mercado.ENCobertura.Normal);
+                this.GrupoOdd = Contexto.Ctx.AuthResp.GruposOdd.FirstOrDefault(x => x.ModalidadeId == ls[0].MI && x.SequenciaGrupo==1 && x.Cobertura==Mercado.ENCobertura.PM);
                 if (this.GrupoOdd == null)
                 {
                     throw new Exception("Falta Parametrizar Grupo de odd 1");
@@ -152,7 +152,7 @@ namespace com.obvovio.droid.agent
                         // There are three fixed columns. SequenciaColuna must be 1 to 3, otherwise
                         // the index throws and the per-event catch handles it.
                         List<string> ltit = new List<string>() { "", "", "" };
-                        foreach (GrupoOdd g in this.GrupoOddOdds.Where(x => x.ModalidadeId == e.MI && x.Cobertura == Mercado.ENCobertura.Normal && x.SequenciaGrupo == 1))
+                        foreach (GrupoOdd g in this.GrupoOddOdds.Where(x => x.ModalidadeId == e.MI && x.Cobertura == Mercado.ENCobertura.PM && x.SequenciaGrupo == 1))
                         {
                             ltit[g.SequenciaColuna - 1] = g.NomeColuna;
                         }
@@ -172,7 +172,7 @@ namespace com.obvovio.droid.agent
                     s.Add(s.FONT_2() + evtr.Right(48, " "));
                     List<string> l = new List<string>() { "", "", "" };
 
-                    foreach (GrupoOdd g in this.GrupoOddOdds.Where(x => x.ModalidadeId== e.MI && x.Cobertura == Mercado.ENCobertura.Normal && x.SequenciaGrupo == 1))
+                    foreach (GrupoOdd g in this.GrupoOddOdds.Where(x => x.ModalidadeId== e.MI && x.Cobertura == Mercado.ENCobertura.PM && x.SequenciaGrupo == 1))
                     {
                         // The odd is matched by market, odd and range. When there is no match, the
                         // column stays blank rather than failing.
@@ -314,7 +314,7 @@ namespace com.obvovio.droid.agent
                     holder.tvliga.Visibility = ViewStates.Visible;
                     holder.tvheader1.Visibility = ViewStates.Visible;
                     List<string> ltit = new List<string>() { "", "", "" };
-                    foreach (GrupoOdd g in this.GrupoOddOdds.Where(x => x.ModalidadeId == e.MI && x.Cobertura == Mercado.ENCobertura.Normal && x.SequenciaGrupo == 1))
+                    foreach (GrupoOdd g in this.GrupoOddOdds.Where(x => x.ModalidadeId == e.MI && x.Cobertura == Mercado.ENCobertura.PM && x.SequenciaGrupo == 1))
                     {
                         ltit[g.SequenciaColuna - 1] = g.NomeColuna;
                     }
@@ -342,7 +342,7 @@ namespace com.obvovio.droid.agent
 
                 List<string> l = new List<string>() { "", "", "" };
 
-                foreach (GrupoOdd g in this.GrupoOddOdds.Where(x => x.ModalidadeId == e.MI && x.Cobertura == Mercado.ENCobertura.Normal && x.SequenciaGrupo == 1))
+                foreach (GrupoOdd g in this.GrupoOddOdds.Where(x => x.ModalidadeId == e.MI && x.Cobertura == Mercado.ENCobertura.PM && x.SequenciaGrupo == 1))
                 {
                     EventoOddRootWorkForce od = e.OsPM.FirstOrDefault(x => x.MI == g.MercadoId && x.Od == g.Odd && x.Fa == g.Faixa);
                     if (od != null)

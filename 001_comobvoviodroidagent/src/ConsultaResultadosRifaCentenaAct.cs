@@ -37,7 +37,7 @@ namespace com.obvovio.droid.agent {
         base.OnCreate(bundle);
         SetContentView(Resource.Layout.consultaresultadosrifacentena);
         xabivback.Visibility = ViewStates.Visible;
-        SetTitulo(TipoAposta.ENTipo.RifaCentena.GetLabel());
+        SetTitulo(TipoAposta.ENTipo.RC.GetLabel());
 
         loc = "a02";
 
@@ -55,7 +55,7 @@ namespace com.obvovio.droid.agent {
         perpk = new PeriodoPicker(this, btnprd,
               DateTime.Now.Date.AddDays(-1), DateTime.Now.Date, DateTime.Now.Date.AddDays(-7), DateTime.Now.Date, 10, "Período", async () => await LoadResultados(true));
 
-        extpkx = ExtracaoPicker.CreateExtracaoPickerMultiple(this, btnx, false, 1, -1, TipoAposta.ENTipo.RifaCentena.GetIcon());
+        extpkx = ExtracaoPicker.CreateExtracaoPickerMultiple(this, btnx, false, 1, -1, TipoAposta.ENTipo.RC.GetIcon());
 
         btnexe.Click += async (s, e) => await Executar(true);
         btnprn.Click += async (s, e) => await Executar(false);
@@ -88,7 +88,7 @@ namespace com.obvovio.droid.agent {
           var x = await Contexto.Ctx.RestClient.Post<QueryReq, QueryResp<List<ExtracaoResultadoInfo>>>("api/v1/root/extracao/resultado/info/list2", q);
           // Only raffle draws whose tag contains "#rfce#" (case-insensitive) are kept; everything
           // else the query returns is dropped here.
-          LastResultados = x.Result.Where(r => r.Tipo == Extracao.ENTipo.Rifa && r.Tag.ToLower().Contains("#rfce#")).ToList();
+          LastResultados = x.Result.Where(r => r.Tipo == Extracao.ENTipo.JB && r.Tag.ToLower().Contains("#rfce#")).ToList();
 
           LastLoad = DateTime.Now;
           LastInicial = perpk.DataInicial;
@@ -171,7 +171,7 @@ namespace com.obvovio.droid.agent {
             if (prevtipo1 != r.Tipo.ToString()) {
               prevtipo1 = r.Tipo.ToString();
               slip.Add(slip.FONT_2() + "================================================");
-              slip.Add(slip.FONT_3() + slip.NEGRITOON() + TipoAposta.ENTipo.RifaCentena.GetLabel().Center(22));
+              slip.Add(slip.FONT_3() + slip.NEGRITOON() + TipoAposta.ENTipo.RC.GetLabel().Center(22));
               slip.Add(slip.FONT_2() + "================================================");
             }
 
@@ -209,7 +209,7 @@ namespace com.obvovio.droid.agent {
             if (prevtipo != r.Tipo.ToString()) {
               prevtipo = r.Tipo.ToString();
               slip.Add(slip.FONT_2() + "================================");
-              slip.Add(slip.FONT_3() + slip.NEGRITOON() + TipoAposta.ENTipo.RifaCentena.GetLabel().Center(16));
+              slip.Add(slip.FONT_3() + slip.NEGRITOON() + TipoAposta.ENTipo.RC.GetLabel().Center(16));
               slip.Add(slip.FONT_2() + "================================");
             }
 

@@ -40,7 +40,7 @@ namespace com.obvovio.droid.agent
 				base.OnCreate(bundle);
 		        SetContentView(Resource.Layout.frm_consultaresultadosrifadezena);
                 xabivback.Visibility = ViewStates.Visible;
-                SetTitulo(TipoAposta.ENTipo.RifaDezena.GetLabel());
+                SetTitulo(TipoAposta.ENTipo.RD.GetLabel());
 
                 loc = "a02";
 				loc = "a03";
@@ -58,7 +58,7 @@ namespace com.obvovio.droid.agent
 																  DateTime.Now.Date.AddDays(-7), DateTime.Now.Date, 10,
 																  "Período", async () => { await this.LoadResultados(true); });
 
-                extpkx = ExtracaoPicker.CreateExtracaoPickerMultiple(this, btnextracao, false, 1, -1, TipoAposta.ENTipo.RifaDezena.GetIcon());
+                extpkx = ExtracaoPicker.CreateExtracaoPickerMultiple(this, btnextracao, false, 1, -1, TipoAposta.ENTipo.RD.GetIcon());
                 btnexecutar.Click += async delegate {
                     await this.Executar(true);
                 };
@@ -103,7 +103,7 @@ namespace com.obvovio.droid.agent
 
                     // Keeps only Loto draws whose tag contains "#rfdz#", compared in lower case.
                     // Everything else the endpoint returns for the period is dropped.
-                    LastResultados = todos.Where(x => x.Tipo == Extracao.ENTipo.Loto && x.Tag.ToLower().Contains("#rfdz#")).ToList();
+                    LastResultados = todos.Where(x => x.Tipo == Extracao.ENTipo.JB && x.Tag.ToLower().Contains("#rfdz#")).ToList();
                     LastLoad = DateTime.Now;
                     LastInicial = perpk.DataInicial;
                     LastFinal = perpk.DataFinal;
@@ -206,7 +206,7 @@ namespace com.obvovio.droid.agent
                         if (ttt != r.Tipo.ToString()) { 
                             ttt = r.Tipo.ToString();
                             sb.Add(sb.FONT_2() + "================================================");
-                            sb.Add(sb.FONT_3() + sb.NEGRITOON() + TipoAposta.ENTipo.RifaDezena.GetLabel().Center(22));
+                            sb.Add(sb.FONT_3() + sb.NEGRITOON() + TipoAposta.ENTipo.RD.GetLabel().Center(22));
                             sb.Add(sb.FONT_2() + "================================================");
                         }
                         // The first draw gets no blank line before it. Each later draw is

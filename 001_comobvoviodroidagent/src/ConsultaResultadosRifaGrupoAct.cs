@@ -55,7 +55,7 @@ namespace com.obvovio.droid.agent
                 SetContentView(Resource.Layout.consultaresultadosrifagrupoact);
 
                 xabivback.Visibility = ViewStates.Visible;
-                SetTitulo(TipoAposta.ENTipo.RifaGrupo.GetLabel());
+                SetTitulo(TipoAposta.ENTipo.RG.GetLabel());
 
                 loc = "a02";
 
@@ -85,7 +85,7 @@ namespace com.obvovio.droid.agent
 
                 // The drawing picker starts empty and is filled by LoadExtracoes once results are
                 // loaded.
-                this.extpkx = ExtracaoPicker.CreateExtracaoPickerMultiple(this, btextracao, false, 1, -1, TipoAposta.ENTipo.RifaGrupo.GetIcon());
+                this.extpkx = ExtracaoPicker.CreateExtracaoPickerMultiple(this, btextracao, false, 1, -1, TipoAposta.ENTipo.RG.GetIcon());
 
                 btok.Click += async delegate
                 {
@@ -148,7 +148,7 @@ namespace com.obvovio.droid.agent
                     // Keeps only PALPITE_MILHAR drawings whose Tag contains "#rfdg#", matched
                     // case-insensitively through ToLower. A null Tag throws here and is caught
                     // below.
-                    LastResultados = (from x in lista where x.Tipo == Extracao.ENTipo.PALPITE_MILHAR && x.Tag.ToLower().Contains("#rfdg#") select x).ToList();
+                    LastResultados = (from x in lista where x.Tipo == Extracao.ENTipo.JB && x.Tag.ToLower().Contains("#rfdg#") select x).ToList();
                     LastLoad = DateTime.Now;
                     LastInicial = perpk.DataInicial;
                     LastFinal = perpk.DataFinal;
@@ -278,7 +278,7 @@ namespace com.obvovio.droid.agent
                             {
                                 ant = r.Tipo.ToString();
                                 slip.Add(slip.FONT_2() + "================================================");
-                                slip.Add(slip.FONT_3() + slip.NEGRITOON() + TipoAposta.ENTipo.RifaGrupo.GetLabel().Center(22));
+                                slip.Add(slip.FONT_3() + slip.NEGRITOON() + TipoAposta.ENTipo.RG.GetLabel().Center(22));
                                 slip.Add(slip.FONT_2() + "================================================");
                             }
                         
@@ -326,7 +326,7 @@ namespace com.obvovio.droid.agent
                             {
                                 ant = r.Tipo.ToString();
                                 slip.Add(slip.FONT_2() + "================================");
-                                slip.Add(slip.FONT_3() + slip.NEGRITOON() + TipoAposta.ENTipo.RifaGrupo.GetLabel().Center(16));
+                                slip.Add(slip.FONT_3() + slip.NEGRITOON() + TipoAposta.ENTipo.RG.GetLabel().Center(16));
                                 slip.Add(slip.FONT_2() + "================================");
                             }
 

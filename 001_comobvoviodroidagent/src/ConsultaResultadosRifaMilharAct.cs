@@ -46,7 +46,7 @@ namespace com.obvovio.droid.agent
                 SetContentView(Resource.Layout.consresmilharlayout);
 
                 xabivback.Visibility = Android.Views.ViewStates.Visible;
-                this.SetTitulo(TipoAposta.ENTipo.EURO.GetLabel());
+                this.SetTitulo(TipoAposta.ENTipo.RM.GetLabel());
                 loc = "a02";
 
                 loc = "a03";
@@ -61,7 +61,7 @@ namespace com.obvovio.droid.agent
                 // The period starts as yesterday to today, with a floor of seven days back;
                 // changing it forces a reload from the server, bypassing the one-hour cache.
                 perpk = new PeriodoPicker(this, btninicio, DateTime.Now.Date.AddDays(-1), DateTime.Now.Date, DateTime.Now.Date.AddDays(-7), DateTime.Now.Date, 10, "Período", async () => { await LoadResultados(true); });
-                extpkx = ExtracaoPicker.CreateExtracaoPickerMultiple(this, btnbtnselecao, false, 1, -1, TipoAposta.ENTipo.EURO.GetIcon());
+                extpkx = ExtracaoPicker.CreateExtracaoPickerMultiple(this, btnbtnselecao, false, 1, -1, TipoAposta.ENTipo.RM.GetIcon());
 
                 btnscreen.Click += async (s, e) =>
                 {
@@ -104,7 +104,7 @@ namespace com.obvovio.droid.agent
                     var dbl = (await Contexto.Ctx.RestClient.Post<QueryReq, QueryResp<List<ExtracaoResultadoInfo>>>("api/v1/root/extracao/resultado/info/list2", queryReq)).Result;
                     // Keeps only four-digit draws whose tag contains "#rfmi#", ignoring case; the
                     // server list may also hold other draws.
-                    LastResultados = dbl.Where(x => x.Tipo == Extracao.ENTipo.Milhar && x.Tag.ToLower().Contains("#rfmi#")).ToList();
+                    LastResultados = dbl.Where(x => x.Tipo == Extracao.ENTipo.JB && x.Tag.ToLower().Contains("#rfmi#")).ToList();
                     LastLoad = DateTime.Now;
                     LastInicial = perpk.DataInicial;
                     LastFinal = perpk.DataFinal;
@@ -204,7 +204,7 @@ namespace com.obvovio.droid.agent
                         {
                             tipoatl = cada.Tipo.ToString();
                             slip.Add(slip.FONT_2() + "================================================");
-                            slip.Add(slip.FONT_3() + slip.NEGRITOON() + TipoAposta.ENTipo.EURO.GetLabel().Center(22));
+                            slip.Add(slip.FONT_3() + slip.NEGRITOON() + TipoAposta.ENTipo.RM.GetLabel().Center(22));
                             slip.Add(slip.FONT_2() + "================================================");
                         }
 
@@ -232,7 +232,7 @@ namespace com.obvovio.droid.agent
                         {
                             tipoatl = cada.Tipo.ToString();
                             slip.Add(slip.FONT_2() + "================================");
-                            slip.Add(slip.FONT_3() + slip.NEGRITOON() + TipoAposta.ENTipo.EURO.GetLabel().Center(16));
+                            slip.Add(slip.FONT_3() + slip.NEGRITOON() + TipoAposta.ENTipo.RM.GetLabel().Center(16));
                             slip.Add(slip.FONT_2() + "================================");
                         }
 

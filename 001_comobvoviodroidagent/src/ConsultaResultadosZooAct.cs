@@ -88,7 +88,7 @@ namespace com.obvovio.droid.agent
                     List<ExtracaoResultadoInfo> rr = (await Contexto.Ctx.RestClient.Post<QueryReq, QueryResp<List<ExtracaoResultadoInfo>>>("api/v1/root/extracao/resultado/info/list2", qr)).Result;
                     // Only draws of type Jogo are kept; the empty-result toast below still counts
                     // every returned row, so it stays silent when rows exist but none are Jogo.
-                    List<ExtracaoResultadoInfo> rrs = rr.Where(x => x.Tipo == Extracao.ENTipo.Jogo).ToList();
+                    List<ExtracaoResultadoInfo> rrs = rr.Where(x => x.Tipo == Extracao.ENTipo.JB).ToList();
                     // The cache is replaced only after the request succeeds; if it throws, the
                     // catch hides the progress dialog and the previous results and picker items
                     // stay as they were.

@@ -338,15 +338,15 @@ namespace com.obvovio.droid.agent
                     {
                         switch (authrespatual.Identidade.ExigenciaLocalizacao)
                         {
-                            case BelroVan.Pcl.Dto.Usuario.ENExigenciaLocalizacao.Nenhuma:
+                            case BelroVan.Pcl.Dto.Usuario.ENExigenciaLocalizacao.Nao:
                                 break;
-                            case BelroVan.Pcl.Dto.Usuario.ENExigenciaLocalizacao.Subordinados:
+                            case BelroVan.Pcl.Dto.Usuario.ENExigenciaLocalizacao.Opcional:
                                 // A newline is added only when a message already exists, so there
                                 // is no leading blank line.
                                 authrespatual.Mensagem = authrespatual.Mensagem + (authrespatual.Mensagem == "" ? "" : Environment.NewLine) + "Ative o GPS";
 
                                 break;
-                            case BelroVan.Pcl.Dto.Usuario.ENExigenciaLocalizacao.Todos:
+                            case BelroVan.Pcl.Dto.Usuario.ENExigenciaLocalizacao.Obrigatoria:
                                 throw new Exception("Ative o GPS");
                         }
                     }
@@ -520,8 +520,8 @@ namespace com.obvovio.droid.agent
                     MainActivity.Title = Titulo();
                     // Ambos needs both roles. Every other combination runs as Agente.
                     ModoOperacao = HasSupervisor && HasAgente
-                        ? ENModoOperacao.Ambos
-                        : ENModoOperacao.Agente;
+                        ? ENModoOperacao.Normal
+                        : ENModoOperacao.Normal;
                     GActivity.Secure = authrespatual.Secure;
                     if (authrespatual.ConfigsAgente != null)
                     {
@@ -580,7 +580,7 @@ namespace com.obvovio.droid.agent
 
             TratarExtracoesDownloadedFromApi(AuthResp.Extracoes, true);
 
-            if (AuthResp.Identidade.ExigenciaLocalizacao != BelroVan.Pcl.Dto.Usuario.ENExigenciaLocalizacao.Nenhuma)
+            if (AuthResp.Identidade.ExigenciaLocalizacao != BelroVan.Pcl.Dto.Usuario.ENExigenciaLocalizacao.Nao)
             {
                 MainActivity.AtivarGps();
             }

@@ -320,7 +320,7 @@ namespace com.obvovio.droid.agent {
 					what = "down evt";
 					if (this.HasAgente && System.DateTime.Now.Subtract(lastdownloadevt).TotalMinutes >= this.AuthResp.ConfigsComum.FrequenciaDownloadEventosFromApi) {
 						lastdownloadevt = System.DateTime.Now;
-						DownLoadEventosFromApi(1, ENCobertura.Todos, 0, "", this.AuthResp.ConfigsComum.ValidadeCacheModalidades, 0, false, false, false, true);
+						DownLoadEventosFromApi(1, ENCobertura.Todas, 0, "", this.AuthResp.ConfigsComum.ValidadeCacheModalidades, 0, false, false, false, true);
 					}
 
 					what = "ping";
@@ -539,7 +539,7 @@ namespace com.obvovio.droid.agent {
 			List<SupervisorBaseWorkForce> routes = new List<SupervisorBaseWorkForce>();
 			// Only a supervisor with the Home profile has related supervisors. Every other profile
 			// gets an empty list.
-			if (!this.HasSupervisor || this.AuthResp.ConfigsSupervisor.Supervisor.Perfil != Supervisor.ENPerfil.Home)
+			if (!this.HasSupervisor || this.AuthResp.ConfigsSupervisor.Supervisor.Perfil != BelroVan.Pcl.Dto.Supervisor.ENPerfil.Supervisao)
 				return routes;
 			foreach (SupervisorSupervisorWorkForce sr in this.AuthResp.ConfigsSupervisor.Supervisor.SupervisoresSupervisores) {
 				var sp = this.xSupervisoresGeral.FirstOrDefault(x => x.SupervisorId == sr.SrId);

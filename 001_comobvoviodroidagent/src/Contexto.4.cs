@@ -198,19 +198,19 @@ namespace com.obvovio.droid.agent
                         // These four raffle items take their label and icon from the TipoAposta
                         // enum, so they stay consistent with wherever else those types are
                         // displayed.
-                        r.Add(new GDispatcher(ENCategoriaMenu.Produto, TipoAposta.ENTipo.RifaMilhar.GetLabel(), TipoAposta.ENTipo.RifaMilhar.GetIcon(), "TELARIFAMILHAR_WF", () => { Utils.ShowActivity(MainActivity!, typeof(EmitirRifaMilharAct)); }, () => { return Utils.ViewStateTrueVisibleFalseGone(Ctx.HasUsuario && Ctx.PadraoAgenteLogado!.TabelaRifaMilhar!.Permitido); }, false, null));
+                        r.Add(new GDispatcher(ENCategoriaMenu.Produto, TipoAposta.ENTipo.RM.GetLabel(), TipoAposta.ENTipo.RM.GetIcon(), "TELARIFAMILHAR_WF", () => { Utils.ShowActivity(MainActivity!, typeof(EmitirRifaMilharAct)); }, () => { return Utils.ViewStateTrueVisibleFalseGone(Ctx.HasUsuario && Ctx.PadraoAgenteLogado!.TabelaRifaMilhar!.Permitido); }, false, null));
                     }
                     if (menu == "RC" && acthost.GetType() != typeof(EmitirRifaCentenaAct))
                     {
-                        r.Add(new GDispatcher(ENCategoriaMenu.Produto, TipoAposta.ENTipo.RifaCentena.GetLabel(), TipoAposta.ENTipo.RifaCentena.GetIcon(), "TELARIFACENTENA_WF", () => { Utils.ShowActivity(MainActivity!, typeof(EmitirRifaCentenaAct)); }, () => { return Utils.ViewStateTrueVisibleFalseGone(Ctx.HasUsuario && Ctx.PadraoAgenteLogado!.TabelaRifaCentena!.Permitido); }, false, null));
+                        r.Add(new GDispatcher(ENCategoriaMenu.Produto, TipoAposta.ENTipo.RC.GetLabel(), TipoAposta.ENTipo.RC.GetIcon(), "TELARIFACENTENA_WF", () => { Utils.ShowActivity(MainActivity!, typeof(EmitirRifaCentenaAct)); }, () => { return Utils.ViewStateTrueVisibleFalseGone(Ctx.HasUsuario && Ctx.PadraoAgenteLogado!.TabelaRifaCentena!.Permitido); }, false, null));
                     }
                     if (menu == "RD" && acthost.GetType() != typeof(EmitirRifaDezenaAct))
                     {
-                        r.Add(new GDispatcher(ENCategoriaMenu.Produto, TipoAposta.ENTipo.RifaDezena.GetLabel(), TipoAposta.ENTipo.RifaDezena.GetIcon(), "TELARIFADEZENA_WF", () => { Utils.ShowActivity(MainActivity!, typeof(EmitirRifaDezenaAct)); }, () => { return Utils.ViewStateTrueVisibleFalseGone(Ctx.HasUsuario && Ctx.PadraoAgenteLogado!.TabelaRifaDezena!.Permitido); }, false, null));
+                        r.Add(new GDispatcher(ENCategoriaMenu.Produto, TipoAposta.ENTipo.RD.GetLabel(), TipoAposta.ENTipo.RD.GetIcon(), "TELARIFADEZENA_WF", () => { Utils.ShowActivity(MainActivity!, typeof(EmitirRifaDezenaAct)); }, () => { return Utils.ViewStateTrueVisibleFalseGone(Ctx.HasUsuario && Ctx.PadraoAgenteLogado!.TabelaRifaDezena!.Permitido); }, false, null));
                     }
                     if (menu == "RG" && acthost.GetType() != typeof(EmitirRifaGrupoAct))
                     {
-                        r.Add(new GDispatcher(ENCategoriaMenu.Produto, TipoAposta.ENTipo.RifaGrupo.GetLabel(), TipoAposta.ENTipo.RifaGrupo.GetIcon(), "TELARIFAGRUPO_WF", () => { Utils.ShowActivity(MainActivity!, typeof(EmitirRifaGrupoAct)); }, () => { return Utils.ViewStateTrueVisibleFalseGone(Ctx.HasUsuario && Ctx.PadraoAgenteLogado!.TabelaRifaGrupo!.Permitido); }, false, null));
+                        r.Add(new GDispatcher(ENCategoriaMenu.Produto, TipoAposta.ENTipo.RG.GetLabel(), TipoAposta.ENTipo.RG.GetIcon(), "TELARIFAGRUPO_WF", () => { Utils.ShowActivity(MainActivity!, typeof(EmitirRifaGrupoAct)); }, () => { return Utils.ViewStateTrueVisibleFalseGone(Ctx.HasUsuario && Ctx.PadraoAgenteLogado!.TabelaRifaGrupo!.Permitido); }, false, null));
                     }
                     // Nacional Cap is gated by PermitidoTerceiros, not by a product table.
                     if (menu == "NCAP" && acthost.GetType() != typeof(MarketplaceAct))
@@ -312,20 +312,20 @@ namespace com.obvovio.droid.agent
                         
                             Utils.ShowActivity(MainActivity!, typeof(PainelSupervisorAct), true, "supervisorid", Ctx!.AuthResp!.ConfigsSupervisor!.Supervisor!.SupervisorId); 
                         
-                        }, () => { return Utils.ViewStateTrueVisibleFalseGone(Ctx.HasSupervisor && Ctx.AuthResp!.ConfigsSupervisor!.Supervisor!.Perfil == Supervisor.ENPerfil.Normal); }, false, null));
+                        }, () => { return Utils.ViewStateTrueVisibleFalseGone(Ctx.HasSupervisor && Ctx.AuthResp!.ConfigsSupervisor!.Supervisor!.Perfil == BelroVan.Pcl.Dto.Supervisor.ENPerfil.Leitura); }, false, null));
                 }
 
                 if (acthost.GetType() != typeof(SelecionarLeituristaAct) )
                 {
                         r.Add(new GDispatcher(ENCategoriaMenu.Funcionalidade, "Leituristas", Resource.Drawable.supervisor,
                         
-                            null, () => { Utils.ShowActivity(MainActivity!, typeof(SelecionarLeituristaAct), true); }, () => { return Utils.ViewStateTrueVisibleFalseGone(Ctx.HasSupervisor && Ctx.AuthResp!.ConfigsSupervisor!.Supervisor!.Perfil == Supervisor.ENPerfil.Lider); }, false, null));
+                            null, () => { Utils.ShowActivity(MainActivity!, typeof(SelecionarLeituristaAct), true); }, () => { return Utils.ViewStateTrueVisibleFalseGone(Ctx.HasSupervisor && Ctx.AuthResp!.ConfigsSupervisor!.Supervisor!.Perfil == BelroVan.Pcl.Dto.Supervisor.ENPerfil.Supervisao); }, false, null));
                 }
 
                 if (acthost.GetType() != typeof(PainelSupervisorAct))
                 {
                     r.Add(new GDispatcher(ENCategoriaMenu.Funcionalidade, "Opções do Supervisor", Resource.Drawable.lider, null, () => { Utils.ShowActivity(MainActivity!, typeof(PainelSupervisorAct), true, "supervisorid", Ctx!.AuthResp!.ConfigsSupervisor!.Supervisor!.SupervisorId); },
-                     () => { return Utils.ViewStateTrueVisibleFalseGone(Ctx.HasSupervisor && Ctx.AuthResp!.ConfigsSupervisor!.Supervisor!.Perfil == Supervisor.ENPerfil.Lider); }, false, null));
+                     () => { return Utils.ViewStateTrueVisibleFalseGone(Ctx.HasSupervisor && Ctx.AuthResp!.ConfigsSupervisor!.Supervisor!.Perfil == BelroVan.Pcl.Dto.Supervisor.ENPerfil.Supervisao); }, false, null));
                 }
                  
                 // Reimpressão has no host check and is added on every screen.
@@ -382,7 +382,7 @@ namespace com.obvovio.droid.agent
                 () => { RegistroCliente.Show((act)); }, () => { return Utils.ViewStateTrueVisibleFalseGone(Ctx.HasAgente && Ctx.PadraoAgenteLogado!.PermitidoRegistroCliente); }, true, null));
             // Cancellation shows only for agents whose agency has a cancellation type other than
             // Nenhum.
-            itens.Add(new GDispatcher(ENCategoriaMenu.Funcionalidade, "Cancelamento de Aposta", Resource.Drawable.cancelamento, "CANCELAMENTOAPOSTA_WF", () => { Utils.ShowActivity(act, typeof(CancelamentoApostaAct)); }, () => { return Utils.ViewStateTrueVisibleFalseGone(Ctx.HasAgente && Ctx.AuthResp!.ConfigsAgente!.Agencia!.TipoCancelamentoAposta != BelroVan.Pcl.Dto.Agencia.ENTipoCancelamentoAposta.Nenhum); }, true, null));
+            itens.Add(new GDispatcher(ENCategoriaMenu.Funcionalidade, "Cancelamento de Aposta", Resource.Drawable.cancelamento, "CANCELAMENTOAPOSTA_WF", () => { Utils.ShowActivity(act, typeof(CancelamentoApostaAct)); }, () => { return Utils.ViewStateTrueVisibleFalseGone(Ctx.HasAgente && Ctx.AuthResp!.ConfigsAgente!.Agencia!.TipoCancelamentoAposta != BelroVan.Pcl.Dto.Agencia.ENTipoCancelamentoAposta.NaoCancela); }, true, null));
         }
 
         #endregion
@@ -418,13 +418,13 @@ namespace com.obvovio.droid.agent
         /// </summary>
         public void SwapModoTreinamento()
         {
-            if (ModoOperacao == ENModoOperacao.Producao)
+            if (ModoOperacao == ENModoOperacao.Normal)
             {
                 ModoOperacao = ENModoOperacao.Treinamento;
             }
             else
             {
-                ModoOperacao = ENModoOperacao.Producao;
+                ModoOperacao = ENModoOperacao.Normal;
             }
         }
 

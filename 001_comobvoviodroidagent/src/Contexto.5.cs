@@ -134,7 +134,7 @@ namespace com.obvovio.droid.agent
                 // counted, so a merge without deletaatuais can leave more than eight in a list.
                 ExtracoesSuper5x
                     .AddRange(chegaram
-                    .Where(x => x.T == Extracao.ENTipo.Super5x)
+                    .Where(x => x.T == Extracao.ENTipo.S5)
                     .OrderBy(x => x.D)
                     .Take(8)
                     .ToList()
@@ -145,7 +145,7 @@ namespace com.obvovio.droid.agent
                     .RemoveAll(x => deletaatuais || chegaram.FirstOrDefault(xx => xx.EI == x.EI) != null);
                 ExtracoesSuper6x
                     .AddRange(chegaram
-                    .Where(x => x.T == Extracao.ENTipo.Super6x)
+                    .Where(x => x.T == Extracao.ENTipo.S6)
                     .OrderBy(x => x.D)
                     .Take(8)
                     .ToList()
@@ -157,7 +157,7 @@ namespace com.obvovio.droid.agent
                 // Zoox takes every incoming draw with no limit of eight.
                 ExtracoesZoox
                     .AddRange(chegaram
-                    .Where(x => x.T == Extracao.ENTipo.Zoox)
+                    .Where(x => x.T == Extracao.ENTipo.JB)
                     .OrderBy(x => x.D)
                     .ToList()
                     );
@@ -167,7 +167,7 @@ namespace com.obvovio.droid.agent
                     .RemoveAll(x => deletaatuais || chegaram.FirstOrDefault(xx => xx.EI == x.EI) != null);
                 ExtracoesKeno
                     .AddRange(chegaram
-                    .Where(x => x.T == Extracao.ENTipo.Keno)
+                    .Where(x => x.T == Extracao.ENTipo.KE)
                     .OrderBy(x => x.D)
                     .Take(8)
                     .ToList()
@@ -178,7 +178,7 @@ namespace com.obvovio.droid.agent
                     .RemoveAll(x => deletaatuais || chegaram.FirstOrDefault(xx => xx.EI == x.EI) != null);
                 ExtracoesQuinaSorte
                     .AddRange(chegaram
-                    .Where(x => x.T == Extracao.ENTipo.QuinaSorte)
+                    .Where(x => x.T == Extracao.ENTipo.QS)
                     .OrderBy(x => x.D)
                     .Take(8)
                     .ToList()
@@ -189,7 +189,7 @@ namespace com.obvovio.droid.agent
                     .RemoveAll(x => deletaatuais || chegaram.FirstOrDefault(xx => xx.EI == x.EI) != null);
                 ExtracoesSenaSorte
                     .AddRange(chegaram
-                    .Where(x => x.T == Extracao.ENTipo.SenaSorte)
+                    .Where(x => x.T == Extracao.ENTipo.SS)
                     .OrderBy(x => x.D)
                     .Take(8)
                     .ToList()
@@ -200,7 +200,7 @@ namespace com.obvovio.droid.agent
                     .RemoveAll(x => deletaatuais || chegaram.FirstOrDefault(xx => xx.EI == x.EI) != null);
                 ExtracoesTimeCerto
                     .AddRange(chegaram
-                    .Where(x => x.T == Extracao.ENTipo.TimeCerto)
+                    .Where(x => x.T == Extracao.ENTipo.TC)
                     .OrderBy(x => x.D)
                     .Take(8)
                     .ToList()
@@ -212,7 +212,7 @@ namespace com.obvovio.droid.agent
                     .RemoveAll(x => deletaatuais || chegaram.FirstOrDefault(xx => xx.EI == x.EI) != null);
                 ExtracoesBolaoDralero
                     .AddRange(chegaram
-                    .Where(x => x.T == Extracao.ENTipo.BolaoDralero)
+                    .Where(x => x.T == Extracao.ENTipo.BN)
                     .OrderBy(x => x.D)
                     .Take(8)
                     .ToList()
@@ -223,7 +223,7 @@ namespace com.obvovio.droid.agent
                     .RemoveAll(x => deletaatuais || chegaram.FirstOrDefault(xx => xx.EI == x.EI) != null);
                 ExtracoesLotinhax
                     .AddRange(chegaram
-                    .Where(x => x.T == Extracao.ENTipo.Lotinhax)
+                    .Where(x => x.T == Extracao.ENTipo.LT)
                     .OrderBy(x => x.D)
                     .Take(8)
                     .ToList()
@@ -234,7 +234,7 @@ namespace com.obvovio.droid.agent
                    .RemoveAll(x => deletaatuais || chegaram.FirstOrDefault(xx => xx.EI == x.EI) != null);
                 ExtracoesSuperRifa
                     .AddRange(chegaram
-                    .Where(x => x.T == Extracao.ENTipo.SuperRifa)
+                    .Where(x => x.T == Extracao.ENTipo.SR)
                     .OrderBy(x => x.D)
                     .Take(8)
                     .ToList()
@@ -245,7 +245,7 @@ namespace com.obvovio.droid.agent
                   .RemoveAll(x => deletaatuais || chegaram.FirstOrDefault(xx => xx.EI == x.EI) != null);
                 ExtracoesLotinhaZenvivik
                     .AddRange(chegaram
-                    .Where(x => x.T == Extracao.ENTipo.LotinhaZenvivik)
+                    .Where(x => x.T == Extracao.ENTipo.LD)
                     .OrderBy(x => x.D)
                     .Take(8)
                     .ToList()
@@ -259,7 +259,7 @@ namespace com.obvovio.droid.agent
                 // kept and one at 13:00 on day 6 is not.
                 ExtracoesBingo
                     .AddRange(chegaram
-                    .Where(x => x.T == Extracao.ENTipo.Bingo)
+                    .Where(x => x.T == Extracao.ENTipo.BI)
                     .Where(x => x.D < DateTime.Now.AddDays(5))
                     .OrderBy(x => x.D)
                     .ToList()
@@ -270,7 +270,7 @@ namespace com.obvovio.droid.agent
                   .RemoveAll(x => deletaatuais || chegaram.FirstOrDefault(xx => xx.EI == x.EI) != null);
                 ExtracoesSuperMania
                     .AddRange(chegaram
-                    .Where(x => x.T == Extracao.ENTipo.SuperMania)
+                    .Where(x => x.T == Extracao.ENTipo.SM)
                     .OrderBy(x => x.D)
                     .Take(8)
                     .ToList()

@@ -350,51 +350,51 @@ namespace com.obvovio.droid.agent
             if ((HasAgente && this.PadraoAgenteLogado != null) || Ctx.HasSupervisor)
             {
                 if (Ctx.HasSupervisor || PadraoAgenteLogado.Permitido)
-                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Seis_numeros);
+                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.AE);
                 if (Ctx.HasSupervisor || PadraoAgenteLogado.PermitidoAV)
-                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Avulso);
+                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.AV);
                 if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaSeninha.Permitido)
-                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Seninha);
+                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.S6);
                 if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaQuininha.Permitido)
-                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Quininha);
+                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.S5);
                 // This is the one type that requires an agent. A supervisor alone never gets it,
                 // and if both flags are set it still depends on the agent's zoo table.
                 if (Ctx.HasAgente && PadraoAgenteLogado.TabelaZoo.Permitido)
-                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Jogo_do_bicho_e_Zootodo);
+                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.JB);
                 if (Ctx.HasSupervisor || PadraoAgenteLogado.PermitidoRifa)
-                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Rifa_do_Zootodo);
+                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.RF);
                 if (Ctx.HasSupervisor || PadraoAgenteLogado.PermitidoBolao)
-                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Bolao_Dralero);
+                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.BO);
                 if (Ctx.HasSupervisor || PadraoAgenteLogado.PermitidoBD)
-                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Bolao_Dezena);
+                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.BD);
                 if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaKeno.Permitido)
-                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Keno);
+                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.KE);
                 if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaQuinaSorte.Permitido)
-                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Quina_Sorte);
+                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.QS);
                 if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaSenaSorte.Permitido)
-                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Sena_Sorte);
+                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.SS);
                 if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaTimeCerto.Permitido)
-                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Time_Certo);
+                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.TC);
                 if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaBolaoDralero.Permitido)
-                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Bolao_de_Dralero);
+                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.BN);
                 if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaRifaDezena.Permitido)
-                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Rifa_Dezena);
+                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.RD);
                 if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaLotinha.Permitido)
-                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Lotinha);
+                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.LT);
                 if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaRifaGrupo.Permitido)
-                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Rifa_Grupo);
+                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.RG);
                 if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaRifaCentena.Permitido)
-                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Rifa_Centena);
+                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.RC);
                 if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaRifaMilhar.Permitido)
-                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Rifa_Milhar);
+                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.RM);
                 if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaSuperRifa.Permitido)
-                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Super_Rifa);
+                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.SR);
                 if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaLotinhaZenvivik.Permitido)
-                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Lotinha_Zenvivik);
+                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.LD);
                 if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaBingo.Permitido)
-                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Bingo);
+                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.BI);
                 if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaSuperMania.Permitido)
-                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Super_Mania);
+                    ret.Add(BelroVan.Pcl.Dto.TipoAposta.ENTipo.SM);
             }
             return ret;
         }
@@ -415,68 +415,68 @@ namespace com.obvovio.droid.agent
                 if (S6)
                 {
                     if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaSeninha.Permitido)
-                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.Seis);
+                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.S6);
                 }
                 if (S5)
                 {
                     if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaQuininha.Permitido)
-                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.Cinco);
+                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.S5);
                 }
                 if (JB)
                 {
                     // Unlike the matching bet type, a supervisor here does get the zoo draw type.
                     if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaZoo.Permitido)
-                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.Jogo_do_Bicho);
+                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.JB);
                 }
                 if (KE)
                 {
                     if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaKeno.Permitido)
-                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.Keno);
+                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.KE);
                 }
                 if (QS)
                 {
                     if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaQuinaSorte.Permitido)
-                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.Quina_Sorte);
+                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.QS);
                 }
                 if (SS)
                 {
                     if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaSenaSorte.Permitido)
-                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.Sena_Sorte);
+                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.SS);
                 }
                 if (TC)
                 {
                     if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaTimeCerto.Permitido)
-                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.Time_Certo);
+                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.TC);
                 }
                 if (BN)
                 {
                     if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaBolaoDralero.Permitido)
-                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.Bolao_de_Dralero);
+                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.BN);
                 }
                 if (LT)
                 {
                     if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaLotinha.Permitido)
-                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.Lotinha);
+                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.LT);
                 }
                 if (SR)
                 {
                     if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaSuperRifa.Permitido)
-                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.Super_Rifa);
+                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.SR);
                 }
                 if (LD)
                 {
                     if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaLotinhaZenvivik.Permitido)
-                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.Lotinha_Zenvivik);
+                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.LD);
                 }
                 if (BI)
                 {
                     if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaBingo.Permitido)
-                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.Bingo);
+                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.BI);
                 }
                 if (SM)
                 {
                     if (Ctx.HasSupervisor || PadraoAgenteLogado.TabelaSuperMania.Permitido)
-                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.Super_Mania);
+                        ret.Add(BelroVan.Pcl.Dto.Extracao.ENTipo.SM);
                 }
             }
             return ret;

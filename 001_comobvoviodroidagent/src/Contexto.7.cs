@@ -196,7 +196,7 @@ namespace com.obvovio.droid.agent
                     req.RifaId = rifa.Ri;
                     // Indefinido as the status filter. The reply is read as ranges of free
                     // numbers.
-                    req.Status = RifaNumero.ENStatus.Indefinido;
+                    req.Status = RifaNumero.ENStatus.Ambos;
                     var qr = await Ctx.RestClient.Post<RifaNumeroWorkForceReq, RifaNumeroWorkForce>("api/v1/root/Rifa/workforce/numeros", req);
                     if (TopActivity != null) TopActivity.HideProgressDialog();
                     MainActivity.RunOnUiThread(() =>

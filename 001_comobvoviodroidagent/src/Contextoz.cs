@@ -14,10 +14,10 @@ namespace com.obvovio.droid.agent
         {
             // Drops non-live events that have already started or are no longer open; live events
             // are handled by the next rule instead.
-            Eventos.RemoveAll(x => x.StAV != BelroVan.Pcl.Dto.Evento.ENStatusAV.Ao_Vivo && (x.IniL < DateTime.Now || x.St != BelroVan.Pcl.Dto.Evento.ENStatus.Aberto));
+            Eventos.RemoveAll(x => x.StAV != BelroVan.Pcl.Dto.Evento.ENStatusAV.Agendado && (x.IniL < DateTime.Now || x.St != BelroVan.Pcl.Dto.Evento.ENStatus.Aberto));
             // Live events are kept for up to four hours past their start, so a match in progress
             // stays listed while it is still open.
-            Eventos.RemoveAll(x => x.StAV == BelroVan.Pcl.Dto.Evento.ENStatusAV.Ao_Vivo && (x.IniL < DateTime.Now.AddHours(-4) || x.St != BelroVan.Pcl.Dto.Evento.ENStatus.Aberto));
+            Eventos.RemoveAll(x => x.StAV == BelroVan.Pcl.Dto.Evento.ENStatusAV.Agendado && (x.IniL < DateTime.Now.AddHours(-4) || x.St != BelroVan.Pcl.Dto.Evento.ENStatus.Aberto));
 
 
             // All load times and timestamps are cleared together so that every key is treated as

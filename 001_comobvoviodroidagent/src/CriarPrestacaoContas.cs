@@ -17,9 +17,9 @@ namespace com.obvovio.droid.agent
 
         public PrestacaoContasRascunhoReq RascunhoReq;
 
-        public PrestacaoContas Pc;
+        public BelroVan.Pcl.Dto.PrestacaoContas Pc;
 
-        public PrestacaoContas InitialPc;
+        public BelroVan.Pcl.Dto.PrestacaoContas InitialPc;
 
         public static decimal VlSaldoFinalGeral;
 
@@ -50,12 +50,12 @@ namespace com.obvovio.droid.agent
                 // The progress dialog has to be hidden on both paths. The catch block hides it
                 // again if the post fails.
                 this.act.ShowProgressDialog(string.Empty, true);
-                this.Pc = await Contexto.Ctx.RestClient.Post<PrestacaoContasRascunhoReq, PrestacaoContas>("api/v1/root/prestacaocontas/rascunho", this.RascunhoReq);
+                this.Pc = await Contexto.Ctx.RestClient.Post<PrestacaoContasRascunhoReq, BelroVan.Pcl.Dto.PrestacaoContas>("api/v1/root/prestacaocontas/rascunho", this.RascunhoReq);
                 this.act.HideProgressDialog();
                 // The snapshot is taken before the status and Executado flags change, so it keeps
                 // the server's values as received.
-                this.InitialPc = Utils.Clone<PrestacaoContas>(this.Pc);
-                this.Pc.StatusApanha = PrestacaoContas.ENStatusApanha.Calculo;
+                this.InitialPc = Utils.Clone<BelroVan.Pcl.Dto.PrestacaoContas>(this.Pc);
+                this.Pc.StatusApanha = BelroVan.Pcl.Dto.PrestacaoContas.ENStatusApanha.Pendente;
                 // Prize payouts (event 5) at or above the agent threshold start unexecuted, so
                 // they stay out of the totals until checked. A history containing "#D:C#" exempts
                 // the line from this.
@@ -185,7 +185,7 @@ namespace com.obvovio.droid.agent
         /// detail, executed or not. With a starting balance of 100, a credit of 50 and a held-back
         /// prize of -30, VlSaldoFinal is 150 and VlSaldoFinalGeral is 20.
         /// </summary>
-        public static void SumarizePC(PrestacaoContas pc)
+        public static void SumarizePC(BelroVan.Pcl.Dto.PrestacaoContas pc)
         {
             pc.VlDebito = decimal.Zero;
             pc.VlCredito = decimal.Zero;

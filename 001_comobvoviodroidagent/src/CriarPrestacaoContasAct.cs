@@ -126,7 +126,7 @@ namespace com.obvovio.droid.agent
 				// Commissions are paid by default. Only a pattern that authorizes paying
 				// commission starts unpaid, so the supervisor has to opt in with btcomissaosn or
 				// btcomissaovl.
-				xPagandoComissao = (PadraoAgente.PagamentoComissao != BelroVan.Pcl.Dto.PadraoAgente.ENPagamentoComissao.AutorizaPagarComissao);
+				xPagandoComissao = (PadraoAgente.PagamentoComissao != BelroVan.Pcl.Dto.PadraoAgente.ENPagamentoComissao.Acumulada);
 				loc = "a05";
 				ivvalidar.Click += (s, e) =>
 				{
@@ -198,8 +198,8 @@ namespace com.obvovio.droid.agent
 				{
 					// Toggles ticket collection, and the detail list is refreshed so its rows
 					// reflect the new state.
-					Cpc.Pc.StatusApanha = Cpc.Pc.StatusApanha == PrestacaoContas.ENStatusApanha.ComApanha ? PrestacaoContas.ENStatusApanha.SemApanha : PrestacaoContas.ENStatusApanha.ComApanha;
-					btapanhasnx.Text = Cpc.Pc.StatusApanha == PrestacaoContas.ENStatusApanha.ComApanha ? "Coleta Tk:Sim" : "Coleta Tk:Não";
+					Cpc.Pc.StatusApanha = Cpc.Pc.StatusApanha == BelroVan.Pcl.Dto.PrestacaoContas.ENStatusApanha.Coletada ? BelroVan.Pcl.Dto.PrestacaoContas.ENStatusApanha.Dispensada : BelroVan.Pcl.Dto.PrestacaoContas.ENStatusApanha.Coletada;
+					btapanhasnx.Text = Cpc.Pc.StatusApanha == BelroVan.Pcl.Dto.PrestacaoContas.ENStatusApanha.Coletada ? "Coleta Tk:Sim" : "Coleta Tk:Não";
 					pcdadp.NotifyDataSetChanged();
 				};
 				btapanhasnx.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PermissaoLiberada("APANHAOPCIONAL_WF"));
@@ -362,8 +362,8 @@ namespace com.obvovio.droid.agent
 		{
 			// The "pay" button shows only while commissions are unpaid. The limit button stays
 			// visible for any supervisor whose pattern authorizes commission payment.
-			btcomissaosn.Visibility = Utils.ViewStateTrueVisibleFalseGone(PadraoAgente != null && Cpc.Carregado() && Contexto.Ctx.HasSupervisor && !xPagandoComissao && PadraoAgente.PagamentoComissao == BelroVan.Pcl.Dto.PadraoAgente.ENPagamentoComissao.AutorizaPagarComissao);
-			btcomissaovl.Visibility = Utils.ViewStateTrueVisibleFalseGone(PadraoAgente != null && Cpc.Carregado() && Contexto.Ctx.HasSupervisor && PadraoAgente.PagamentoComissao == BelroVan.Pcl.Dto.PadraoAgente.ENPagamentoComissao.AutorizaPagarComissao);
+			btcomissaosn.Visibility = Utils.ViewStateTrueVisibleFalseGone(PadraoAgente != null && Cpc.Carregado() && Contexto.Ctx.HasSupervisor && !xPagandoComissao && PadraoAgente.PagamentoComissao == BelroVan.Pcl.Dto.PadraoAgente.ENPagamentoComissao.Acumulada);
+			btcomissaovl.Visibility = Utils.ViewStateTrueVisibleFalseGone(PadraoAgente != null && Cpc.Carregado() && Contexto.Ctx.HasSupervisor && PadraoAgente.PagamentoComissao == BelroVan.Pcl.Dto.PadraoAgente.ENPagamentoComissao.Acumulada);
 			var ttl = 0.00M;
 			foreach (var d in GetComissoes())
 			{

@@ -248,7 +248,7 @@ namespace com.obvovio.droid.agent
 
         public void SolicitarConfirmacaox(GActivity act)
         {
-            Aposta.SolicitarConfirmacaox(ENTipo.Bingo, act, GetResumo(), VlApostaBruta, 0, async (ConfigConfirmacaoAposta c) => { await this.EnviarRequisicao(act, c, false); }, "Enviando a Aposta");
+            Aposta.SolicitarConfirmacaox(ENTipo.BI, act, GetResumo(), VlApostaBruta, 0, async (ConfigConfirmacaoAposta c) => { await this.EnviarRequisicao(act, c, false); }, "Enviando a Aposta");
         }
 
         private List<string> logsenvio = new List<string>();
@@ -269,7 +269,7 @@ namespace com.obvovio.droid.agent
 
                 Req.Origem = this.Origem;//Correto usar this.Origem
 
-                if(cfgconf.DestinoSlip == ENDestinoSlip.Impressora)
+                if(cfgconf.DestinoSlip == ENDestinoSlip.Impressao)
                 {
                     GToast.Show("Testando Impressora...", true, ToastLength.Short);
                     // The printer is tested before anything is sent. A failed test throws into the
@@ -288,7 +288,7 @@ namespace com.obvovio.droid.agent
                 Req.UsuarioId = Contexto.Ctx.AuthResp.Identidade.UsuarioId;
                 Req.Observacao = "";
                 Req.ModoOperacao = Contexto.Ctx.ModoOperacao;
-                Req.TipoApostaId = ENTipo.Bingo;
+                Req.TipoApostaId = ENTipo.BI;
                 Req.DestinoSlip = cfgconf.DestinoSlip;
                 if(BingoAct !=null)
                 {
@@ -508,15 +508,15 @@ namespace com.obvovio.droid.agent
         /// </summary>
         public static async Task DirecionarSlip(GActivity act, EmitirBingoResp rs, bool reimprimindo, string motivo)
         {
-            if(rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Impressora)
+            if(rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Impressao)
             {
                 await Imprimir(act, rs, reimprimindo, "");
             }
-            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Compartilhar)
+            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoImagem)
             {
                 await CompartilharImagem(act, rs, reimprimindo, "");
             }
-            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Link)
+            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoLink)
             {
                 await Aposta.CompartilharLinkx(act, rs.Detalhes.Select(e => e.ApostaId).ToList(), "Bingo\n" + string.Join("", rs.Detalhes.Select(e => string.Format("Extração em {0}\nLocalizador:{1}\n {2}\n\n", e.ExtracaoData.ToString("dd/MM HH:mm"), e.Localizador, e.UrlConsulta)).ToList()), reimprimindo, "");
             }

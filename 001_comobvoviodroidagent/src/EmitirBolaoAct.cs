@@ -70,7 +70,7 @@ namespace com.obvovio.droid.agent
                 ehtmp = "a13";
 
                 // Recovering a saved bet is routed back to this activity through Recuperar.
-                ivrecuperar.Click += (s, e) => { Aposta.RecuperarAposta(this, TipoAposta.ENTipo.Bolao); };
+                ivrecuperar.Click += (s, e) => { Aposta.RecuperarAposta(this, TipoAposta.ENTipo.BO); };
 
                 ehtmp = "a99";
             }
@@ -144,7 +144,7 @@ namespace com.obvovio.droid.agent
         {
             string md5olddrw = Utils.GerarMD5Hash(Utils.SerializeToString(Boloes, Newtonsoft.Json.Formatting.None));
             var ndrws = (from x in Contexto.Ctx.Boloes
-                         where x.IniL > DateTime.Now && x.St == Bolao.ENStatus.Venda
+                         where x.IniL > DateTime.Now && x.St == BelroVan.Pcl.Dto.Bolao.ENStatus.Aberto
                          orderby x.Ord, x.IniL, x.No
                          select x).ToList();
 

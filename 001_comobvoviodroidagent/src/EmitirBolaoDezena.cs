@@ -140,7 +140,7 @@ namespace com.obvovio.droid.agent
             var lst = new List<GDispatcher>();
 
             lst.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Reimpressão", Resource.Drawable.icon_menurimp, "REIMPRESSAO_WF", () => SolicitarReimpressao(this)));
-            lst.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Consultar Resultados", Resource.Drawable.icon_consultar_resultado, "CONSULTARESULTADOS_WF", () => Resultado.ConsultarResultadosGeral(this, TipoAposta.ENTipo.BolaoDezena)));
+            lst.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Consultar Resultados", Resource.Drawable.icon_consultar_resultado, "CONSULTARESULTADOS_WF", () => Resultado.ConsultarResultadosGeral(this, TipoAposta.ENTipo.BD)));
 
             //menu comum
             Contexto.Ctx.AddComumRightMenu(this, lst);
@@ -160,7 +160,7 @@ namespace com.obvovio.droid.agent
             var md5 = Utils.GerarMD5Hash(Utils.SerializeToString(this.BolaoDezenas, Formatting.None));
 
             var lista = Contexto.Ctx.BolaoDezenas.
-                Where(x => x.SorL.AddMinutes(-1 * x.Off) > DateTime.Now && x.St == BolaoDezena.ENStatus.Inicial).
+                Where(x => x.SorL.AddMinutes(-1 * x.Off) > DateTime.Now && x.St == BelroVan.Pcl.Dto.BolaoDezena.ENStatus.Aberto).
                 OrderBy(x => x.Ord).ThenBy(x => x.SorL).ThenBy(x=>x.Tit).ToList();
 
             var md52 = Utils.GerarMD5Hash(Utils.SerializeToString(lista, Formatting.None));

@@ -174,7 +174,7 @@ namespace com.obvovio.droid.agent
 				ivfinalizar.Click += (s, e) => { Aposta.SolicitarConfirmacaox(this); };
 
 				loc = "a13";
-				ivrecuperar.Click += (s, e) => { com.obvovio.droid.agent.Aposta.RecuperarAposta(this, TipoAposta.ENTipo.BolaoDralero, tvcliente.Text); };
+				ivrecuperar.Click += (s, e) => { com.obvovio.droid.agent.Aposta.RecuperarAposta(this, TipoAposta.ENTipo.BN, tvcliente.Text); };
 
 				loc = "a14";
 				llcliente.Click += (s, e) => 

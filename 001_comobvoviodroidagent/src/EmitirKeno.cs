@@ -368,7 +368,7 @@ namespace com.obvovio.droid.agent
 
         public void SolicitarConfirmacaox(GActivity act)
         {
-            Aposta.SolicitarConfirmacaox(BelroVan.Pcl.Dto.TipoAposta.ENTipo.KENO, act, GetResumo(), this.VlApostaBruta, Contexto.Ctx.PadraoAgenteLogado.TabelaKeno.VlApostaAConfirmar, async c =>
+            Aposta.SolicitarConfirmacaox(BelroVan.Pcl.Dto.TipoAposta.ENTipo.KE, act, GetResumo(), this.VlApostaBruta, Contexto.Ctx.PadraoAgenteLogado.TabelaKeno.VlApostaAConfirmar, async c =>
             {
                 await EnviarRequisicao(act, c, false);
             }, "Enviando a Aposta");
@@ -389,14 +389,14 @@ namespace com.obvovio.droid.agent
                 EmitirKenoReq Req = new EmitirKenoReq();
                 Req.Origem = Origem;
 
-                if (cfgconf.DestinoSlip == ENDestinoSlip.ImpressoraBluetooth)
+                if (cfgconf.DestinoSlip == ENDestinoSlip.Impressao)
                 {
                     GToast.Show("Testando Impressora...", true);
                     await GPrinter.Criar("").TesteConexaoz();
                     Req.ModeloImpressora = GPrinter.LoadModelo(Contexto.Ctx.Impressora);
                 }
                 else
-                    Req.ModeloImpressora = BelroVan.Pcl.Dto.Impressora.ENModelo.Nenhum;
+                    Req.ModeloImpressora = BelroVan.Pcl.Dto.Impressora.ENModelo.Nenhuma;
                 Req.Localizacao = Utils.CriarLocalizacao();
                 Req.ClienteId = 0;
                 Req.AgenciaId = Contexto.Ctx.AuthResp.ConfigsAgente.Agencia.AgenciaId;
@@ -405,7 +405,7 @@ namespace com.obvovio.droid.agent
                 Req.Observacao = "";
                 Req.ModoOperacao = Contexto.Ctx.ModoOperacao;
 
-                Req.TipoApostaId = BelroVan.Pcl.Dto.TipoAposta.ENTipo.KENO;
+                Req.TipoApostaId = BelroVan.Pcl.Dto.TipoAposta.ENTipo.KE;
 
                 Req.DestinoSlip = cfgconf.DestinoSlip;
 
@@ -445,7 +445,7 @@ namespace com.obvovio.droid.agent
                 // reference.
                 if (Req.Referencia.Contains("...") && referenciarecuperada != Req.Referencia)
                 {
-                    if (await Aposta.ReferenciaExiste(Req.Referencia, ENTipo.KENO))
+                    if (await Aposta.ReferenciaExiste(Req.Referencia, ENTipo.KE))
                         throw new Exception("Cliente...Perfil Já Existe!!!");
                 }
 
@@ -593,11 +593,11 @@ namespace com.obvovio.droid.agent
 
         public static async Task DirecionarSlip(GActivity act, EmitirKenoResp rs, bool reimprimindo, string motivo)
         {
-            if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.ImpressoraBluetooth)
+            if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Impressao)
                 await Imprimir(act, rs, reimprimindo, "");
-            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.ImagemWhatsApp)
+            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoImagem)
                 await CompartilharImagem(act, rs, reimprimindo, "");
-            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.LinkWhatsApp)
+            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoLink)
                 await Aposta.CompartilharLinkx(act, rs.Detalhes.Select(e => e.ApostaId).ToList(), "Keno do Zenvivik\n" + string.Join("", rs.Detalhes.Select(e => "Extração em " + e.ExtracaoData.ToString("dd/MM HH:mm") + "\n " + e.UrlConsulta + "\n\n").ToList()), reimprimindo, "");
         }
 

@@ -461,7 +461,7 @@ namespace com.obvovio.droid.agent
 
         public void SolicitarConfirmacaox(GActivity act)
         {
-            Aposta.SolicitarConfirmacaox(TipoAposta.ENTipo.Lotinha, act, GetResumo(), this.VlApostaBruta, Contexto.Ctx.PadraoAgenteLogado.TabelaLotinha.VlApostaAConfirmar, async (c) =>
+            Aposta.SolicitarConfirmacaox(TipoAposta.ENTipo.LT, act, GetResumo(), this.VlApostaBruta, Contexto.Ctx.PadraoAgenteLogado.TabelaLotinha.VlApostaAConfirmar, async (c) =>
             {
                 await this.EnviarRequisicao(act, c, false);
             }, "Enviando a Aposta");
@@ -495,7 +495,7 @@ namespace com.obvovio.droid.agent
 
                 // With a printer as destination, the connection is tested before sending. A failed
                 // test stops the send through the catch block.
-                if (cfgconf.DestinoSlip == ENDestinoSlip.Impressora)
+                if (cfgconf.DestinoSlip == ENDestinoSlip.Impressao)
                 {
                     GToast.Show("Testando Impressora...", true, ToastLength.Short);
                     var tipo = GPrinter.Criar("");
@@ -504,7 +504,7 @@ namespace com.obvovio.droid.agent
                 }
                 else
                 {
-                    Req.ModeloImpressora = ENModelo.SemImpressora;
+                    Req.ModeloImpressora = ENModelo.Nenhuma;
                 }
 
 
@@ -517,7 +517,7 @@ namespace com.obvovio.droid.agent
                 Req.ModoOperacao = Contexto.Ctx.ModoOperacao;
 
 
-                Req.TipoApostaId = TipoAposta.ENTipo.Lotinha;
+                Req.TipoApostaId = TipoAposta.ENTipo.LT;
                 Req.DestinoSlip = cfgconf.DestinoSlip;
 
                 if (this.LotinhaAct != null)
@@ -562,7 +562,7 @@ namespace com.obvovio.droid.agent
                 // same reference that was recovered into this bet.
                 if (Req.Referencia.Contains("...") && this.referenciarecuperada != Req.Referencia)
                 {
-                    if (await Aposta.ReferenciaExiste(Req.Referencia, TipoAposta.ENTipo.Lotinha))
+                    if (await Aposta.ReferenciaExiste(Req.Referencia, TipoAposta.ENTipo.LT))
                         throw new Exception("Cliente...Perfil Já Existe!!!");
                 }              
     
@@ -749,13 +749,13 @@ namespace com.obvovio.droid.agent
         {
             // The destination is read from the first detail only. The LinkWeb branch still lists
             // every detail.
-            if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Impressora)
+            if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Impressao)
             {
                 await EmitirLotinha.Imprimir(act, rs, reimprimindo, "");
-            } else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Imagem)
+            } else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoImagem)
             {
                 await EmitirLotinha.CompartilharImagem(act, rs, reimprimindo, "");
-            } else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.LinkWeb)
+            } else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoLink)
             {
                 await Aposta.CompartilharLinkx(act, rs.Detalhes.Select(e => e.ApostaId).ToList(),
                         "Lotinha\n" + string.Join("", rs.Detalhes.Select(e => "Extração em "+e.ExtracaoData.ToString("dd/MM HH:mm") +"\n "+e.UrlConsulta + "\n\n").ToList())

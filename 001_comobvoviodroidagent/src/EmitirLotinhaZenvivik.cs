@@ -715,7 +715,7 @@ namespace com.obvovio.droid.agent
         /// <param name="act"></param>
         public void SolicitarConfirmacaox(GActivity act)
         {
-            Aposta.SolicitarConfirmacaox(ENTipo.LotinhaZenvivik,
+            Aposta.SolicitarConfirmacaox(ENTipo.LD,
             act, GetResumo(), VlApostaBruta,
             Contexto.Ctx.PadraoAgenteLogado.TabelaLotinhaZenvivik.VlApostaAConfirmar,
             async c =>
@@ -757,7 +757,7 @@ namespace com.obvovio.droid.agent
                     GToast.Show("Aposta Em MODO TREINAMENTO", false);
                 }
 
-                if (cfgconf.DestinoSlip == ENDestinoSlip.Impressora)
+                if (cfgconf.DestinoSlip == ENDestinoSlip.Impressao)
                 {
                     GToast.Show("Testando Impressora...", true);
 
@@ -768,7 +768,7 @@ namespace com.obvovio.droid.agent
                 }
                 else
                 {
-                    Req.ModeloImpressora = ENModelo.NaoImpressoraT;
+                    Req.ModeloImpressora = ENModelo.Nenhuma;
                 }
 
                 //Localizaçao
@@ -785,7 +785,7 @@ namespace com.obvovio.droid.agent
                 Req.ModoOperacao = Contexto.Ctx.ModoOperacao;
 
                 //Id do Tipo de Aposta
-                Req.TipoApostaId = ENTipo.LotinhaZenvivik;
+                Req.TipoApostaId = ENTipo.LD;
 
                 //Destino
                 Req.DestinoSlip = cfgconf.DestinoSlip;
@@ -835,7 +835,7 @@ namespace com.obvovio.droid.agent
                 if (Req.Referencia.Contains("...") && referenciarecuperada != Req.Referencia)
                 {
                     //checar se nome já existe
-                    var jaexiste = await Aposta.ReferenciaExiste(Req.Referencia, ENTipo.LotinhaZenvivik);
+                    var jaexiste = await Aposta.ReferenciaExiste(Req.Referencia, ENTipo.LD);
                     if (jaexiste)
                     {
                         throw new Exception("Cliente...Perfil Já Existe!!!");
@@ -1046,15 +1046,15 @@ namespace com.obvovio.droid.agent
 
             // The destination is taken from the first detail only and applies to all of them. Any
             // other value does nothing.
-            if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Impressora)
+            if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Impressao)
             {
                 await Imprimir(act, rs, reimprimindo, "");
             }
-            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Imagem)
+            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoImagem)
             {
                 await CompartilharImagem(act, rs, reimprimindo, "");
             }
-            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Link)
+            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoLink)
             {
                 await Aposta.CompartilharLinkx(act, rs.Detalhes.Select(e => e.ApostaId).ToList(), "Lotinha Zenvivik\n" + string.Join("", rs.Detalhes.Select(e => "Extração em " + e.ExtracaoData.ToString("dd/MM HH:mm") + "\n " + e.UrlConsulta + "\n\n").ToList()), reimprimindo, "");
             }

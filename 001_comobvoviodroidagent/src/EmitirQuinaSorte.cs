@@ -414,7 +414,7 @@ namespace com.obvovio.droid.agent
         public void SolicitarConfirmacaox(GActivity act)
         {
            
-            Aposta.SolicitarConfirmacaox(ENTipo.QuinaSorte, act, GetResumo(), VlApostaBruta, Contexto.Ctx.PadraoAgenteLogado.TabelaQuinaSorte.VlApostaAConfirmar, async (ConfigConfirmacaoAposta c) =>
+            Aposta.SolicitarConfirmacaox(ENTipo.QS, act, GetResumo(), VlApostaBruta, Contexto.Ctx.PadraoAgenteLogado.TabelaQuinaSorte.VlApostaAConfirmar, async (ConfigConfirmacaoAposta c) =>
             {
                 await EnviarRequisicao(act, c, false);
                 return;
@@ -438,7 +438,7 @@ namespace com.obvovio.droid.agent
                 Req.Origem = Origem;
                 // For a printed slip the printer connection is tested first. A failure aborts
                 // before anything is sent.
-                if (cfgconf.DestinoSlip == ENDestinoSlip.Impresso)
+                if (cfgconf.DestinoSlip == ENDestinoSlip.Impressao)
                 {
                     GToast.Show("Testando Impressora...", true);
                     await GPrinter.Criar("").TesteConexaoz();
@@ -446,7 +446,7 @@ namespace com.obvovio.droid.agent
                 }
                 else
                 {
-                    Req.ModeloImpressora = ENModelo.TelaCheia58;
+                    Req.ModeloImpressora = ENModelo.Nenhuma;
                 }
                 Req.Localizacao = Utils.CriarLocalizacao();
                 Req.ClienteId = 0;
@@ -455,7 +455,7 @@ namespace com.obvovio.droid.agent
                 Req.UsuarioId = Contexto.Ctx.AuthResp.Identidade.UsuarioId;
                 Req.Observacao = "";
                 Req.ModoOperacao = Contexto.Ctx.ModoOperacao;
-                Req.TipoApostaId = ENTipo.QuinaSorte;
+                Req.TipoApostaId = ENTipo.QS;
                 Req.DestinoSlip = cfgconf.DestinoSlip;
                 if (QuinaSorteAct != null)
                 {
@@ -489,7 +489,7 @@ namespace com.obvovio.droid.agent
                 // bet does not fail.
                 if (Req.Referencia.Contains("...") && referenciarecuperada != Req.Referencia)
                 {
-                    if (await Aposta.ReferenciaExiste(Req.Referencia, ENTipo.QuinaSorte))
+                    if (await Aposta.ReferenciaExiste(Req.Referencia, ENTipo.QS))
                     {
                         throw new System.Exception("Cliente...Perfil Já Existe!!!");
                     }
@@ -660,15 +660,15 @@ namespace com.obvovio.droid.agent
         {
             // The slip destination is taken from the first detail only; all details are assumed to
             // share it.
-            if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Impresso)
+            if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Impressao)
             {
                 await Imprimir(act, rs, reimprimindo, "");
             }
-            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompatilhamentoImagem)
+            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoImagem)
             {
                 await CompartilharImagem(act, rs, reimprimindo, "");
             }
-            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompatilhamentoLink)
+            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoLink)
             {
 
                 await Aposta.CompartilharLinkx(act, rs.Detalhes.ToList().Select(e => e.ApostaId).ToList(), "Quina do Sortudo\n" + string.Join("", rs.Detalhes.ToList().Select(e => "Extração em " + e.ExtracaoData.ToString("dd/MM HH:mm") + "\n " + e.UrlConsulta + "\n\n")), reimprimindo, "");

@@ -150,9 +150,9 @@ namespace com.obvovio.droid.agent
                                 // An odd that is unavailable, inactive, or in a market that is not
                                 // open gets its quote forced to 0, which makes RefreshOddx drop it
                                 // from the ticket. This writes into the shared context object.
-                                if (os.St == EventoOdd.ENStatus.Indisponivel ||
+                                if (os.St == EventoOdd.ENStatus.Fechada ||
                                     os.A == false ||
-                                    os.StsM != EventoOdd.ENStatusMercado.Aberto)
+                                    os.StsM != EventoOdd.ENStatusMercado.ACTIVE)
                                 {
                                     os.Co = 0;
                                 }
@@ -169,9 +169,9 @@ namespace com.obvovio.droid.agent
 
                             if (os != null)
                             {
-                                if (os.St == EventoOdd.ENStatus.Indisponivel ||
+                                if (os.St == EventoOdd.ENStatus.Fechada ||
                                     os.A == false ||
-                                    os.StsM != EventoOdd.ENStatusMercado.Aberto)
+                                    os.StsM != EventoOdd.ENStatusMercado.ACTIVE)
                                 {
                                     os.Co = 0;
                                 }
@@ -283,8 +283,8 @@ namespace com.obvovio.droid.agent
                             // Market ids below 10000 are uncovered markets, and ids of 10000 and
                             // above are prize-protection markets. A ticket cannot mix the two, so
                             // choosing the other kind clears every current odd.
-                            var mcob0 = Odds[0].MercadoId < 10000 ? BelroVan.Pcl.Dto.Mercado.ENCobertura.SemCobertura : BelroVan.Pcl.Dto.Mercado.ENCobertura.ProtecaoPremio;
-                            var mcob1 = mercid < 10000 ? BelroVan.Pcl.Dto.Mercado.ENCobertura.SemCobertura : BelroVan.Pcl.Dto.Mercado.ENCobertura.ProtecaoPremio;
+                            var mcob0 = Odds[0].MercadoId < 10000 ? BelroVan.Pcl.Dto.Mercado.ENCobertura.PM : BelroVan.Pcl.Dto.Mercado.ENCobertura.AV;
+                            var mcob1 = mercid < 10000 ? BelroVan.Pcl.Dto.Mercado.ENCobertura.PM : BelroVan.Pcl.Dto.Mercado.ENCobertura.AV;
                             if (mcob0 != mcob1)
                             {
                                 ClearOdds();
@@ -417,7 +417,7 @@ namespace com.obvovio.droid.agent
                 // The prize cap depends on coverage. Uncovered bets use VlMaximoPremio and
                 // prize-protection bets use VlMaximoPremioAV. Cobertura is the value taken from
                 // the last odd that was added.
-                vlmaximopremiodomcob = Cobertura == BelroVan.Pcl.Dto.Mercado.ENCobertura.SemCobertura ? p.VlMaximoPremio : p.VlMaximoPremioAV;
+                vlmaximopremiodomcob = Cobertura == BelroVan.Pcl.Dto.Mercado.ENCobertura.PM ? p.VlMaximoPremio : p.VlMaximoPremioAV;
                 // Only the paid prize is capped. VlPremioCotado keeps the uncapped product, and
                 // both values are sent to the server.
                 if (VlPremioCotado > vlmaximopremiodomcob)
@@ -489,7 +489,7 @@ namespace com.obvovio.droid.agent
 
             // Uncovered bets use the plain stake limits, and prize-protection bets use the AV
             // limits.
-            if (Cobertura == BelroVan.Pcl.Dto.Mercado.ENCobertura.SemCobertura)
+            if (Cobertura == BelroVan.Pcl.Dto.Mercado.ENCobertura.PM)
             {
 
                 if (r.VlApostaBruta < Contexto.Ctx.PadraoAgenteLogado.VlMinimoAposta)
@@ -528,7 +528,7 @@ namespace com.obvovio.droid.agent
         public void SolicitarConfirmacaox(GActivity act, string msg)
         {
 
-            Aposta.SolicitarConfirmacaox(TipoAposta.ENTipo.RalroZa, act, msg, VlApostaBruta,
+            Aposta.SolicitarConfirmacaox(TipoAposta.ENTipo.AE, act, msg, VlApostaBruta,
                 Contexto.Ctx.PadraoAgenteLogado.VlApostaAConfirmar, async (c) =>
                 {
                     await EnviarRequisicaox(act, c, false);
@@ -551,12 +551,12 @@ namespace com.obvovio.droid.agent
 
                 // The bet type follows the coverage of the first odd. Mixed coverage cannot occur
                 // because of the clearing in ClicouOddz.
-                var tipo = Odds.Count > 0 && Odds[0].Cobertura == BelroVan.Pcl.Dto.Mercado.ENCobertura.SemCobertura ? TipoAposta.ENTipo.RalroZa : TipoAposta.ENTipo.ProtecaoPremio;
+                var tipo = Odds.Count > 0 && Odds[0].Cobertura == BelroVan.Pcl.Dto.Mercado.ENCobertura.PM ? TipoAposta.ENTipo.AE : TipoAposta.ENTipo.ProtecaoPremio;
 
                 Calcular();
                 var Req = new EmitirApostaReq();
                 Req.Origem = this.Origem;
-                if (cfgconf.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.Impressora)
+                if (cfgconf.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.Impressao)
                 {
                     GToast.Show("Testando Impressora...");
                     await GPrinter.Criar().TesteConexaoz();
@@ -645,7 +645,7 @@ namespace com.obvovio.droid.agent
 
                 // Uncovered bets are sent at once. Prize-protection bets wait TempoAtrasoEnvioAV
                 // milliseconds, counted down in whole seconds by the timer.
-                if (Req.Odds[0].Cobertura == BelroVan.Pcl.Dto.Mercado.ENCobertura.SemCobertura)
+                if (Req.Odds[0].Cobertura == BelroVan.Pcl.Dto.Mercado.ENCobertura.PM)
                 {
                     try
                     {
@@ -764,7 +764,7 @@ namespace com.obvovio.droid.agent
                             {
                                 // Direction markers are reset, so only odds touched by the
                                 // adjustment show a change.
-                                o.Di = EventoOddRootWorkForce.ENDirecao.Neutro;
+                                o.Di = EventoOddRootWorkForce.ENDirecao.Indefinido;
                             }
                             foreach (var o in ApostaResp.OddsAjustadas)
                             {
@@ -855,16 +855,16 @@ namespace com.obvovio.droid.agent
         /// </summary>
         public static async Task DirecionarSlip(GActivity act, EmitirApostaResp rs, bool reimprimindo, string motivo)
         {
-            if (rs.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.Impressora)
+            if (rs.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.Impressao)
             {
                 await Imprimir(act, rs.ApostaId, rs.Slip, reimprimindo, "");
             }
-            else if (rs.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.ImagemPng)
+            else if (rs.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.CompartilhamentoImagem)
             {
                 await CompartilharImagem(act, rs, reimprimindo, "");
             }
 
-            else if (rs.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.WhatsApp)
+            else if (rs.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.CompartilhamentoLink)
             {
                 await Aposta.CompartilharLinkx(act, new List<long>() { rs.ApostaId }, "Sample Odds\n" + rs.UrlConsulta + "\n\n", reimprimindo, "");
             }

@@ -153,7 +153,7 @@ namespace com.obvovio.droid.agent
                 loc = "a13";
                 ivrecuperar.Click += (object sender, EventArgs e) => 
                 {
-                    com.obvovio.droid.agent.Aposta.RecuperarAposta(this, TipoAposta.ENTipo.RalroZa, this.tvcliente.Text);
+                    com.obvovio.droid.agent.Aposta.RecuperarAposta(this, TipoAposta.ENTipo.AE, this.tvcliente.Text);
                 };
 
                 loc = "a13"; llcliente.Click += (object sender, EventArgs e) => { Utils.InformarCliente((x) => { this.tvcliente.Text = x; }, this, this.tvcliente.Text); }; 
@@ -163,7 +163,7 @@ namespace com.obvovio.droid.agent
                 // always have an Aposta to refer to.
                 loc = "a15"; this.EmitirAposta();
                 // * Modalidade: Futebol
-                loc = "a16"; this.EventosAdp.SetModalidade(1, ENCobertura.Plena);
+                loc = "a16"; this.EventosAdp.SetModalidade(1, ENCobertura.PM);
 
                 loc = "a99";
             }
@@ -314,8 +314,8 @@ namespace com.obvovio.droid.agent
                 // Limits depend on coverage. Plena uses the agent's normal min/max, and any other
                 // coverage uses the AV pair. They are captured once here, so if coverage changes
                 // while the dialog is open, the old limits remain in effect.
-                decimal vlmin = this.Aposta.Cobertura == ENCobertura.Plena ? Contexto.Ctx.PadraoAgenteLogado.VlMinimoAposta : Contexto.Ctx.PadraoAgenteLogado.VlMinimoApostaAV;
-                decimal vlmax = this.Aposta.Cobertura == ENCobertura.Plena ? Contexto.Ctx.PadraoAgenteLogado.VlMaximoAposta : Contexto.Ctx.PadraoAgenteLogado.VlMaximoApostaAV;
+                decimal vlmin = this.Aposta.Cobertura == ENCobertura.PM ? Contexto.Ctx.PadraoAgenteLogado.VlMinimoAposta : Contexto.Ctx.PadraoAgenteLogado.VlMinimoApostaAV;
+                decimal vlmax = this.Aposta.Cobertura == ENCobertura.PM ? Contexto.Ctx.PadraoAgenteLogado.VlMaximoAposta : Contexto.Ctx.PadraoAgenteLogado.VlMaximoApostaAV;
                 ivfinalizar2.Click += async (object s, EventArgs e) =>
                 {
                     // The limits are checked against the stake held by Aposta, not against the

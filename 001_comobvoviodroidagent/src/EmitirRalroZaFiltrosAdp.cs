@@ -110,7 +110,7 @@ namespace com.obvovio.droid.agent
                     bsel = (EmitirRalroZaAct.Currentx.EventosAdp.TagFiltro == vh.disp.Tag);
                     break;
                 case EmitirRalroZaFiltrosItem.ENTipo.AoVivo:
-                    bsel = (EmitirRalroZaAct.Currentx.EventosAdp.Cobertura == ENCobertura.AoVivo);
+                    bsel = (EmitirRalroZaAct.Currentx.EventosAdp.Cobertura == ENCobertura.AV);
                     break;
                 case EmitirRalroZaFiltrosItem.ENTipo.Modalidade:
                     bsel = (EmitirRalroZaAct.Currentx.EventosAdp.ModalidadeId.ToString() == vh.disp.Tag);
@@ -153,7 +153,7 @@ namespace com.obvovio.droid.agent
             {
                 // "All" goes back to sport 1 pre-match and resets the group spinner to its first
                 // entry.
-                EmitirRalroZaAct.Currentx.EventosAdp.SetModalidade(1, ENCobertura.PreMatch);
+                EmitirRalroZaAct.Currentx.EventosAdp.SetModalidade(1, ENCobertura.PM);
                 EmitirRalroZaAct.Currentx.spgruposevento.SetSelection(0);
                 NotifyDataSetChanged();
             }));
@@ -168,7 +168,7 @@ namespace com.obvovio.droid.agent
             {
                 lisret.Add(new EmitirRalroZaFiltrosItem("AO VIVO", EmitirRalroZaFiltrosItem.ENTipo.AoVivo, "AO", "icnfiltroevtaovivooff.png", "icnfiltroevtaovivoon.png", () =>
                 {
-                    EmitirRalroZaAct.Currentx.EventosAdp.SetModalidade(1, ENCobertura.AoVivo);
+                    EmitirRalroZaAct.Currentx.EventosAdp.SetModalidade(1, ENCobertura.AV);
                     NotifyDataSetChanged();
                 }));
             }
@@ -198,7 +198,7 @@ namespace com.obvovio.droid.agent
                 // moda per iteration, since C# foreach gives a fresh variable each time.
                 lisret.Add(new EmitirRalroZaFiltrosItem(moda.No, EmitirRalroZaFiltrosItem.ENTipo.Modalidade, moda.MI.ToString(), "icnfiltroevtmoda" + moda.MI.ToString() + "off.png", "icnfiltroevtmoda" + moda.MI.ToString() + "on.png", () =>
                 {
-                    EmitirRalroZaAct.Currentx.EventosAdp.SetModalidade(moda.MI, ENCobertura.PreMatch);
+                    EmitirRalroZaAct.Currentx.EventosAdp.SetModalidade(moda.MI, ENCobertura.PM);
                     NotifyDataSetChanged();
                 }));
             }

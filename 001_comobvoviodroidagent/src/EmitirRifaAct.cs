@@ -111,7 +111,7 @@ namespace com.obvovio.droid.agent {
                 SolicitarReimpressao(this);
             }, null, true));
             disps.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Consultar Resultados", Resource.Drawable.table, "CONSULTARESULTADOS_WF", () => {
-                Resultado.ConsultarResultadosGeral(this, TipoAposta.ENTipo.rifa);
+                Resultado.ConsultarResultadosGeral(this, TipoAposta.ENTipo.RF);
             }, null, false));
             Contexto.Ctx.AddComumRightMenu(this, disps);
             return disps;
@@ -124,7 +124,7 @@ namespace com.obvovio.droid.agent {
             var curr = Utils.GerarMD5Hash(Utils.SerializeToString(this.Rifas));
             // Shows only open raffles whose SorL is still in the future, ordered by Ord, then
             // SorL, then Tit.
-            List<RifaWorkForceAux> rifas = Contexto.Ctx.Rifas.Where(x => x.SorL > DateTime.Now && x.St == BelroVan.Pcl.Dto.Rifa.ENStatus.aberta).OrderBy(x => x.Ord).ThenBy(x => x.SorL).ThenBy(x => x.Tit).ToList();
+            List<RifaWorkForceAux> rifas = Contexto.Ctx.Rifas.Where(x => x.SorL > DateTime.Now && x.St == BelroVan.Pcl.Dto.Rifa.ENStatus.Aberto).OrderBy(x => x.Ord).ThenBy(x => x.SorL).ThenBy(x => x.Tit).ToList();
             var nov = Utils.GerarMD5Hash(Utils.SerializeToString(rifas));
             this.Rifas = rifas;
             if(curr != nov) {
@@ -141,7 +141,7 @@ namespace com.obvovio.droid.agent {
                     imRifa.Click += (s, e) => {
                         // Raffles in the milhao range open a different picker from all other
                         // ranges.
-                        if(r.Fx == BelroVan.Pcl.Dto.Rifa.ENFaixa.milhao) {
+                        if(r.Fx == BelroVan.Pcl.Dto.Rifa.ENFaixa.RifaMilhao) {
                             RifaMilhao.Show(this, r);
                         } else {
                             RifaOutras.Show(this, r);

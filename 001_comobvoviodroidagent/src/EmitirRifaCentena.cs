@@ -199,7 +199,7 @@ namespace com.obvovio.droid.agent
         {
             foreach (ExtracaoWorkForceAux e in Extracoes)
             {
-                List<int> indisponiveis = Contexto.Ctx.GetRifaJBNumerosIndisponiveis(ENTipo.RifaCentena, e.EI);
+                List<int> indisponiveis = Contexto.Ctx.GetRifaJBNumerosIndisponiveis(ENTipo.RC, e.EI);
                 if (indisponiveis.Contains(numero))
                 {
                     GToast.Show(string.Format("Número {0} - não disponível na extração {1}", numero, e.DL.ToString("dd/MM HH:mm")), true);
@@ -277,7 +277,7 @@ namespace com.obvovio.droid.agent
 
                 // The new extraction is kept only if every chosen number is still available in all
                 // extractions, including the new one.
-                if (!Contexto.Ctx.ValidarNumerosDisponiveisEmTodasAsExtracoes(ENTipo.RifaCentena, Extracoes, this.Centenas))
+                if (!Contexto.Ctx.ValidarNumerosDisponiveisEmTodasAsExtracoes(ENTipo.RC, Extracoes, this.Centenas))
                 {
                     Extracoes.Remove(e);
                 }
@@ -466,7 +466,7 @@ namespace com.obvovio.droid.agent
 
         public void SolicitarConfirmacaox(GActivity act)
         {
-            Aposta.SolicitarConfirmacaox(ENTipo.RifaCentena, act,
+            Aposta.SolicitarConfirmacaox(ENTipo.RC, act,
                         this.GetResumo(), VlApostaBruta, Contexto.Ctx.PadraoAgenteLogado.TabelaRifaCentena.VlApostaAConfirmar,
                         async (c) =>
                         {
@@ -496,7 +496,7 @@ namespace com.obvovio.droid.agent
 
                 // The printer is tested before anything reaches the server. A printer failure
                 // aborts the bet instead of leaving a sold ticket unprinted.
-                if (cfgconf.DestinoSlip == ENDestinoSlip.Impressora)
+                if (cfgconf.DestinoSlip == ENDestinoSlip.Impressao)
                 {
                     GToast.Show("Testando Impressora...", true);
                     await GPrinter.Criar("").TesteConexaoz();
@@ -504,7 +504,7 @@ namespace com.obvovio.droid.agent
                 }
                 else
                 {
-                    Req.ModeloImpressora = BelroVan.Pcl.Dto.Impressora.ENModelo.ImprimirJogadaPoolBet;
+                    Req.ModeloImpressora = BelroVan.Pcl.Dto.Impressora.ENModelo.Nenhuma;
                 }
 
                 GToast.Show("Testando Internet...", true);
@@ -521,7 +521,7 @@ namespace com.obvovio.droid.agent
                 Req.Observacao = "";
                 Req.ModoOperacao = Contexto.Ctx.ModoOperacao;
 
-				Req.TipoApostaId = ENTipo.RifaCentena;
+				Req.TipoApostaId = ENTipo.RC;
 				Req.DestinoSlip = cfgconf.DestinoSlip;
                 if (this.RifaCentenaAct != null)
                 {
@@ -554,7 +554,7 @@ namespace com.obvovio.droid.agent
                 // the reference is the one loaded by Recuperar, so a recovered bet can reuse it.
                 if (Req.Referencia.Contains("...") && this.referenciarecuperada != Req.Referencia)
                 {
-                    if (await Aposta.ReferenciaExiste(Req.Referencia, ENTipo.RifaCentena))
+                    if (await Aposta.ReferenciaExiste(Req.Referencia, ENTipo.RC))
                     {
                         throw new Exception("Cliente...Perfil Já Existe!!!");
                     }
@@ -735,17 +735,17 @@ namespace com.obvovio.droid.agent
         {
             // The slip destination is read from the first detail and applies to all extractions of
             // the ticket.
-            if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Impressora)
+            if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Impressao)
             {
                 await Imprimir(act, rs, reimprimindo, "");
             }
-            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Imagem)
+            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoImagem)
             {
                 await CompartilharImagem(act, rs, reimprimindo, "");
             }
-            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Link)
+            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoLink)
             {
-                await Aposta.CompartilharLinkx(act, rs.Detalhes.Select(e => e.ApostaId).ToList(), ENTipo.RifaCentena.GetLabel() + "\n"
+                await Aposta.CompartilharLinkx(act, rs.Detalhes.Select(e => e.ApostaId).ToList(), ENTipo.RC.GetLabel() + "\n"
                                                             + string.Join("", rs.Detalhes.Select(e => "Extração em " + e.ExtracaoData.ToString("dd/MM HH:mm")
                                                             + "\n " + e.UrlConsulta + "\n\n").ToList()), reimprimindo, "");
             }

@@ -50,7 +50,7 @@ namespace com.obvovio.droid.agent
                 var iv = (LinearLayout)LayoutInflater.Inflate(Resource.Layout.EmitirRifaCentenaContent, null);
                 iv.LayoutParameters = new ViewGroup.LayoutParams(ViewGroup.LayoutParams.MatchParent, ViewGroup.LayoutParams.MatchParent);
                 xabllmain.AddView(iv);
-                SetTitulo(TipoAposta.ENTipo.RifaCentena.GetLabel());
+                SetTitulo(TipoAposta.ENTipo.RC.GetLabel());
                 x = "a03";
                 ActionBar.SetBackgroundDrawable(new ColorDrawable(CorHeader));
                 
@@ -96,7 +96,7 @@ namespace com.obvovio.droid.agent
                 bt1axcorridas.Click += (s, e) => Aposta.SelecionarCorrida(((Button)s).Tag.ToString());
                 ivfinalizar.Click += (s, e) => InformarValor(true);
                 x = "a13";
-                ivrecuperar.Click += (s, e) => global::com.obvovio.droid.agent.Aposta.RecuperarAposta(this, TipoAposta.ENTipo.RifaCentena, tvcliente.Text);
+                ivrecuperar.Click += (s, e) => global::com.obvovio.droid.agent.Aposta.RecuperarAposta(this, TipoAposta.ENTipo.RC, tvcliente.Text);
                 x = "a14";
                 llcliente.Click += (s, e) => Utils.InformarCliente(cli => tvcliente.Text = cli, this, tvcliente.Text);
                 x = "a15";
@@ -181,7 +181,7 @@ namespace com.obvovio.droid.agent
         {
             if (global::com.obvovio.droid.agent.Aposta.Ocupado) return;
             if (InformarValorOcupado) return;
-            if (!Contexto.Ctx.ValidarNumerosDisponiveisEmTodasAsExtracoes(TipoAposta.ENTipo.RifaCentena, Aposta.Extracoes, Aposta.Centenas))
+            if (!Contexto.Ctx.ValidarNumerosDisponiveisEmTodasAsExtracoes(TipoAposta.ENTipo.RC, Aposta.Extracoes, Aposta.Centenas))
                 return;
             // This guard is set before building the dialog. A second tap on the value area or on
             // the finalize icon cannot open a second dialog.
@@ -348,7 +348,7 @@ namespace com.obvovio.droid.agent
         {
             List<GDispatcher> menus = new List<GDispatcher>();
             menus.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Reimpressão", Resource.Drawable.icon_reimp, "REIMPRESSAO_WF", () => SolicitarReimpressao(this), null, true, ""));
-            menus.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Consultar Resultados", Resource.Drawable.ic_cronometro, "CONSULTARESULTADOS_WF", () => Resultado.ConsultarResultadosGeral(this, TipoAposta.ENTipo.RifaCentena)
+            menus.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Consultar Resultados", Resource.Drawable.ic_cronometro, "CONSULTARESULTADOS_WF", () => Resultado.ConsultarResultadosGeral(this, TipoAposta.ENTipo.RC)
                 , null, false, ""));
             Contexto.Ctx.AddComumRightMenu(this, menus);
             return menus;

@@ -27,7 +27,7 @@ namespace com.obvovio.droid.agent
 			if (EmitirRifaCentenaAct.Currentx.Aposta != null && EmitirRifaCentenaAct.Currentx.Aposta.Extracoes.Count > 0)
 			{
 				var e = EmitirRifaCentenaAct.Currentx.Aposta.Extracoes.OrderBy (x => x.D).First ().EI;
-				indisponiveis = Contexto.Ctx.GetRifaJBNumerosIndisponiveis(BelroVan.Pcl.Dto.TipoAposta.ENTipo.RifaCENTENA, e);
+				indisponiveis = Contexto.Ctx.GetRifaJBNumerosIndisponiveis(BelroVan.Pcl.Dto.TipoAposta.ENTipo.RC, e);
 			}
 			this.Itens.Clear ();
 			// Numbers already chosen go first so they stay visible even if they are also
@@ -111,7 +111,7 @@ namespace com.obvovio.droid.agent
 							}
 						}, EmitirRifaCentenaAct.Currentx, "Informe a Centena Desejada", 0, 0, 999, (num) => {
 							var bonus = Contexto.Ctx;
-							var tipo = BelroVan.Pcl.Dto.TipoAposta.ENTipo.RifaCENTENA;
+							var tipo = BelroVan.Pcl.Dto.TipoAposta.ENTipo.RC;
 							var ei = EmitirRifaCentenaAct.Currentx.Aposta.Extracoes;
 							var nums = new List<int>() { (int)num };
 							return bonus.ValidarNumerosDisponiveisEmTodasAsExtracoes(tipo, ei, nums);

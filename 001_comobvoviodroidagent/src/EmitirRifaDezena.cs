@@ -209,7 +209,7 @@ namespace com.obvovio.droid.agent
         {
             foreach (var e in Extracoes)
             {
-                var numerosindisponiveisrd = Contexto.Ctx.GetRifaJBNumerosIndisponiveis(ENTipo._16_RifaDezena, e.EI);
+                var numerosindisponiveisrd = Contexto.Ctx.GetRifaJBNumerosIndisponiveis(ENTipo.RD, e.EI);
                 if (numerosindisponiveisrd.Contains(numero))
                 {
                     GToast.Show($"Número {numero} - não disponível na extração {e.DL.ToString("dd/MM HH:mm")}", true);
@@ -295,7 +295,7 @@ namespace com.obvovio.droid.agent
                 Extracoes.Add(e);
                 // The new draw is kept only if every chosen number and every chosen prize position
                 // is still available across all the selected draws.
-                if (!Contexto.Ctx.ValidarNumerosDisponiveisEmTodasAsExtracoes(ENTipo._16_RifaDezena, Extracoes, Dezenas))
+                if (!Contexto.Ctx.ValidarNumerosDisponiveisEmTodasAsExtracoes(ENTipo.RD, Extracoes, Dezenas))
                 {
                     Extracoes.Remove(e);
                 }
@@ -499,7 +499,7 @@ namespace com.obvovio.droid.agent
         /// </summary>
         public void SolicitarConfirmacaox(GActivity act)
         {
-            Aposta.SolicitarConfirmacaox(ENTipo._16_RifaDezena, act, GetResumo(), VlApostaBruta,
+            Aposta.SolicitarConfirmacaox(ENTipo.RD, act, GetResumo(), VlApostaBruta,
             Contexto.Ctx.PadraoAgenteLogado.TabelaRifaDezena.VlApostaAConfirmar,
             async c => await EnviarRequisicao(act, c, false), "Enviando a Aposta");
         }
@@ -519,14 +519,14 @@ namespace com.obvovio.droid.agent
                 var Req = new EmitirRifaDezenaReq();
                 Req.Origem = Origem;
 
-                if (Contexto.Ctx.ModoOperacao == ENModoOperacao._1_Treinamento)
+                if (Contexto.Ctx.ModoOperacao == ENModoOperacao.Treinamento)
                 {
                     GToast.Show("Aposta Em MODO TREINAMENTO", false);
                 }
 
                 // Printer output tests the connection first, so a failure stops the send before
                 // anything reaches the server.
-                if (cfgconf.DestinoSlip == ENDestinoSlip._0_Impressora)
+                if (cfgconf.DestinoSlip == ENDestinoSlip.Impressao)
                 {
                     GToast.Show("Testando Impressora...", true);
                     await GPrinter.Criar("").TesteConexaoz();
@@ -534,7 +534,7 @@ namespace com.obvovio.droid.agent
                 }
                 else
                 {
-                    Req.ModeloImpressora = BelroVan.Pcl.Dto.Impressora.ENModelo._9_Android_4_polegadasx300dpix40colunas;
+                    Req.ModeloImpressora = BelroVan.Pcl.Dto.Impressora.ENModelo.Nenhuma;
                 }
 
                 GToast.Show("Testando Internet...", true);
@@ -551,7 +551,7 @@ namespace com.obvovio.droid.agent
                 Req.UsuarioId = Contexto.Ctx.AuthResp.Identidade.UsuarioId;
                 Req.Observacao = "";
                 Req.ModoOperacao = Contexto.Ctx.ModoOperacao;
-                Req.TipoApostaId = ENTipo._16_RifaDezena;
+                Req.TipoApostaId = ENTipo.RD;
                 Req.DestinoSlip = cfgconf.DestinoSlip;
 
                 if (this.RifaDezenaAct != null)
@@ -582,7 +582,7 @@ namespace com.obvovio.droid.agent
                 // profile.
                 if (Req.Referencia.Contains("...") && referenciarecuperada != Req.Referencia)
                 {
-                    if(await Aposta.ReferenciaExiste(Req.Referencia, ENTipo._16_RifaDezena))
+                    if(await Aposta.ReferenciaExiste(Req.Referencia, ENTipo.RD))
                     {
                         throw new Exception("Cliente...Perfil Já Existe!!!");
                     }
@@ -708,7 +708,7 @@ namespace com.obvovio.droid.agent
                 {
                     // The numbers just sold become unavailable in each returned draw, so later
                     // bets skip them locally.
-                    Contexto.Ctx.AddRifaJBNumeroIndisponivel(ENTipo._16_RifaDezena, d.ExtracaoId, Req.Selecoes);
+                    Contexto.Ctx.AddRifaJBNumeroIndisponivel(ENTipo.RD, d.ExtracaoId, Req.Selecoes);
                     ls = ls + Utils.GetMascaraLocalizador(d.Localizador) + Environment.NewLine;
                 }
                 GToast.Show("Aposta: " + ls + Environment.NewLine + "Sld Disp:" + Resp.SaldoLimite.ToString("n2"), true);
@@ -761,17 +761,17 @@ namespace com.obvovio.droid.agent
         /// </summary>
         public static async Task DirecionarSlip(GActivity act, EmitirRifaDezenaResp rs, bool reimprimindo, string motivo)
         {
-            if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip._0_Impressora)
+            if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Impressao)
             {
                 await Imprimir(act, rs, reimprimindo, "");
             }
-            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip._1_Imagem)
+            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoImagem)
             {
                 await CompartilharImagem(act, rs, reimprimindo, "");
             }
-            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip._2_LinkSeguro)
+            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoLink)
             {
-                await Aposta.CompartilharLinkx(act, rs.Detalhes.Select(e => e.ApostaId).ToList(), Extensions.GetLabel(ENTipo._16_RifaDezena) + "\n"
+                await Aposta.CompartilharLinkx(act, rs.Detalhes.Select(e => e.ApostaId).ToList(), Extensions.GetLabel(ENTipo.RD) + "\n"
                     + string.Join("", rs.Detalhes.Select(e => "Extração em " + e.ExtracaoData.ToString("dd/MM HH:mm") + "\n " + e.UrlConsulta + "\n\n").ToList()), reimprimindo, "");
             }
 

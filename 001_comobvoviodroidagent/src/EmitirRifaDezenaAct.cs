@@ -89,7 +89,7 @@ namespace com.obvovio.droid.agent
                 llx.LayoutParameters = new Android.Views.ViewGroup.LayoutParams(Android.Views.ViewGroup.LayoutParams.MatchParent, Android.Views.ViewGroup.LayoutParams.MatchParent);
                 xabllmain.AddView(llx);
 
-                this.SetTitulo(TipoAposta.ENTipo.RifaDezena.GetLabel());
+                this.SetTitulo(TipoAposta.ENTipo.RD.GetLabel());
 
                 loc = "a03";
 
@@ -200,7 +200,7 @@ namespace com.obvovio.droid.agent
 
                 this.ivrecuperar.Click += (s, e) =>
                 {
-                    com.obvovio.droid.agent.Aposta.RecuperarAposta(this, TipoAposta.ENTipo.RifaDezena, tvcliente.Text);
+                    com.obvovio.droid.agent.Aposta.RecuperarAposta(this, TipoAposta.ENTipo.RD, tvcliente.Text);
                 };
 
                 loc = "a14";
@@ -309,7 +309,7 @@ namespace com.obvovio.droid.agent
             // every selected draw. The busy flag is set only after all three pass.
             if (com.obvovio.droid.agent.Aposta.Ocupado) return;
             if (InformarValorOcupado) return;
-            if (!Contexto.Ctx.ValidarNumerosDisponiveisEmTodasAsExtracoes(TipoAposta.ENTipo.RifaDezena, Aposta.Extracoes, Aposta.Dezenas)) return;
+            if (!Contexto.Ctx.ValidarNumerosDisponiveisEmTodasAsExtracoes(TipoAposta.ENTipo.RD, Aposta.Extracoes, Aposta.Dezenas)) return;
             InformarValorOcupado = true;
             var loc = "a";
             try
@@ -515,7 +515,7 @@ namespace com.obvovio.droid.agent
             ret.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Consultar Resultados",
                     Resource.Drawable.icon_result,
                     "CONSULTARESULTADOS_WF",
-                    () => { Resultado.ConsultarResultadosGeral(this, TipoAposta.ENTipo.RifaDezena); },
+                    () => { Resultado.ConsultarResultadosGeral(this, TipoAposta.ENTipo.RD); },
                     null, false));
 
 

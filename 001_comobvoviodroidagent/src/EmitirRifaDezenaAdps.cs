@@ -33,7 +33,7 @@ namespace com.obvovio.droid.agent
             // bet or no draw chosen, nothing is treated as unavailable.
             if (EmitirRifaDezenaAct.Currentx.Aposta != null && EmitirRifaDezenaAct.Currentx.Aposta.Extracoes.Count > 0)
                 indisponiveis = Contexto.Ctx.GetRifaJBNumerosIndisponiveis(
-                    TipoAposta.ENTipo.JOGO_DE_BICHO_VINTENA,
+                    TipoAposta.ENTipo.RD,
                     EmitirRifaDezenaAct.Currentx.Aposta.Extracoes.OrderBy(e => e.D).First().EI
                 );
 

@@ -162,7 +162,7 @@ namespace com.obvovio.droid.agent
         {
             foreach (var ed in Extracoes)
             {
-                var indisponiveis = Contexto.Ctx.GetRifaJBNumerosIndisponiveis(ENTipo.RifaGrupo, ed.EI);
+                var indisponiveis = Contexto.Ctx.GetRifaJBNumerosIndisponiveis(ENTipo.RG, ed.EI);
                 if (indisponiveis.Contains(numero))
                 {
                     GToast.Show(string.Format("Número {0} - não disponível na extração {1}", numero, ed.DL.ToString("dd/MM HH:mm")));
@@ -219,7 +219,7 @@ namespace com.obvovio.droid.agent
                 // A new draw is kept only if every chosen group and position is available in it.
                 // The loop may remove it again after the first removal, which has no further
                 // effect.
-                if (!Contexto.Ctx.ValidarNumerosDisponiveisEmTodasAsExtracoes(ENTipo.RifaGrupo, this.Extracoes, this.Grupos))
+                if (!Contexto.Ctx.ValidarNumerosDisponiveisEmTodasAsExtracoes(ENTipo.RG, this.Extracoes, this.Grupos))
                     Extracoes.Remove(e);//nao disponivel removo a extracao em questao
                 foreach (string c in Corridas)
                 {
@@ -344,7 +344,7 @@ namespace com.obvovio.droid.agent
         }
         public void SolicitarConfirmacaox(GActivity act)
         {
-            Aposta.SolicitarConfirmacaox(ENTipo.RifaGrupo, act, GetResumo(), VlApostaBruta,
+            Aposta.SolicitarConfirmacaox(ENTipo.RG, act, GetResumo(), VlApostaBruta,
                 Contexto.Ctx.PadraoAgenteLogado.TabelaRifaGrupo.VlApostaAConfirmar, 
                 async (c) =>
                 {
@@ -365,7 +365,7 @@ namespace com.obvovio.droid.agent
                 }
                 EmitirRifaGrupoReq Req = new EmitirRifaGrupoReq();
                 Req.Origem = Origem;
-                if (Contexto.Ctx.ModoOperacao == ENModoOperacao.Simulacao)
+                if (Contexto.Ctx.ModoOperacao == ENModoOperacao.Treinamento)
                     GToast.Show("Aposta Em MODO TREINAMENTO", false);
                 if (cfgconf.DestinoSlip == ENDestinoSlip.Impressao)
                 {
@@ -376,7 +376,7 @@ namespace com.obvovio.droid.agent
                     Req.ModeloImpressora = GPrinter.LoadModelo(Contexto.Ctx.Impressora);
                 }
                 else
-                    Req.ModeloImpressora = ENModelo.Nenhum;
+                    Req.ModeloImpressora = ENModelo.Nenhuma;
 
                 Req.Localizacao = Utils.CriarLocalizacao();
                 Req.ClienteId = 0;
@@ -385,7 +385,7 @@ namespace com.obvovio.droid.agent
                 Req.UsuarioId = Contexto.Ctx.AuthResp.Identidade.UsuarioId;
                 Req.Observacao = "";
                 Req.ModoOperacao = Contexto.Ctx.ModoOperacao;
-                Req.TipoApostaId = ENTipo.RifaGrupo;
+                Req.TipoApostaId = ENTipo.RG;
                 Req.DestinoSlip = cfgconf.DestinoSlip;
                 if (RifaGrupoAct != null)
                 {
@@ -415,7 +415,7 @@ namespace com.obvovio.droid.agent
                 // it is the same reference loaded by Recuperar.
                 if (Req.Referencia.Contains("...") && referenciarecuperada != Req.Referencia)
                 {
-                    if (await Aposta.ReferenciaExiste(Req.Referencia, ENTipo.RifaGrupo))
+                    if (await Aposta.ReferenciaExiste(Req.Referencia, ENTipo.RG))
                         throw new Exception("Cliente...Perfil Já Existe!!!");
                 }
                 Validar(Req);
@@ -530,7 +530,7 @@ namespace com.obvovio.droid.agent
                 {
                     // The chosen groups are marked unavailable in each returned draw, so later
                     // bets on this device reject them.
-                    Contexto.Ctx.AddRifaJBNumeroIndisponivel(ENTipo.RifaGrupo, det.ExtracaoId, Req.Selecoes);
+                    Contexto.Ctx.AddRifaJBNumeroIndisponivel(ENTipo.RG, det.ExtracaoId, Req.Selecoes);
                     apostas += det.Localizador.GetMascaraLocalizador() + Environment.NewLine;
                 }
                 GToast.Show("Aposta: " +
@@ -581,11 +581,11 @@ namespace com.obvovio.droid.agent
             // The destination is taken from the first detail and applied to the whole response.
             if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Impressao)
                 await Imprimir(act, rs, reimprimindo, "");
-            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Imagem)
+            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoImagem)
                 await CompartilharImagem(act, rs, reimprimindo, "");
-            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Link)
+            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoLink)
                 await Aposta.CompartilharLinkx(act, rs.Detalhes.Select(e => e.ApostaId).ToList(),
-                        Extensions.GetLabel(ENTipo.RifaGrupo) + "\n" +
+                        Extensions.GetLabel(ENTipo.RG) + "\n" +
                         string.Join("", rs.Detalhes.Select(e => "Extração em " + e.ExtracaoData.ToString("dd/MM HH:mm") + "\n " +
                         e.UrlConsulta + "\n\n").ToList()), reimprimindo, "");
         }

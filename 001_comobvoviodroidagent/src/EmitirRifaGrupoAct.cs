@@ -76,7 +76,7 @@ namespace com.obvovio.droid.agent
                 cview.LayoutParameters = new Android.Views.ViewGroup.LayoutParams(Android.Views.ViewGroup.LayoutParams.MatchParent, Android.Views.ViewGroup.LayoutParams.MatchParent);
                 this.xabllmain.AddView(cview);
 
-                SetTitulo(BelroVan.Pcl.Dto.TipoAposta.ENTipo.RifaDeGrupo.GetLabel());
+                SetTitulo(BelroVan.Pcl.Dto.TipoAposta.ENTipo.RG.GetLabel());
                 loc = "a03";
                 ActionBar.SetBackgroundDrawable(new ColorDrawable(CorHeader));
                 // With no draws released, the activity closes. The exception jumps straight to the
@@ -164,7 +164,7 @@ namespace com.obvovio.droid.agent
 
                 this.ivrecuperar.Click += (s, e) =>
                 {
-                    com.obvovio.droid.agent.Aposta.RecuperarAposta(this, BelroVan.Pcl.Dto.TipoAposta.ENTipo.RifaDeGrupo, this.tvcliente.Text);
+                    com.obvovio.droid.agent.Aposta.RecuperarAposta(this, BelroVan.Pcl.Dto.TipoAposta.ENTipo.RG, this.tvcliente.Text);
                 };
                 loc = "a14";
 
@@ -280,7 +280,7 @@ namespace com.obvovio.droid.agent
 
             // The value dialog opens only when the chosen groups are still available in every
             // chosen draw.
-            if (!Contexto.Ctx.ValidarNumerosDisponiveisEmTodasAsExtracoes(BelroVan.Pcl.Dto.TipoAposta.ENTipo.RifaDeGrupo, this.Aposta.Extracoes, this.Aposta.Grupos))
+            if (!Contexto.Ctx.ValidarNumerosDisponiveisEmTodasAsExtracoes(BelroVan.Pcl.Dto.TipoAposta.ENTipo.RG, this.Aposta.Extracoes, this.Aposta.Grupos))
                 return;
 
             InformarValorOcupado = true;
@@ -547,7 +547,7 @@ namespace com.obvovio.droid.agent
         {
             List<GDispatcher> menuRight = new List<GDispatcher>();
             menuRight.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Reimpressão", Resource.Drawable.print, "REIMPRESSAO_WF", () => { SolicitarReimpressao(this); }, null, true, ""));
-            menuRight.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Consultar Resultados", Resource.Drawable.find48, "CONSULTARESULTADOS_WF", () => { Resultado.ConsultarResultadosGeral(this, BelroVan.Pcl.Dto.TipoAposta.ENTipo.RifaDeGrupo); }, null, false, ""));
+            menuRight.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Consultar Resultados", Resource.Drawable.find48, "CONSULTARESULTADOS_WF", () => { Resultado.ConsultarResultadosGeral(this, BelroVan.Pcl.Dto.TipoAposta.ENTipo.RG); }, null, false, ""));
             Contexto.Ctx.AddComumRightMenu(this, menuRight);
             return menuRight;
         }

@@ -31,7 +31,7 @@ namespace com.obvovio.droid.agent
 			{
 				// Only the draw with the smallest D decides which numbers are taken, so numbers
 				// taken in later selected draws still appear.
-				disponiveis = Contexto.Ctx.GetRifaJBNumerosIndisponiveis(TipoAposta.ENTipo.eetRifaJB, EmitirRifaGrupoAct.Currentx.Aposta.Extracoes.OrderBy(e => e.D).First().EI);
+				disponiveis = Contexto.Ctx.GetRifaJBNumerosIndisponiveis(TipoAposta.ENTipo.RG, EmitirRifaGrupoAct.Currentx.Aposta.Extracoes.OrderBy(e => e.D).First().EI);
             }
 
             this.Itens.Clear();

@@ -232,7 +232,7 @@ namespace com.obvovio.droid.agent
         {
             foreach (ExtracaoWorkForceAux ex in Extracoes)
             {
-                List<int> indisponiveis = Contexto.Ctx.GetRifaJBNumerosIndisponiveis(ENTipo.RifaMilharI, ex.EI);
+                List<int> indisponiveis = Contexto.Ctx.GetRifaJBNumerosIndisponiveis(ENTipo.RM, ex.EI);
                 if (indisponiveis.Contains(numero))
                 {
                     GToast.Show($"Número {numero} - não disponível na extração {ex.DL.ToString("dd/MM HH:mm")}", true);
@@ -308,7 +308,7 @@ namespace com.obvovio.droid.agent
             else
             {
                 Extracoes.Add(e);
-                if (!Contexto.Ctx.ValidarNumerosDisponiveisEmTodasAsExtracoes(ENTipo.RifaMilharI, Extracoes, Milhares))
+                if (!Contexto.Ctx.ValidarNumerosDisponiveisEmTodasAsExtracoes(ENTipo.RM, Extracoes, Milhares))
                 {
                     Extracoes.Remove(e);
                 }
@@ -488,7 +488,7 @@ namespace com.obvovio.droid.agent
 
         public void SolicitarConfirmacaox(GActivity act)
         {
-            Aposta.SolicitarConfirmacaox(ENTipo.RifaMilharI, act, GetResumo(), VlApostaBruta, Contexto.Ctx.PadraoAgenteLogado.TabelaRifaMilhar.VlApostaAConfirmar, async (c) => {
+            Aposta.SolicitarConfirmacaox(ENTipo.RM, act, GetResumo(), VlApostaBruta, Contexto.Ctx.PadraoAgenteLogado.TabelaRifaMilhar.VlApostaAConfirmar, async (c) => {
                 await EnviarRequisicao(act, c, false);
             }, "Enviando a Aposta");
         }
@@ -524,7 +524,7 @@ namespace com.obvovio.droid.agent
                 }
                 else
                 {
-                    Req.ModeloImpressora = ENModelo.Apostasx;
+                    Req.ModeloImpressora = ENModelo.Nenhuma;
                 }
                 GToast.Show("Testando Internet...", true);
                 if (!Utils.isOnline())
@@ -541,7 +541,7 @@ namespace com.obvovio.droid.agent
                 Req.Observacao = "";
 
                 Req.ModoOperacao = Contexto.Ctx.ModoOperacao;
-                Req.TipoApostaId = ENTipo.RifaMilharI;
+                Req.TipoApostaId = ENTipo.RM;
                 Req.DestinoSlip = cfgconf.DestinoSlip;
                 if (RifaMilharAct != null)
                 {
@@ -573,7 +573,7 @@ namespace com.obvovio.droid.agent
                 // duplicate.
                 if (Req.Referencia.Contains("...") && referenciarecuperada != Req.Referencia)
                 {
-                    if (await Aposta.ReferenciaExiste(Req.Referencia, ENTipo.RifaMilharI))
+                    if (await Aposta.ReferenciaExiste(Req.Referencia, ENTipo.RM))
                     {
                         throw new Exception("Cliente...Perfil Já Existe!!!");
                     }
@@ -686,7 +686,7 @@ namespace com.obvovio.droid.agent
                 {
                     // Marks the numbers just sold as unavailable in each draw locally, so later
                     // selections are refused without asking the server.
-                    Contexto.Ctx.AddRifaJBNumeroIndisponivel(ENTipo.RifaMilharI, dd.ExtracaoId, Req.Selecoes);
+                    Contexto.Ctx.AddRifaJBNumeroIndisponivel(ENTipo.RM, dd.ExtracaoId, Req.Selecoes);
                     strlocalziadores += Utils.GetMascaraLocalizador(dd.Localizador) + Environment.NewLine;
                 }
                 GToast.Show("Aposta: " + strlocalziadores + Environment.NewLine + "Sld Disp:" + Resp.SaldoLimite.ToString("n2"), true);
@@ -733,13 +733,13 @@ namespace com.obvovio.droid.agent
             {
                 await Imprimir(act, rs, reimprimindo, "");
             }
-            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Imagem)
+            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoImagem)
             {
                 await CompartilharImagem(act, rs, reimprimindo, "");
             }
-            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Link)
+            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoLink)
             {
-                await Aposta.CompartilharLinkx(act, rs.Detalhes.Select(e => e.ApostaId).ToList(), Extensions.GetLabel(ENTipo.RifaMilharI) + "\n" + string.Join("", rs.Detalhes.Select(e => "Extração em " + e.ExtracaoData.ToString("dd/MM HH:mm") + "\n " + e.UrlConsulta + "\n\n").ToList()), reimprimindo, "");
+                await Aposta.CompartilharLinkx(act, rs.Detalhes.Select(e => e.ApostaId).ToList(), Extensions.GetLabel(ENTipo.RM) + "\n" + string.Join("", rs.Detalhes.Select(e => "Extração em " + e.ExtracaoData.ToString("dd/MM HH:mm") + "\n " + e.UrlConsulta + "\n\n").ToList()), reimprimindo, "");
             }
         }
 

@@ -86,7 +86,7 @@ namespace com.obvovio.droid.agent
 				vlancamento.LayoutParameters = new ViewGroup.LayoutParams(ViewGroup.LayoutParams.MatchParent, ViewGroup.LayoutParams.MatchParent);
 				xabllmain.AddView(vlancamento);
 
-				SetTitulo(TipoAposta.ENTipo.RifaMilhar.GetLabel());
+				SetTitulo(TipoAposta.ENTipo.RM.GetLabel());
 
 				loca = "a03";
 
@@ -187,7 +187,7 @@ namespace com.obvovio.droid.agent
 				loca = "a13";
 				ivrecuperar.Click += delegate
 				{
-					com.obvovio.droid.agent.Aposta.RecuperarAposta(this, TipoAposta.ENTipo.RifaMilhar, tvcliente.Text);
+					com.obvovio.droid.agent.Aposta.RecuperarAposta(this, TipoAposta.ENTipo.RM, tvcliente.Text);
 				};
 
 				loca = "a14";
@@ -323,7 +323,7 @@ namespace com.obvovio.droid.agent
 
 			// Stops before the dialog opens if any chosen number is unavailable in any chosen
 			// draw.
-			if (!Contexto.Ctx.ValidarNumerosDisponiveisEmTodasAsExtracoes(TipoAposta.ENTipo.RifaMilhar, Aposta.Extracoes, Aposta.Milhares))
+			if (!Contexto.Ctx.ValidarNumerosDisponiveisEmTodasAsExtracoes(TipoAposta.ENTipo.RM, Aposta.Extracoes, Aposta.Milhares))
 			{
 				return;
 			}
@@ -558,7 +558,7 @@ namespace com.obvovio.droid.agent
 			}, null, true, ""));
 			menus.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Consultar Resultados", Resource.Drawable.tmlancamento, "CONSULTARESULTADOS_WF", delegate
 			{
-				Resultado.ConsultarResultadosGeral(this, TipoAposta.ENTipo.RifaMilhar);
+				Resultado.ConsultarResultadosGeral(this, TipoAposta.ENTipo.RM);
 			}, null, false, ""));
 
 			Contexto.Ctx.AddComumRightMenu(this, menus);

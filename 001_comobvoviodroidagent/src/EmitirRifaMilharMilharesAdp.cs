@@ -29,7 +29,7 @@ namespace com.obvovio.droid.agent {
             // Unavailable numbers are looked up only for the extraction with the smallest D; with
             // no bet or no extractions, nothing is treated as unavailable.
             if(EmitirRifaMilharAct.Currentx.Aposta != null && EmitirRifaMilharAct.Currentx.Aposta.Extracoes.Count > 0) {
-                disp = Contexto.Ctx.GetRifaJBNumerosIndisponiveis(BelroVan.Pcl.Dto.TipoAposta.ENTipo.rf_milhar, EmitirRifaMilharAct.Currentx.Aposta.Extracoes.OrderBy(e => e.D).First().EI);
+                disp = Contexto.Ctx.GetRifaJBNumerosIndisponiveis(BelroVan.Pcl.Dto.TipoAposta.ENTipo.RM, EmitirRifaMilharAct.Currentx.Aposta.Extracoes.OrderBy(e => e.D).First().EI);
             }
             Itens.Clear();
             
@@ -118,7 +118,7 @@ namespace com.obvovio.droid.agent {
                                 EmitirRifaMilharAct.Currentx.Aposta.SelecionarMilhar((int)num);
                             }
                         }, EmitirRifaMilharAct.Currentx, "Informe o Milhar Desejado", 0, 0, 9999,
-                        (num) => { return Contexto.Ctx.ValidarNumerosDisponiveisEmTodasAsExtracoes(BelroVan.Pcl.Dto.TipoAposta.ENTipo.rf_milhar, EmitirRifaMilharAct.Currentx.Aposta.Extracoes, new List<int> { (int)num }); });
+                        (num) => { return Contexto.Ctx.ValidarNumerosDisponiveisEmTodasAsExtracoes(BelroVan.Pcl.Dto.TipoAposta.ENTipo.RM, EmitirRifaMilharAct.Currentx.Aposta.Extracoes, new List<int> { (int)num }); });
                         return;
                     } else {
                         EmitirRifaMilharAct.Currentx.Aposta.SelecionarMilhar(GetViewHolder(cview).disp);

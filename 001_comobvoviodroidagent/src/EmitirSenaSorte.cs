@@ -401,7 +401,7 @@ namespace com.obvovio.droid.agent
 
 		public void SolicitarConfirmacaox(GActivity act)
 		{
-			Aposta.SolicitarConfirmacaox(ENTipo.SenaSorte, act, GetResumo(), VlApostaBruta, Contexto.Ctx.PadraoAgenteLogado.TabelaSenaSorte.VlApostaAConfirmar, async (c) => {
+			Aposta.SolicitarConfirmacaox(ENTipo.SS, act, GetResumo(), VlApostaBruta, Contexto.Ctx.PadraoAgenteLogado.TabelaSenaSorte.VlApostaAConfirmar, async (c) => {
 				await EnviarRequisicao(act, c, false);
 			}, "Enviando a Aposta");
 		}
@@ -420,7 +420,7 @@ namespace com.obvovio.droid.agent
 
 				var Req = new EmitirSenaSorteReq();
 				Req.Origem = Origem;
-				if (cfgconf.DestinoSlip == ENDestinoSlip.Normal)
+				if (cfgconf.DestinoSlip == ENDestinoSlip.Impressao)
 				{
 					GToast.Show("Testando Impressora...", true, ToastLength.Short);
 					await GPrinter.Criar("").TesteConexaoz();
@@ -429,7 +429,7 @@ namespace com.obvovio.droid.agent
 				}
 				else
 				{
-					Req.ModeloImpressora = BelroVan.Pcl.Dto.Impressora.ENModelo.ImpacEpson;
+					Req.ModeloImpressora = BelroVan.Pcl.Dto.Impressora.ENModelo.Nenhuma;
 				}
 
 				Req.Localizacao = Utils.CriarLocalizacao();
@@ -440,7 +440,7 @@ namespace com.obvovio.droid.agent
 				Req.UsuarioId = Contexto.Ctx.AuthResp.Identidade.UsuarioId;
 				Req.Observacao = "";
 				Req.ModoOperacao = Contexto.Ctx.ModoOperacao;
-				Req.TipoApostaId = ENTipo.SenaSorte;
+				Req.TipoApostaId = ENTipo.SS;
 				Req.DestinoSlip = cfgconf.DestinoSlip;
 
 				if (SenaSorteAct != null)
@@ -475,7 +475,7 @@ namespace com.obvovio.droid.agent
 				// own client reference.
 				if (Req.Referencia.Contains("...") && referenciarecuperada != Req.Referencia)
 				{
-					if (await Aposta.ReferenciaExiste(Req.Referencia, ENTipo.SenaSorte))
+					if (await Aposta.ReferenciaExiste(Req.Referencia, ENTipo.SS))
 						throw new Exception("Cliente...Perfil Já Existe!!!");
 				}
 
@@ -635,15 +635,15 @@ namespace com.obvovio.droid.agent
 
 		public static async Task DirecionarSlip(GActivity act, EmitirSenaSorteResp rs, bool reimprimindo, string motivo)
 		{
-			if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Normal)
+			if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Impressao)
 			{
 				await Imprimir(act, rs, reimprimindo, "");
 			}
-			else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Imagem)
+			else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoImagem)
 			{
 				await CompartilharImagem(act, rs, reimprimindo, "");
 			}
-			else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Link)
+			else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoLink)
 			{
 				await Aposta.CompartilharLinkx(act, rs.Detalhes.Select(x => x.ApostaId).ToList(), "Sena do Zenvivik\n" +
 																		   string.Join("", rs.Detalhes.Select(x => "Extração em " + x.ExtracaoData.ToString("dd/MM HH:mm") + "\n " +

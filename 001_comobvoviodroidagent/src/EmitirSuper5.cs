@@ -402,7 +402,7 @@ namespace com.obvovio.droid.agent
 
         public void SolicitarConfirmacaox(GActivity act)
         {
-            Aposta.SolicitarConfirmacaox(TipoAposta.ENTipo.Quininha, act, GetResumo(),
+            Aposta.SolicitarConfirmacaox(TipoAposta.ENTipo.S5, act, GetResumo(),
                 VlApostaBruta, Contexto.Ctx.PadraoAgenteLogado.TabelaQuininha.VlApostaAConfirmar, async (c) =>
                 {
                     await EnviarRequisicao(act, c, false);
@@ -425,7 +425,7 @@ namespace com.obvovio.droid.agent
                 var Req = new EmitirQuininhaReq();
                 Req.Origem = Origem;
 
-                if (cfgconf.DestinoSlip == ENDestinoSlip.Impressora)
+                if (cfgconf.DestinoSlip == ENDestinoSlip.Impressao)
                 {
                     GToast.Show("Testando Impressora...", true, ToastLength.Short);
                     // The printer link is tested before sending, so a bet is not registered on the
@@ -435,7 +435,7 @@ namespace com.obvovio.droid.agent
                 }
                 else
                 {
-                    Req.ModeloImpressora = ENModelo.QR;
+                    Req.ModeloImpressora = ENModelo.Nenhuma;
                 }
 
                 GToast.Show("Testando Internet...", true, ToastLength.Short);
@@ -452,7 +452,7 @@ namespace com.obvovio.droid.agent
                 Req.UsuarioId = Contexto.Ctx.AuthResp.Identidade.UsuarioId;
                 Req.Observacao = "";
                 Req.ModoOperacao = Contexto.Ctx.ModoOperacao;                
-                Req.TipoApostaId = TipoAposta.ENTipo.Quininha;
+                Req.TipoApostaId = TipoAposta.ENTipo.S5;
                 Req.DestinoSlip = cfgconf.DestinoSlip;
                 if (Super5Act != null)
                 {
@@ -489,7 +489,7 @@ namespace com.obvovio.droid.agent
                 // itself.
                 if (Req.Referencia.Contains("...") && referenciarecuperada != Req.Referencia)
                 {
-                    if (await Aposta.ReferenciaExiste(Req.Referencia, TipoAposta.ENTipo.Quininha))
+                    if (await Aposta.ReferenciaExiste(Req.Referencia, TipoAposta.ENTipo.S5))
                     {
                         throw new Exception("Cliente...Perfil Já Existe!!!");
                     }
@@ -653,15 +653,15 @@ namespace com.obvovio.droid.agent
         {
             // The slip destination comes from the first detail and is applied to every detail of
             // the response.
-            if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Impressora)
+            if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Impressao)
             {
                 await Imprimirw(act, rs, reimprimindo, "");
             }
-            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.ImagemPNG)
+            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoImagem)
             {
                 await CompartilharImagem(act, rs, reimprimindo, "");
             }
-            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilharLink)
+            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoLink)
             {
                 await Aposta.CompartilharLinkx(act, rs.Detalhes.Select(e => e.ApostaId).ToList(), "Super5\n" + string.Join("", rs.Detalhes.Select(e => "Extração em " + e.ExtracaoData.ToString("dd/MM HH:mm") + "\n " + e.UrlConsulta + "\n\n").ToList()), reimprimindo, "");
             }

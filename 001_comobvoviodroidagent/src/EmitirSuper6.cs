@@ -473,7 +473,7 @@ namespace com.obvovio.droid.agent
 
         public void SolicitarConfirmacaox(GActivity act)
         {
-            Aposta.SolicitarConfirmacaox(BelroVan.Pcl.Dto.TipoAposta.ENTipo.SENINHA, act,
+            Aposta.SolicitarConfirmacaox(BelroVan.Pcl.Dto.TipoAposta.ENTipo.S6, act,
                 GetResumo(),
                 VlApostaBruta,
                 Contexto.Ctx.PadraoAgenteLogado.TabelaSeninha.VlApostaAConfirmar,
@@ -500,13 +500,13 @@ namespace com.obvovio.droid.agent
                 EmitirSeninhaReq Req = new EmitirSeninhaReq();
                 Req.Origem = Origem;
 
-                if (Contexto.Ctx.ModoOperacao == ENModoOperacao.TREINAMENTO)
+                if (Contexto.Ctx.ModoOperacao == ENModoOperacao.Treinamento)
                 {
                     GToast.Show("Aposta Em MODO TREINAMENTO",false);
                 }
 
 
-                if (cfgconf.DestinoSlip == Aposta.ENDestinoSlip.IMPRESSORATERMICA)
+                if (cfgconf.DestinoSlip == Aposta.ENDestinoSlip.Impressao)
                 {
                      GToast.Show("Testando Impressora...", true);
                     // The thermal printer is tested before the bet is sent, so a disconnected
@@ -518,7 +518,7 @@ namespace com.obvovio.droid.agent
                 }
                 else
                 {
-                    Req.ModeloImpressora = ENModelo.IMPRESSORAPC;
+                    Req.ModeloImpressora = ENModelo.Nenhuma;
                 }
 
 
@@ -530,7 +530,7 @@ namespace com.obvovio.droid.agent
                 Req.UsuarioId = Contexto.Ctx.AuthResp.Identidade.UsuarioId;
                 Req.Observacao = "";
                 Req.ModoOperacao = Contexto.Ctx.ModoOperacao;
-                Req.TipoApostaId = BelroVan.Pcl.Dto.TipoAposta.ENTipo.SENINHA;
+                Req.TipoApostaId = BelroVan.Pcl.Dto.TipoAposta.ENTipo.S6;
                 Req.DestinoSlip = cfgconf.DestinoSlip;
                 if (Super6Act != null)
                 {
@@ -574,7 +574,7 @@ namespace com.obvovio.droid.agent
                 // does not reject its own client profile.
                 if (Req.Referencia.Contains("...") && referenciarecuperada != Req.Referencia)
                 {
-                    var e = await Aposta.ReferenciaExiste(Req.Referencia, BelroVan.Pcl.Dto.TipoAposta.ENTipo.SENINHA);
+                    var e = await Aposta.ReferenciaExiste(Req.Referencia, BelroVan.Pcl.Dto.TipoAposta.ENTipo.S6);
 
                     if (e == true)
                     {
@@ -762,15 +762,15 @@ namespace com.obvovio.droid.agent
         public static async Task DirecionarSlip(GActivity act, EmitirSeninhaResp rs,bool reimprimindo,string motivo)
         {
 
-            if (rs.Detalhes[0].DestinoSlip == Aposta.ENDestinoSlip.IMPRESSORATERMICA)
+            if (rs.Detalhes[0].DestinoSlip == Aposta.ENDestinoSlip.Impressao)
             {
                 await Imprimir(act, rs, reimprimindo, "");
             }
-            else if (rs.Detalhes[0].DestinoSlip == Aposta.ENDestinoSlip.SHARE_IMAGE)
+            else if (rs.Detalhes[0].DestinoSlip == Aposta.ENDestinoSlip.CompartilhamentoImagem)
             {
                 await CompartilharImagem(act, rs, reimprimindo,"");
             }
-            else if (rs.Detalhes[0].DestinoSlip == Aposta.ENDestinoSlip.SHARE_LINK)
+            else if (rs.Detalhes[0].DestinoSlip == Aposta.ENDestinoSlip.CompartilhamentoLink)
             {
                 await Aposta.CompartilharLinkx(act, 
                     rs.Detalhes.Select(e => e.ApostaId).ToList(),

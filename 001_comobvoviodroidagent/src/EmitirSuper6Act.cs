@@ -1,3 +1,4 @@
+using System;
 using Android.App;
 using Android.Content.PM;
 using Android.OS;
@@ -56,7 +57,8 @@ namespace com.obvovio.droid.agent
 		{
 			llsurpresinhas.Visibility = ViewStates.Gone;
 			Aposta = new EmitirSuper6(this);
-			DezenasAdp.NotifyDataSetChanged();
+			NotificarAdapters();
+			FaixasAdp.NotifyDataSetChanged();
 		}
 
 		public static void SolicitarReimpressao(GActivity act)

@@ -492,7 +492,7 @@ namespace com.obvovio.droid.agent
         #region SolicitarConfirmacaox
         public void SolicitarConfirmacaox(GActivity act)
         {
-            Aposta.SolicitarConfirmacaox(BelroVan.Pcl.Dto.TipoAposta.ENTipo.SuperManiaWorkForce, act, GetResumo(), VlApostaBruta, Contexto.Ctx.PadraoAgenteLogado.TabelaSuperMania.VlApostaAConfirmar, async c =>
+            Aposta.SolicitarConfirmacaox(BelroVan.Pcl.Dto.TipoAposta.ENTipo.SM, act, GetResumo(), VlApostaBruta, Contexto.Ctx.PadraoAgenteLogado.TabelaSuperMania.VlApostaAConfirmar, async c =>
             {
                 await EnviarRequisicao(act, c, false);
             }, "Enviando a Aposta");
@@ -522,7 +522,7 @@ namespace com.obvovio.droid.agent
                 {
                     GToast.Show("Aposta Em MODO TREINAMENTO", false);
                 }
-                if (cfgconf.DestinoSlip == ENDestinoSlip.Impressora)
+                if (cfgconf.DestinoSlip == ENDestinoSlip.Impressao)
                 {
                     GToast.Show("Testando Impressora...", true);
                     await GPrinter.Criar("").TesteConexaoz();
@@ -530,7 +530,7 @@ namespace com.obvovio.droid.agent
                 }
                 else
                 {
-                    Req.ModeloImpressora = ENModelo.Generica;
+                    Req.ModeloImpressora = ENModelo.Nenhuma;
                 }
                 Req.Localizacao = Utils.CriarLocalizacao();
                 Req.ClienteId = 0;
@@ -539,7 +539,7 @@ namespace com.obvovio.droid.agent
                 Req.UsuarioId = Contexto.Ctx.AuthResp.Identidade.UsuarioId;
                 Req.Observacao = "";
                 Req.ModoOperacao = Contexto.Ctx.ModoOperacao;
-                Req.TipoApostaId = BelroVan.Pcl.Dto.TipoAposta.ENTipo.SuperManiaWorkForce;
+                Req.TipoApostaId = BelroVan.Pcl.Dto.TipoAposta.ENTipo.SM;
                 Req.DestinoSlip = cfgconf.DestinoSlip;
                 if (SuperManiaAct != null)
                 {
@@ -572,7 +572,7 @@ namespace com.obvovio.droid.agent
                 // from the one recovered in Recuperar.
                 if (Req.Referencia.Contains("...") && referenciarecuperada != Req.Referencia)
                 {
-                    if (await Aposta.ReferenciaExiste(Req.Referencia, BelroVan.Pcl.Dto.TipoAposta.ENTipo.SuperManiaWorkForce))
+                    if (await Aposta.ReferenciaExiste(Req.Referencia, BelroVan.Pcl.Dto.TipoAposta.ENTipo.SM))
                     {
                         throw new Exception("Cliente...Perfil Já Existe!!!");
                     }
@@ -724,15 +724,15 @@ namespace com.obvovio.droid.agent
         /// </summary>
         public static async System.Threading.Tasks.Task DirecionarSlip(GActivity act, EmitirSuperManiaResp rs, bool reimprimindo, string motivo)
         {
-            if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Impressora)
+            if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Impressao)
             {
                 await Imprimir(act, rs, reimprimindo, "");
             }
-            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilharImagem)
+            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoImagem)
             {
                 await CompartilharImagem(act, rs, reimprimindo, "");
             }
-            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilharLink)
+            else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoLink)
             {
                 // One link message lists each draw's time and query URL.
                 await Aposta.CompartilharLinkx(act, rs.Detalhes.Select(e => e.ApostaId).ToList(), "Super Mania" + "\n" + string.Join("", rs.Detalhes.Select(e => "Extração em " + e.ExtracaoData.ToString("dd/MM HH:mm") + "\n " + e.UrlConsulta + "\n\n").ToList()), reimprimindo);

@@ -273,7 +273,7 @@ namespace com.obvovio.droid.agent
         
         public void SolicitarConfirmacaox(GActivity act)
         {
-            Aposta.SolicitarConfirmacaox(TipoAposta.ENTipo.SuperRifa, act, GetResumo(), VlApostaBruta, 0, async (c) =>
+            Aposta.SolicitarConfirmacaox(TipoAposta.ENTipo.SR, act, GetResumo(), VlApostaBruta, 0, async (c) =>
             {
                 await EnviarRequisicao(act, c, false);
             }, "Enviando a Aposta");
@@ -291,7 +291,7 @@ namespace com.obvovio.droid.agent
                 Req.Origem = Origem;
                 if(Contexto.Ctx.ModoOperacao ==ENModoOperacao.Treinamento)
                     GToast.Show("Aposta Em MODO TREINAMENTO",false);
-                if (cfgconf.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.Impresso)
+                if (cfgconf.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.Impressao)
                 {
                     GToast.Show("Testando Impressora...");
                     await GPrinter.Criar("").TesteConexaoz();
@@ -311,7 +311,7 @@ namespace com.obvovio.droid.agent
                 Req.UsuarioId = Contexto.Ctx.AuthResp.Identidade.UsuarioId;
                 Req.Observacao = "";
                 Req.ModoOperacao = Contexto.Ctx.ModoOperacao;
-                Req.TipoApostaId = TipoAposta.ENTipo.SuperRifa;
+                Req.TipoApostaId = TipoAposta.ENTipo.SR;
                 Req.DestinoSlip = cfgconf.DestinoSlip;
                 if (SuperRifaAct != null)
                     Req.Referencia = SuperRifaAct.tvcliente.Text;
@@ -335,7 +335,7 @@ namespace com.obvovio.droid.agent
                 // the one recovered, so a recovered bet can be resent under its own reference.
                 if (Req.Referencia.Contains("...") && referenciarecuperada != Req.Referencia)
                 {
-                    if (await Aposta.ReferenciaExiste(Req.Referencia, TipoAposta.ENTipo.SuperRifa))
+                    if (await Aposta.ReferenciaExiste(Req.Referencia, TipoAposta.ENTipo.SR))
                         throw new Exception("Cliente...Perfil Já Existe!!!");
                 }
 
@@ -494,7 +494,7 @@ namespace com.obvovio.droid.agent
         public static async Task DirecionarSlip(GActivity act, EmitirSuperRifaResp rs, Boolean reimprimindo, string motivo)
         {
             // The destination is read from the first detail only, and applies to every detail.
-            if (rs.Detalhes[0].DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.Impresso)
+            if (rs.Detalhes[0].DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.Impressao)
             {
                 await Imprimir(act, rs, reimprimindo, "");
             }

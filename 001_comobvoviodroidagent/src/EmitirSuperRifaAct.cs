@@ -156,7 +156,7 @@ namespace com.obvovio.droid.agent
 				{
 					// Passes the client text so the recovered bet can be matched to the client
 					// shown.
-					com.obvovio.droid.agent.Aposta.RecuperarAposta(this, TipoAposta.ENTipo.SUPERRIFA, this.tvcliente.Text);
+					com.obvovio.droid.agent.Aposta.RecuperarAposta(this, TipoAposta.ENTipo.SR, this.tvcliente.Text);
 				};
 
 
@@ -264,7 +264,7 @@ namespace com.obvovio.droid.agent
 			}, null, true, ""));
 			lstmenu.Add(new GDispatcher(ENCategoriaMenu.Funcionalidade, "Consultar Resultados", Resource.Drawable.ic_chart_arc_24_white, "CONSULTARESULTADOS_WF", () =>
 			{
-				Resultado.ConsultarResultadosGeral(this, TipoAposta.ENTipo.SUPERRIFA);
+				Resultado.ConsultarResultadosGeral(this, TipoAposta.ENTipo.SR);
 				return;
 			}, null, false, ""));
 

@@ -332,7 +332,7 @@ namespace com.obvovio.droid.agent
         }
 		public void SolicitarConfirmacaox(GActivity act)
 		{
-			Aposta.SolicitarConfirmacaox(TipoAposta.ENTipo.TimeCerto, act, GetResumo(), VlApostaBruta, Contexto.Ctx.PadraoAgenteLogado.TabelaTimeCerto.VlApostaAConfirmar, async c =>
+			Aposta.SolicitarConfirmacaox(TipoAposta.ENTipo.TC, act, GetResumo(), VlApostaBruta, Contexto.Ctx.PadraoAgenteLogado.TabelaTimeCerto.VlApostaAConfirmar, async c =>
 			{
 				await EnviarRequisicao(act, c, false);
 			}, "Enviando a Aposta");
@@ -355,7 +355,7 @@ namespace com.obvovio.droid.agent
 					GToast.Show("Aposta Em MODO TREINAMENTO", false);
 				}
 
-				if (cfgconf.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.Impressora)
+				if (cfgconf.DestinoSlip == BelroVan.Pcl.Dto.Aposta.ENDestinoSlip.Impressao)
 				{
 					GToast.Show("Testando Impressora...", true);
 					await GPrinter.Criar("").TesteConexaoz();
@@ -372,7 +372,7 @@ namespace com.obvovio.droid.agent
 				Req.UsuarioId = Contexto.Ctx.AuthResp.Identidade.UsuarioId;
 				Req.Observacao = "";
 				Req.ModoOperacao = Contexto.Ctx.ModoOperacao;
-				Req.TipoApostaId = TipoAposta.ENTipo.TimeCerto;
+				Req.TipoApostaId = TipoAposta.ENTipo.TC;
 				Req.DestinoSlip = cfgconf.DestinoSlip;
 				if (TimeCertoAct != null)
 				{
@@ -540,15 +540,15 @@ namespace com.obvovio.droid.agent
 		}
 		public static async Task DirecionarSlip(GActivity act, EmitirTimeCertoResp rs, bool reimprimindo, string motivo)
 		{
-			if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Impressora)
+			if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Impressao)
 			{
 				await Imprimir(act, rs, reimprimindo, "");
 			}
-			else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Image)
+			else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoImagem)
 			{
 				await CompartilharImagem(act, rs, reimprimindo, "");
 			}
-			else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.Link)
+			else if (rs.Detalhes[0].DestinoSlip == ENDestinoSlip.CompartilhamentoLink)
 			{
 				// Builds one share text that lists every draw's date and consultation URL.
 				await Aposta.CompartilharLinkx(act, rs.Detalhes.Select(e => e.ApostaId).ToList(), "Time Certo do Zenvivik\n" + string.Join("",rs.Detalhes.Select(e => "Extração em " + e.ExtracaoData.ToString("dd/MM HH:mm") + "\n " + e.UrlConsulta + "\n\n").ToList()), reimprimindo, "");

@@ -545,7 +545,7 @@ namespace com.obvovio.droid.agent
 
             disps.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Consultar Resultados", Resource.Drawable.consultar24, "CONSULTARESULTADOS_WF", () =>
             {
-                Resultado.ConsultarResultadosGeral(this, BelroVan.Pcl.Dto.TipoAposta.ENTipo.TIMECERTO);
+                Resultado.ConsultarResultadosGeral(this, BelroVan.Pcl.Dto.TipoAposta.ENTipo.TC);
             }, null, false));
 
             Contexto.Ctx.AddComumRightMenu(this, disps);
@@ -615,7 +615,7 @@ namespace com.obvovio.droid.agent
                 // The same configured list feeds both grids. LIGA entries go to the leagues grid
                 // and TIME entries to the clubs grid. Without an agent or an auth response, the
                 // list stays empty.
-                Itens = Contexto.Ctx.AuthResp.ConfigsComum.ClubesTipoCerto.Where(x=>(x.TipoDezena == ClubeTimeCerto.ENTipoDezena.LIGA && ligas) || (x.TipoDezena == ClubeTimeCerto.ENTipoDezena.TIME && !ligas)).ToList();
+                Itens = Contexto.Ctx.AuthResp.ConfigsComum.ClubesTipoCerto.Where(x=>(x.TipoDezena == ClubeTimeCerto.ENTipoDezena.Liga && ligas) || (x.TipoDezena == ClubeTimeCerto.ENTipoDezena.Clube && !ligas)).ToList();
             }
 
 

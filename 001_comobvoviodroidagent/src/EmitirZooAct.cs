@@ -152,7 +152,7 @@ namespace com.obvovio.droid.agent
                 sloc = "a13";
                 this.ivrecuperarx.Click += delegate
                 {
-                    com.obvovio.droid.agent.Aposta.RecuperarAposta(this, TipoAposta.ENTipo.zoo, this.tvcliente.Text);
+                    com.obvovio.droid.agent.Aposta.RecuperarAposta(this, TipoAposta.ENTipo.JB, this.tvcliente.Text);
                 };
 
                 sloc = "a14";
@@ -395,7 +395,7 @@ namespace com.obvovio.droid.agent
 
             rmenu.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Consultar Resultados", Resource.Drawable.frresultadoofif, "CONSULTARESULTADOS_WF", () =>
             {
-                  Resultado.ConsultarResultadosGeral(this, BelroVan.Pcl.Dto.TipoAposta.ENTipo.zoo);
+                  Resultado.ConsultarResultadosGeral(this, BelroVan.Pcl.Dto.TipoAposta.ENTipo.JB);
             }, null));
 
             Contexto.Ctx.AddComumRightMenu(this, rmenu);
@@ -586,7 +586,7 @@ namespace com.obvovio.droid.agent
 
 
                 //labels pules de quina, quadra e terno
-                if (det.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.OPulesDeTerno_quina_quadra)
+                if (det.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.QUIG)
                 {
                     // For this bet type the total is hidden. Instead, each part with a value above
                     // zero is shown on its own row, and parts at zero stay hidden.

@@ -58,7 +58,7 @@ namespace com.obvovio.droid.agent
 
             // This appends the "|VV|" marker for type _12 only when it is absent, so it is never
             // duplicated.
-            if (x.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo._12 && x.Complemento.IndexOf("|VV|") == -1)
+            if (x.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.P && x.Complemento.IndexOf("|VV|") == -1)
             {
                 x.Complemento += "|VV|";
             }
@@ -147,7 +147,7 @@ namespace com.obvovio.droid.agent
         {
             // Type _21 is allowed only on draws whose Tg tag contains "#mp#". The match ignores
             // case.
-            if (this.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo._21)
+            if (this.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.MP)
             {
                 if (!ext.Tg.ToLower().Contains("#mp#"))
                     return "Extração " + ext.No + " " + ext.DL.ToString("dd/MM HH:mm") + " não permite Milhar Pop";
@@ -428,171 +428,171 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
             List<ModalidadeZoo.ENModalidadeZoo> ret = new List<ModalidadeZoo.ENModalidadeZoo>();
             switch (v)
             {
-                case ModalidadeZoo.ENModalidadeZoo._1:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._1);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._2);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._4);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._5);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._6);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._7);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._8);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._13);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._14);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._19);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._21);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._24);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._25);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._10);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._9);
+                case ModalidadeZoo.ENModalidadeZoo.M:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.M);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MM);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.C);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.CC);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MC);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MMCC);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.U);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DZ);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DDZ);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MCD);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MP);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MD);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.CD);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DG);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.G);
 
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._2:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._2);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._5);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._7);
+                case ModalidadeZoo.ENModalidadeZoo.MM:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MM);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.CC);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MMCC);
 
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._3:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._3);
+                case ModalidadeZoo.ENModalidadeZoo.SM:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.SM);
 
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._4:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._4);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._5);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._8);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._13);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._25);
-                     ret.Add(ModalidadeZoo.ENModalidadeZoo._9);
+                case ModalidadeZoo.ENModalidadeZoo.C:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.C);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.CC);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.U);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DZ);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.CD);
+                     ret.Add(ModalidadeZoo.ENModalidadeZoo.G);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._5:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._5);
+                case ModalidadeZoo.ENModalidadeZoo.CC:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.CC);
 
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._6:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._1);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._2);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._4);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._5);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._6);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._7);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._8);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._13);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._14);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._19);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._24);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._25);
+                case ModalidadeZoo.ENModalidadeZoo.MC:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.M);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MM);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.C);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.CC);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MC);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MMCC);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.U);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DZ);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DDZ);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MCD);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MD);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.CD);
                     break;
 
-                case ModalidadeZoo.ENModalidadeZoo._7:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._2);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._5);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._7);
+                case ModalidadeZoo.ENModalidadeZoo.MMCC:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MM);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.CC);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MMCC);
 
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._8:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._8);
+                case ModalidadeZoo.ENModalidadeZoo.U:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.U);
 
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._9:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._9);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._13);
+                case ModalidadeZoo.ENModalidadeZoo.G:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.G);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DZ);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._10:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._9);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._10);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._17);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._12);
+                case ModalidadeZoo.ENModalidadeZoo.DG:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.G);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DG);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DGC);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.P);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._11:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._9);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._10);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._11);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._18);
+                case ModalidadeZoo.ENModalidadeZoo.TG:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.G);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DG);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.TG);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.TGC);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._12:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._9);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._10);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._12);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._17);
-                    break;
-
-                case ModalidadeZoo.ENModalidadeZoo._13:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._13);
-
-                    break;
-                case ModalidadeZoo.ENModalidadeZoo._14:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._1);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._6);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._8);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._13);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._14);
-
-                    break;
-                case ModalidadeZoo.ENModalidadeZoo._15:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._13);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._14);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._15);
-
-                    break;
-                case ModalidadeZoo.ENModalidadeZoo._17:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._17);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._10);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._12);
+                case ModalidadeZoo.ENModalidadeZoo.P:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.G);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DG);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.P);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DGC);
                     break;
 
-                case ModalidadeZoo.ENModalidadeZoo._18:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._18);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._11);
+                case ModalidadeZoo.ENModalidadeZoo.DZ:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DZ);
+
+                    break;
+                case ModalidadeZoo.ENModalidadeZoo.DDZ:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.M);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MC);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.U);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DZ);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DDZ);
+
+                    break;
+                case ModalidadeZoo.ENModalidadeZoo.TDZ:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DZ);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DDZ);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.TDZ);
+
+                    break;
+                case ModalidadeZoo.ENModalidadeZoo.DGC:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DGC);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DG);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.P);
                     break;
 
-                case ModalidadeZoo.ENModalidadeZoo._19:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._1);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._2);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._4);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._5);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._6);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._7);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._8);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._13);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._14);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._19);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._24);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._25);
+                case ModalidadeZoo.ENModalidadeZoo.TGC:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.TGC);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.TG);
                     break;
 
-                case ModalidadeZoo.ENModalidadeZoo._21:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._1);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._2);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._4);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._5);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._6);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._7);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._8);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._13);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._14);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._19);
+                case ModalidadeZoo.ENModalidadeZoo.MCD:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.M);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MM);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.C);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.CC);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MC);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MMCC);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.U);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DZ);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DDZ);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MCD);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MD);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.CD);
+                    break;
+
+                case ModalidadeZoo.ENModalidadeZoo.MP:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.M);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MM);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.C);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.CC);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MC);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MMCC);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.U);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DZ);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DDZ);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MCD);
        
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._24:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._1);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._4);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._8);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._13);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._19);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._24);
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._25);
+                case ModalidadeZoo.ENModalidadeZoo.MD:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.M);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.C);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.U);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DZ);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MCD);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.MD);
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.CD);
                     break;
 
-                case ModalidadeZoo.ENModalidadeZoo._22:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._22);
+                case ModalidadeZoo.ENModalidadeZoo.DZDZ:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.DZDZ);
                     break;
 
-                case ModalidadeZoo.ENModalidadeZoo._27:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._9);
+                case ModalidadeZoo.ENModalidadeZoo.QUAG:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.G);
 
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._28:
-                    ret.Add(ModalidadeZoo.ENModalidadeZoo._9);
+                case ModalidadeZoo.ENModalidadeZoo.QUIG:
+                    ret.Add(ModalidadeZoo.ENModalidadeZoo.G);
 
                     break;
             }
@@ -611,21 +611,21 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
             // Destinations a case does not handle leave preenchido false.
             switch (m1)
             {
-                case ModalidadeZoo.ENModalidadeZoo._1:
-                    if (m2 == ModalidadeZoo.ENModalidadeZoo._1 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._2 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._6 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._7 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._19 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._21 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._24)
+                case ModalidadeZoo.ENModalidadeZoo.M:
+                    if (m2 == ModalidadeZoo.ENModalidadeZoo.M ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.MM ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.MC ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.MMCC ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.MCD ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.MP ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.MD)
                     {
                         Selecao = vale.Selecao;
                         preenchido = true;
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._4 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._5 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._25)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.C ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.CC ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.CD)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -642,7 +642,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         Selecao = ModalidadeZoo.GetSelecao2String(ret);
                         preenchido = true;
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._8)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.U)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -658,7 +658,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
 
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._13)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.DZ)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -675,7 +675,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
 
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._14)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.DDZ)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -693,7 +693,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
 
                         preenchido = true;
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._10)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.DG)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -711,7 +711,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
 
                         preenchido = true;
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._9)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.G)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -730,33 +730,33 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                     }
 
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._2:
+                case ModalidadeZoo.ENModalidadeZoo.MM:
                     switch (m2)
                     {
-                        case ModalidadeZoo.ENModalidadeZoo._2:
-                        case ModalidadeZoo.ENModalidadeZoo._7:
-                        case ModalidadeZoo.ENModalidadeZoo._5:
+                        case ModalidadeZoo.ENModalidadeZoo.MM:
+                        case ModalidadeZoo.ENModalidadeZoo.MMCC:
+                        case ModalidadeZoo.ENModalidadeZoo.CC:
                             Selecao = vale.Selecao;
                             preenchido = true;
                             break;
                     }
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._3:
-                    if (m2 == ModalidadeZoo.ENModalidadeZoo._3)
+                case ModalidadeZoo.ENModalidadeZoo.SM:
+                    if (m2 == ModalidadeZoo.ENModalidadeZoo.SM)
                     {
                         Selecao = vale.Selecao;
                         preenchido = true;
                     }
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._4:
-                    if (m2 == ModalidadeZoo.ENModalidadeZoo._4 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._5 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._25)
+                case ModalidadeZoo.ENModalidadeZoo.C:
+                    if (m2 == ModalidadeZoo.ENModalidadeZoo.C ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.CC ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.CD)
                     {
                         Selecao = vale.Selecao;
                         preenchido = true;
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._8)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.U)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -770,7 +770,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         Selecao = ModalidadeZoo.GetSelecao2String(ret);
                         preenchido = true;
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._13)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.DZ)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -785,7 +785,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
 
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._9)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.G)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -800,27 +800,27 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
                     }
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._5:
-                    if (m2 == ModalidadeZoo.ENModalidadeZoo._5)
+                case ModalidadeZoo.ENModalidadeZoo.CC:
+                    if (m2 == ModalidadeZoo.ENModalidadeZoo.CC)
                     {
                         Selecao = vale.Selecao;
                         preenchido = true;
                     }
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._6:
-                    if (m2 == ModalidadeZoo.ENModalidadeZoo._1 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._2 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._6 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._7 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._19 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._5 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._24)
+                case ModalidadeZoo.ENModalidadeZoo.MC:
+                    if (m2 == ModalidadeZoo.ENModalidadeZoo.M ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.MM ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.MC ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.MMCC ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.MCD ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.CC ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.MD)
                     {
                         Selecao = vale.Selecao;
                         preenchido = true;
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._4 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._25)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.C ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.CD)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -835,7 +835,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
 
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._8)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.U)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -850,7 +850,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
 
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._13)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.DZ)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -865,7 +865,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
 
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._14)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.DDZ)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -883,31 +883,31 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                     }
        
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._7:
+                case ModalidadeZoo.ENModalidadeZoo.MMCC:
                     switch (m2)
                     {
-                        case ModalidadeZoo.ENModalidadeZoo._2:
-                        case ModalidadeZoo.ENModalidadeZoo._7:
-                        case ModalidadeZoo.ENModalidadeZoo._5:
+                        case ModalidadeZoo.ENModalidadeZoo.MM:
+                        case ModalidadeZoo.ENModalidadeZoo.MMCC:
+                        case ModalidadeZoo.ENModalidadeZoo.CC:
                             Selecao = vale.Selecao;
                             preenchido = true;
                             break;
                     }
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._8:
-                    if (m2 == ModalidadeZoo.ENModalidadeZoo._8)
+                case ModalidadeZoo.ENModalidadeZoo.U:
+                    if (m2 == ModalidadeZoo.ENModalidadeZoo.U)
                     {
                         Selecao = vale.Selecao;
                         preenchido = true;
                     }
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._9:
-                    if (m2 == ModalidadeZoo.ENModalidadeZoo._9)
+                case ModalidadeZoo.ENModalidadeZoo.G:
+                    if (m2 == ModalidadeZoo.ENModalidadeZoo.G)
                     {
                         Selecao = vale.Selecao;
                         preenchido = true;
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._13)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.DZ)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var g in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -929,8 +929,8 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
                     }
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._10:
-                    if (m2 == ModalidadeZoo.ENModalidadeZoo._9)
+                case ModalidadeZoo.ENModalidadeZoo.DG:
+                    if (m2 == ModalidadeZoo.ENModalidadeZoo.G)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var g in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -948,12 +948,12 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
 
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._10)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.DG)
                     {
                         Selecao = vale.Selecao;
                         preenchido = true;
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._17)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.DGC)
                     {
                         // SubSelecao is copied along with the numbers so that the per-selection
                         // count matches the copied data rather than the destination default.
@@ -961,7 +961,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         Selecao = vale.Selecao;
                         preenchido = true;
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._12)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.P)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var g in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -987,8 +987,8 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
 
                     }
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._11:
-                    if (m2 == ModalidadeZoo.ENModalidadeZoo._9)
+                case ModalidadeZoo.ENModalidadeZoo.TG:
+                    if (m2 == ModalidadeZoo.ENModalidadeZoo.G)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var g in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -1002,7 +1002,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         Selecao = ModalidadeZoo.GetSelecao2String(ret);
                         preenchido = true;
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._10)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.DG)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var g in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -1024,21 +1024,21 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
 
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._11)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.TG)
                     {
                         Selecao = vale.Selecao;
                         preenchido = true;
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._18)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.TGC)
                     {
                         Selecao = vale.Selecao;
                         preenchido = true;
                     }
 
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._12:
+                case ModalidadeZoo.ENModalidadeZoo.P:
 
-                    if (m2 == ModalidadeZoo.ENModalidadeZoo._9)
+                    if (m2 == ModalidadeZoo.ENModalidadeZoo.G)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var g in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -1055,32 +1055,32 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
 
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._10)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.DG)
                     {
                         Selecao = vale.Selecao;
                         preenchido = true;
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._12)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.P)
                     {
                         Selecao = vale.Selecao;
                         preenchido = true;
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._17)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.DGC)
                     {
                             Selecao = vale.Selecao;
                             preenchido = true;
                     }
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._13:
-                    if (m2 == ModalidadeZoo.ENModalidadeZoo._13)
+                case ModalidadeZoo.ENModalidadeZoo.DZ:
+                    if (m2 == ModalidadeZoo.ENModalidadeZoo.DZ)
                     {
                         Selecao = vale.Selecao;
                         preenchido = true;
                     }
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._14:
-                    if (m2 == ModalidadeZoo.ENModalidadeZoo._1 ||
-                           m2 == ModalidadeZoo.ENModalidadeZoo._6)
+                case ModalidadeZoo.ENModalidadeZoo.DDZ:
+                    if (m2 == ModalidadeZoo.ENModalidadeZoo.M ||
+                           m2 == ModalidadeZoo.ENModalidadeZoo.MC)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -1094,7 +1094,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         Selecao = ModalidadeZoo.GetSelecao2String(ret);
                         preenchido = true;
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._8)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.U)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var g in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -1109,7 +1109,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
 
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._13)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.DZ)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var g in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -1123,16 +1123,16 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         Selecao = ModalidadeZoo.GetSelecao2String(ret);
                         preenchido = true;
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._14)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.DDZ)
                     {
                         SubSelecao = vale.SubSelecao;
                         Selecao = vale.Selecao;
                         preenchido = true;
                     }
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._15:
+                case ModalidadeZoo.ENModalidadeZoo.TDZ:
                  
-                    if (m2 == ModalidadeZoo.ENModalidadeZoo._13)
+                    if (m2 == ModalidadeZoo.ENModalidadeZoo.DZ)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var g in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -1147,7 +1147,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
 
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._14)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.DDZ)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -1170,26 +1170,26 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
 
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._15)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.TDZ)
                     {
                         SubSelecao = vale.SubSelecao;
                         Selecao = vale.Selecao;
                         preenchido = true;
                     }
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._17:
-                    if (m2 == ModalidadeZoo.ENModalidadeZoo._17)
+                case ModalidadeZoo.ENModalidadeZoo.DGC:
+                    if (m2 == ModalidadeZoo.ENModalidadeZoo.DGC)
                     {
                         Selecao = vale.Selecao;
                         preenchido = true;
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._10)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.DG)
                     {
                         SubSelecao = vale.SubSelecao;
                         Selecao = vale.Selecao;
                         preenchido = true;
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._12)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.P)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         // This parses the raw string directly instead of using GetString2Selecao.
@@ -1210,15 +1210,15 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
                     }
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._18:
-                    if (m2 == ModalidadeZoo.ENModalidadeZoo._18)
+                case ModalidadeZoo.ENModalidadeZoo.TGC:
+                    if (m2 == ModalidadeZoo.ENModalidadeZoo.TGC)
                     {
                         Selecao = vale.Selecao;
                         preenchido = true;
                     }
                     // This is not chained with else, but m2 cannot match both tests, so at most
                     // one branch runs.
-                    if (m2 == ModalidadeZoo.ENModalidadeZoo._11)
+                    if (m2 == ModalidadeZoo.ENModalidadeZoo.TG)
                     {
                         SubSelecao = vale.SubSelecao;
                         Selecao = vale.Selecao;
@@ -1226,20 +1226,20 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                     }
                     break;
 
-                case ModalidadeZoo.ENModalidadeZoo._19:
-                    if (m2 == ModalidadeZoo.ENModalidadeZoo._1 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._2 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._6 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._7 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._19 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._5 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._24)
+                case ModalidadeZoo.ENModalidadeZoo.MCD:
+                    if (m2 == ModalidadeZoo.ENModalidadeZoo.M ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.MM ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.MC ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.MMCC ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.MCD ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.CC ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.MD)
                     {
                         Selecao = vale.Selecao;
                         preenchido = true;
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._4 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._25)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.C ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.CD)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -1253,7 +1253,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         Selecao = ModalidadeZoo.GetSelecao2String(ret);
                         preenchido = true;
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._8)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.U)
                     {
                         List<List<string>> ret = new List<List<string>>();
 
@@ -1269,7 +1269,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
 
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._13)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.DZ)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -1284,7 +1284,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
 
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._14)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.DDZ)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -1302,18 +1302,18 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                     }
                     break;
 
-                case ModalidadeZoo.ENModalidadeZoo._21:
-                    if (m2 == ModalidadeZoo.ENModalidadeZoo._1 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._2 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._6 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._7 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._19)
+                case ModalidadeZoo.ENModalidadeZoo.MP:
+                    if (m2 == ModalidadeZoo.ENModalidadeZoo.M ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.MM ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.MC ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.MMCC ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.MCD)
                     {
                         Selecao = vale.Selecao;
                         preenchido = true;
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._4 ||
-                        m2 == ModalidadeZoo.ENModalidadeZoo._5)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.C ||
+                        m2 == ModalidadeZoo.ENModalidadeZoo.CC)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -1328,7 +1328,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
 
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._8)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.U)
                     {
                         List<List<string>> ret = new List<List<string>>();
 
@@ -1344,7 +1344,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
 
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._13)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.DZ)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -1359,7 +1359,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
 
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._14)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.DDZ)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -1376,13 +1376,13 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
                     }
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._24:
-                    if (m2 == ModalidadeZoo.ENModalidadeZoo._1 || m2 == ModalidadeZoo.ENModalidadeZoo._19 || m2 == ModalidadeZoo.ENModalidadeZoo._24)
+                case ModalidadeZoo.ENModalidadeZoo.MD:
+                    if (m2 == ModalidadeZoo.ENModalidadeZoo.M || m2 == ModalidadeZoo.ENModalidadeZoo.MCD || m2 == ModalidadeZoo.ENModalidadeZoo.MD)
                     {
                         Selecao = vale.Selecao;
                         preenchido = true;
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._4 || m2 == ModalidadeZoo.ENModalidadeZoo._25)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.C || m2 == ModalidadeZoo.ENModalidadeZoo.CD)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -1397,7 +1397,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
 
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._8)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.U)
                     {
                         List<List<string>> ret = new List<List<string>>();
 
@@ -1413,7 +1413,7 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                         preenchido = true;
 
                     }
-                    else if (m2 == ModalidadeZoo.ENModalidadeZoo._13)
+                    else if (m2 == ModalidadeZoo.ENModalidadeZoo.DZ)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var x in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -1430,8 +1430,8 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                     }
                     break;
                    
-                case ModalidadeZoo.ENModalidadeZoo._22:
-                    if (m2 == ModalidadeZoo.ENModalidadeZoo._22)
+                case ModalidadeZoo.ENModalidadeZoo.DZDZ:
+                    if (m2 == ModalidadeZoo.ENModalidadeZoo.DZDZ)
                     {
                         Selecao = vale.Selecao;
                         preenchido = true;
@@ -1440,8 +1440,8 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                     // never runs when the source line is of type _22.
                     return;
 
-                case ModalidadeZoo.ENModalidadeZoo._27:
-                    if (m2 == ModalidadeZoo.ENModalidadeZoo._9)
+                case ModalidadeZoo.ENModalidadeZoo.QUAG:
+                    if (m2 == ModalidadeZoo.ENModalidadeZoo.G)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var g in ModalidadeZoo.GetString2Selecao(vale.Selecao))
@@ -1458,8 +1458,8 @@ public static List<ModalidadeZoo.ENModalidadeZoo> ModalidadesPermitidasParaVale(
                     }
                     break;
 
-                case ModalidadeZoo.ENModalidadeZoo._28:
-                    if (m2 == ModalidadeZoo.ENModalidadeZoo._9)
+                case ModalidadeZoo.ENModalidadeZoo.QUIG:
+                    if (m2 == ModalidadeZoo.ENModalidadeZoo.G)
                     {
                         List<List<string>> ret = new List<List<string>>();
                         foreach (var g in ModalidadeZoo.GetString2Selecao(vale.Selecao))

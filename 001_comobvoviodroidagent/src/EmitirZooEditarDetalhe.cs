@@ -124,150 +124,150 @@ namespace com.obvovio.droid.agent
 
             switch (d.ModalidadeZooId)
             {
-                case ModalidadeZoo.ENModalidadeZoo._1:
+                case ModalidadeZoo.ENModalidadeZoo.M:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._2:
+                case ModalidadeZoo.ENModalidadeZoo.MM:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._3:
+                case ModalidadeZoo.ENModalidadeZoo.SM:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._4:
+                case ModalidadeZoo.ENModalidadeZoo.C:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._5:
+                case ModalidadeZoo.ENModalidadeZoo.CC:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._6:
+                case ModalidadeZoo.ENModalidadeZoo.MC:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._19:
+                case ModalidadeZoo.ENModalidadeZoo.MCD:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._7:
+                case ModalidadeZoo.ENModalidadeZoo.MMCC:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._8:
+                case ModalidadeZoo.ENModalidadeZoo.U:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._9:
+                case ModalidadeZoo.ENModalidadeZoo.G:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._20:
+                case ModalidadeZoo.ENModalidadeZoo.GC:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._10:
+                case ModalidadeZoo.ENModalidadeZoo.DG:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._17:
+                case ModalidadeZoo.ENModalidadeZoo.DGC:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._11:
+                case ModalidadeZoo.ENModalidadeZoo.TG:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._18:
+                case ModalidadeZoo.ENModalidadeZoo.TGC:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._12:
+                case ModalidadeZoo.ENModalidadeZoo.P:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._13:
+                case ModalidadeZoo.ENModalidadeZoo.DZ:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._14:
+                case ModalidadeZoo.ENModalidadeZoo.DDZ:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._15:
+                case ModalidadeZoo.ENModalidadeZoo.TDZ:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
 
 
-                case ModalidadeZoo.ENModalidadeZoo._16:
+                case ModalidadeZoo.ENModalidadeZoo.L:
                     re.Add(ENStep.GetNumerosLoto);
                     re.Add(ENStep.GetValoresLoto);
                     break;
 
-                case ModalidadeZoo.ENModalidadeZoo._21:
+                case ModalidadeZoo.ENModalidadeZoo.MP:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
 
-                case ModalidadeZoo.ENModalidadeZoo._22:
+                case ModalidadeZoo.ENModalidadeZoo.DZDZ:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
 
-                case ModalidadeZoo.ENModalidadeZoo._23:
+                case ModalidadeZoo.ENModalidadeZoo.DDZC:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
 
-                case ModalidadeZoo.ENModalidadeZoo._24:
+                case ModalidadeZoo.ENModalidadeZoo.MD:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
 
-                case ModalidadeZoo.ENModalidadeZoo._25:
+                case ModalidadeZoo.ENModalidadeZoo.CD:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
 
-                case ModalidadeZoo.ENModalidadeZoo._26:
+                case ModalidadeZoo.ENModalidadeZoo.TDZC:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
 
-                case ModalidadeZoo.ENModalidadeZoo._27:
+                case ModalidadeZoo.ENModalidadeZoo.QUAG:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
                     break;
-                case ModalidadeZoo.ENModalidadeZoo._28:
+                case ModalidadeZoo.ENModalidadeZoo.QUIG:
                     re.Add(ENStep.GetCorridas);
                     re.Add(ENStep.GetNumeros);
                     re.Add(ENStep.GetValores);
@@ -545,11 +545,11 @@ namespace com.obvovio.droid.agent
                 switch (detalhe.ModalidadeZooId)
                 {
 
-                    case ModalidadeZoo.ENModalidadeZoo._4:
+                    case ModalidadeZoo.ENModalidadeZoo.C:
                         btlm.Visibility = ViewStates.Gone;
                         btlt.Visibility = ViewStates.Gone;
                         break;
-                    case ModalidadeZoo.ENModalidadeZoo._12:
+                    case ModalidadeZoo.ENModalidadeZoo.P:
                         btlt.Visibility = ViewStates.Gone;
                         break;
                 }

@@ -48,7 +48,7 @@ namespace com.obvovio.droid.agent
             public Android.Widget.TextView TvTitulo;
             public Android.Widget.TextView TvCotacao;
             public Android.Widget.LinearLayout Ll;
-            private ENEstadoOdd Estado = ENEstadoOdd.Bloqueada;
+            private ENEstadoOdd Estado = ENEstadoOdd.VisivelInativa;
             bool Participa;
             bool Evtvalido = true;
             public void Refresh(bool evtvalido)
@@ -62,7 +62,7 @@ namespace com.obvovio.droid.agent
             {
                 // An odd on the slip that is no longer available is removed from the slip here,
                 // then drawn again as not selected so it falls into the state switch below.
-                if (Participa && Estado != ENEstadoOdd.Disponivel)
+                if (Participa && Estado != ENEstadoOdd.VisivelAtiva)
                 {
                     EmitirRalroZaAct.Currentx.Aposta.RetirarOdd(Evtf.EI);
                     Participa = false;
@@ -84,10 +84,10 @@ namespace com.obvovio.droid.agent
                 {
                     // An adjusted odd is made invisible and does not count towards its parents, so
                     // a market holding only adjusted odds ends up hidden.
-                    case ENEstadoOdd.OddAjustada:
+                    case ENEstadoOdd.Invisivel:
                         Ll.Visibility = Android.Views.ViewStates.Invisible;
                         break;
-                    case ENEstadoOdd.Disponivel:
+                    case ENEstadoOdd.VisivelAtiva:
                         Ll.Visibility = Android.Views.ViewStates.Visible;
                         Ll.SetBackgroundResource(Resource.Drawable.oddmangreywhite);
                         TvTitulo.SetTextColor(GTextViewOdd.CorOddNaoSelecionada);
@@ -104,7 +104,7 @@ namespace com.obvovio.droid.agent
                         PaiLinhaOdd.QtFilhoVisivel++;
                         ResolvePiscar();
                         break;
-                    case ENEstadoOdd.Bloqueada:
+                    case ENEstadoOdd.VisivelInativa:
                         Ll.Visibility = Android.Views.ViewStates.Visible;
                         Ll.SetBackgroundResource(Resource.Drawable.oddmangreywhite);
                         TvTitulo.SetTextColor(GTextViewOdd.CorOddNaoSelecionada);
@@ -125,15 +125,15 @@ namespace com.obvovio.droid.agent
                 {
                     // Only a change stamped within the last 50 seconds blinks; older changes or no
                     // direction leave the plain colours set above.
-                    if (DateTime.Now.Subtract(Odd.CoAlt).TotalSeconds > 50 || Odd.Di == EventoOddRootWorkForce.ENDirecao.Nenhuma)
+                    if (DateTime.Now.Subtract(Odd.CoAlt).TotalSeconds > 50 || Odd.Di == EventoOddRootWorkForce.ENDirecao.Indefinido)
                         return;
                     switch (Odd.Di)
                     {
-                        case EventoOddRootWorkForce.ENDirecao.Subiu:
+                        case EventoOddRootWorkForce.ENDirecao.Aumento:
                             TvCotacao.SetBackgroundResource(Resource.Drawable.subiu);
                             TvCotacao.SetTextColor(GTextViewOdd.CorOddUp);
                             break;
-                        case EventoOddRootWorkForce.ENDirecao.Caiu:
+                        case EventoOddRootWorkForce.ENDirecao.Reducao:
                             TvCotacao.SetBackgroundResource(Resource.Drawable.desceu);
                             TvCotacao.SetTextColor(GTextViewOdd.CorOddDown);
                             break;
@@ -152,7 +152,7 @@ namespace com.obvovio.droid.agent
                             // Clearing the direction before redrawing stops the redraw from
                             // starting the blink again, since ResolvePiscar returns early on
                             // Nenhuma.
-                            Odd.Di = EventoOddRootWorkForce.ENDirecao.Nenhuma;
+                            Odd.Di = EventoOddRootWorkForce.ENDirecao.Indefinido;
                             RefreshBackGround();
                         }
                         catch (Exception exr)
@@ -407,7 +407,7 @@ namespace com.obvovio.droid.agent
                         // A tap is accepted when the odd is already on the slip or currently
                         // available; a blocked odd ignores the tap.
                         var part = EmitirRalroZaAct.Currentx.Aposta.OddParticipa(evtf.EI, odd.MI, odd.Od, odd.Fa);
-                        if (part || GetEstadoOdd(odd, ValidAlive(evtf, EmitirRalroZaAct.Currentx.EventosAdp.Cobertura)) == ENEstadoOdd.Disponivel)
+                        if (part || GetEstadoOdd(odd, ValidAlive(evtf, EmitirRalroZaAct.Currentx.EventosAdp.Cobertura)) == ENEstadoOdd.VisivelAtiva)
                         {
                             EmitirRalroZaAct.Currentx.Aposta.ClicouOddz(evtf.EI, () =>
                             {
@@ -459,7 +459,7 @@ namespace com.obvovio.droid.agent
                     if (fromcache)
                     {
                         EventoOddRootWorkForce fod = null;
-                        if (evtf.Cob == ENCobertura.PreMatch)
+                        if (evtf.Cob == ENCobertura.PM)
                             fod = evtfull.OsPM.FirstOrDefault(x => x.ChaveInterna == vo.Odd.ChaveInterna);
                         else
                             fod = evtfull.OsAV.FirstOrDefault(x => x.ChaveInterna == vo.Odd.ChaveInterna);
@@ -468,7 +468,7 @@ namespace com.obvovio.droid.agent
                             // A lower new price sets Caiu and a higher one Subiu; an equal price
                             // leaves the previous direction untouched.
                             if (vo.Odd.Co != fod.Co)
-                                vo.Odd.Di = vo.Odd.Co > fod.Co ? EventoOddRootWorkForce.ENDirecao.Caiu : EventoOddRootWorkForce.ENDirecao.Subiu;
+                                vo.Odd.Di = vo.Odd.Co > fod.Co ? EventoOddRootWorkForce.ENDirecao.Reducao : EventoOddRootWorkForce.ENDirecao.Aumento;
                             vo.Odd.CoAnt = vo.Odd.Co;
                             vo.Odd.Co = fod.Co;
                             vo.Odd.StsM = fod.StsM;
@@ -528,7 +528,7 @@ namespace com.obvovio.droid.agent
             for (int i = 0; i < oddsdogrupo.Max(x => x.SequenciaColuna); i++)
                 odds.Add(null);
             foreach (var odddogrupo in oddsdogrupo)
-                foreach (var od in (odddogrupo.Cobertura == ENCobertura.PreMatch ? evt.OsPM : evt.OsAV).Where(x => x.MI == odddogrupo.MercadoId && x.Od == odddogrupo.Odd && x.Fa == odddogrupo.Faixa))
+                foreach (var od in (odddogrupo.Cobertura == ENCobertura.PM ? evt.OsPM : evt.OsAV).Where(x => x.MI == odddogrupo.MercadoId && x.Od == odddogrupo.Odd && x.Fa == odddogrupo.Faixa))
                     odds[odddogrupo.SequenciaColuna - 1] = od;
             return odds;
         }
@@ -539,7 +539,7 @@ namespace com.obvovio.droid.agent
         /// </summary>
         public static bool ValidAlive(EventoBaseWorkForce evt, BelroVan.Pcl.Dto.Mercado.ENCobertura cobertura)
         {
-            if (cobertura == BelroVan.Pcl.Dto.Mercado.ENCobertura.PreMatch)
+            if (cobertura == BelroVan.Pcl.Dto.Mercado.ENCobertura.PM)
                 return (evt.IniL > DateTime.Now ? (evt.IniL.Subtract(DateTime.Now).TotalMinutes < 5 ? (Contexto.Ctx.Alive.ContainsKey("3") ? (DateTime.Now.Subtract(Contexto.Ctx.Alive["3"]).TotalSeconds < Contexto.Ctx.AuthResp.ConfigsComum.ValidadeAlivePM) : false) : true) : false);
             else
             {

@@ -23,13 +23,13 @@ namespace com.obvovio.droid.agent
 			var padrao = Ctx.PadraoAgenteLogado?.PadraoRifaZoo ?? 0;
 			switch (tipoAposta)
 			{
-				case TipoAposta.ENTipo.DEZENA:
+				case TipoAposta.ENTipo.RD:
 					return (padrao == 0) ? "Show De Dezena" : "Dezena";
-				case TipoAposta.ENTipo.CENTENA:
+				case TipoAposta.ENTipo.RC:
 					return (padrao == 0) ? "Show De Centena" : "Centena";
-				case TipoAposta.ENTipo.MILHAR:
+				case TipoAposta.ENTipo.RM:
 					return (padrao == 0) ? "Show De Milhar" : "Milhar";
-				case TipoAposta.ENTipo.GRUPO:
+				case TipoAposta.ENTipo.RG:
 					return (padrao == 0) ? "Show De  Grupo" : "Grupo";
 			}
 			// Types not handled in the switch fall back to TipoAposta.GetNome.
@@ -43,16 +43,16 @@ namespace com.obvovio.droid.agent
 			var padrao = Ctx.PadraoAgenteLogado?.PadraoRifaZoo ?? 0;
 			switch (tipoAposta)
 			{
-				case TipoAposta.ENTipo.DEZENA:
+				case TipoAposta.ENTipo.RD:
 					return (padrao == 0) ? Resource.Drawable.rifa_dezena : Resource.Drawable.rifa_dezena_active;
 				
-				case TipoAposta.ENTipo.CENTENA:
+				case TipoAposta.ENTipo.RC:
 					return (padrao == 0) ? Resource.Drawable.rifa_centena : Resource.Drawable.rifa_centena_active;
 				
-				case TipoAposta.ENTipo.MILHAR:
+				case TipoAposta.ENTipo.RM:
 					return (padrao == 0) ? Resource.Drawable.rifa_milhar : Resource.Drawable.rifa_milhar_active;
 				
-				case TipoAposta.ENTipo.GRUPO:
+				case TipoAposta.ENTipo.RG:
 					return (padrao == 0) ? Resource.Drawable.rifa_grupo : Resource.Drawable.rifa_grupo_active;
 			}
 			// -1 is returned for every type other than the four raffle types, so callers must
@@ -590,9 +590,9 @@ namespace com.obvovio.droid.agent
 		{
 			switch (e)
 			{
-				case EventoTesouraria.ENTipo.DEBITO:
+				case EventoTesouraria.ENTipo.Debito:
 					return "-";
-				case EventoTesouraria.ENTipo.CREDITO:
+				case EventoTesouraria.ENTipo.Credito:
 					return "+";
 			}
 			return "X";

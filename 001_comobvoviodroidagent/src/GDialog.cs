@@ -34,33 +34,35 @@ namespace com.obvovio.droid.agent
 			}
 		}
 
-		public static void ShowOptions(string msg, string titulo = "", string bt1 = "OK", Action acao1 = null, string bt2 = "", Action acao2 = null, string bt3 = "", Action acao3 = null, int largura = 0, int altura = 0, bool cancelavel = false)
+		public static AlertDialog ShowOptions(string msg, string titulo = "", string bt1 = "OK", Action acao1 = null, string bt2 = "", Action acao2 = null, string bt3 = "", Action acao3 = null, int largura = 0, int altura = 0, bool cancelavel = false)
 		{
-			ShowOptions(Contexto.TopActivity, msg, titulo, bt1, acao1, bt2, acao2, bt3, acao3, largura, altura, cancelavel);
+			return ShowOptions(Contexto.TopActivity, msg, titulo, bt1, acao1, bt2, acao2, bt3, acao3, largura, altura, cancelavel);
 		}
 
 		/// <summary>
-		/// A button with an empty text is left out. A null action only closes the dialog.
+		/// A button with an empty text is left out. A null action only closes the dialog. The dialog
+		/// is shown on the UI thread and returned.
 		/// </summary>
-		public static void ShowOptions(Activity act, string msg, string titulo = "", string bt1 = "OK", Action acao1 = null, string bt2 = "", Action acao2 = null, string bt3 = "", Action acao3 = null, int largura = 0, int altura = 0, bool cancelavel = false)
+		public static AlertDialog ShowOptions(Activity act, string msg, string titulo = "", string bt1 = "OK", Action acao1 = null, string bt2 = "", Action acao2 = null, string bt3 = "", Action acao3 = null, int largura = 0, int altura = 0, bool cancelavel = false)
 		{
 			act = act ?? Contexto.TopActivity;
+			var b = new AlertDialog.Builder(act);
+			if (!string.IsNullOrEmpty(titulo)) b.SetTitle(titulo);
+			b.SetMessage(msg ?? "");
+			b.SetCancelable(cancelavel);
+			if (!string.IsNullOrEmpty(bt1)) b.SetPositiveButton(bt1, (s, e) => { acao1?.Invoke(); });
+			if (!string.IsNullOrEmpty(bt2)) b.SetNegativeButton(bt2, (s, e) => { acao2?.Invoke(); });
+			if (!string.IsNullOrEmpty(bt3)) b.SetNeutralButton(bt3, (s, e) => { acao3?.Invoke(); });
+			var ad = b.Create();
 			act.RunOnUiThread(() =>
 			{
-				var b = new AlertDialog.Builder(act);
-				if (!string.IsNullOrEmpty(titulo)) b.SetTitle(titulo);
-				b.SetMessage(msg ?? "");
-				b.SetCancelable(cancelavel);
-				if (!string.IsNullOrEmpty(bt1)) b.SetPositiveButton(bt1, (s, e) => { acao1?.Invoke(); });
-				if (!string.IsNullOrEmpty(bt2)) b.SetNegativeButton(bt2, (s, e) => { acao2?.Invoke(); });
-				if (!string.IsNullOrEmpty(bt3)) b.SetNeutralButton(bt3, (s, e) => { acao3?.Invoke(); });
-				var ad = b.Create();
 				ad.Show();
 				if (largura > 0 || altura > 0)
 				{
 					ad.Window.SetLayout(largura > 0 ? largura : ViewGroup.LayoutParams.WrapContent, altura > 0 ? altura : ViewGroup.LayoutParams.WrapContent);
 				}
 			});
+			return ad;
 		}
 
 		public static void ShowMessage(string msg, string titulo = "", string bt = "OK")

@@ -171,7 +171,7 @@ namespace com.obvovio.droid.agent
     }
     public class GSlipISunmi : GSlipBlueTooth
     {
-        public GSlipISunmi() : base(Impressora.ENModelo.ISunmi, ENLayout.Estreito)
+        public GSlipISunmi() : base(Impressora.ENModelo.ISUNMI, ENLayout.Estreito)
         {
         }
 

@@ -59,7 +59,7 @@ namespace com.obvovio.droid.agent
                     return new GSlipI58Gertec();
                 case Impressora.ENModelo.I58LUXPAY:
                     return new GSlipI58LUXPAY();
-                case Impressora.ENModelo.ISunmi:
+                case Impressora.ENModelo.ISUNMI:
                     return new GSlipISunmi();
                 default:
                     throw new Exception("GSlip Mod Imp Desc:" + pnome);

@@ -93,7 +93,7 @@ namespace com.obvovio.droid.agent
 
 
 					// Removal is allowed in any state, but adding needs an active market.
-					if (pi || Estado== EventoOdd.ENEstadoOdd.Ativa)
+					if (pi || Estado== EventoOdd.ENEstadoOdd.VisivelAtiva)
 					{
 						EmitirRalroZaAct.Currentx.Aposta.ClicouOddxx (
 							evtid,() => { RefreshBackGroundOdd (); },EOP.MI,EOP.Od,EOP.Fa,EOP.Co);
@@ -135,7 +135,7 @@ namespace com.obvovio.droid.agent
 
 				// A selected odd whose market is no longer active is pulled from the slip, then
 				// the cell redraws once more as unselected.
-				if (me && Estado!=EventoOdd.ENEstadoOdd.Ativa )
+				if (me && Estado!=EventoOdd.ENEstadoOdd.VisivelAtiva )
 				{
 					EmitirRalroZaAct.Currentx.Aposta.RetirarOdd (evtid);
 
@@ -156,10 +156,10 @@ namespace com.obvovio.droid.agent
 
 
 				switch (Estado) {
-					case EventoOdd.ENEstadoOdd.Indefinido:
+					case EventoOdd.ENEstadoOdd.Invisivel:
 						Visibility = ViewStates.Invisible;
 						break;
-					case EventoOdd.ENEstadoOdd.Ativa:
+					case EventoOdd.ENEstadoOdd.VisivelAtiva:
 						Visibility = ViewStates.Visible;
 						SetBackgroundResource(Resource.Drawable.casa_odd_unselected_bet);
 						SetTextColor(CorOddNaoSelecionada);
@@ -167,7 +167,7 @@ namespace com.obvovio.droid.agent
 						
 						ResolvePiscar ();
 						break;
-					case EventoOdd.ENEstadoOdd.Suspensa:
+					case EventoOdd.ENEstadoOdd.VisivelInativa:
 						Visibility = ViewStates.Visible;
 						SetBackgroundResource(Resource.Drawable.casa_odd_unselected_bet_disabled);
 					
@@ -187,17 +187,17 @@ namespace com.obvovio.droid.agent
 				// Blinks only within ten seconds of the price change, so a row scrolled back into
 				// view later does not flash stale movement.
 				if (DateTime.Now.Subtract (EOP.CoAlt).TotalSeconds > 10
-				    || EOP.Di == EventoOddRootWorkForce.ENDirecao.NaoSeMexeu) {
+				    || EOP.Di == EventoOddRootWorkForce.ENDirecao.Indefinido) {
 					return;
 				}
 
 				switch (EOP.Di) {
-					case EventoOddRootWorkForce.ENDirecao.Cima:
+					case EventoOddRootWorkForce.ENDirecao.Aumento:
 						SetBackgroundResource(Resource.Drawable.cota_up);
 					
 						SetTextColor(CorOddUp);
 						break;
-					case EventoOddRootWorkForce.ENDirecao.Baixo:
+					case EventoOddRootWorkForce.ENDirecao.Reducao:
 						SetBackgroundResource(Resource.Drawable.cota_down);
 					
 						SetTextColor(CorOddDown);
@@ -213,7 +213,7 @@ namespace com.obvovio.droid.agent
 
 				// Direction is cleared before the animation starts so the refresh at its end takes
 				// the plain active branch instead of blinking again.
-				EOP.Di = EventoOddRootWorkForce.ENDirecao.NaoSeMexeu;
+				EOP.Di = EventoOddRootWorkForce.ENDirecao.Indefinido;
 				a.AnimationEnd += (s, e) => {
 					try {
 						RefreshBackGroundOdd ();

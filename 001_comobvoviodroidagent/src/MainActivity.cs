@@ -385,11 +385,11 @@ namespace com.obvovio.droid.agent
             {
                 switch (Contexto.Ctx.AuthResp.Identidade.ExigenciaLocalizacao)
                 {
-                    case BelroVan.Pcl.Dto.Usuario.ENExigenciaLocalizacao.NaoExige:
+                    case BelroVan.Pcl.Dto.Usuario.ENExigenciaLocalizacao.Nao:
                       
                         
                         break;
-                    case BelroVan.Pcl.Dto.Usuario.ENExigenciaLocalizacao.Exige:
+                    case BelroVan.Pcl.Dto.Usuario.ENExigenciaLocalizacao.Obrigatoria:
 
                         AlertaGpsAberto = true;
                         // In mandatory mode the user cannot back out. The only option opens
@@ -405,7 +405,7 @@ namespace com.obvovio.droid.agent
                         });
 
                         break;
-                    case BelroVan.Pcl.Dto.Usuario.ENExigenciaLocalizacao.ApenasAlerta:
+                    case BelroVan.Pcl.Dto.Usuario.ENExigenciaLocalizacao.Opcional:
                         AlertaGpsAberto = true;
                         GDialog.ShowOptions("Ative o GPS", "", "Fechar", () =>
                         {

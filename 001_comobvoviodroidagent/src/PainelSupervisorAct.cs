@@ -115,8 +115,8 @@ namespace com.obvovio.droid.agent
 
                 switch (SupervisorWf.Perfil)
                 {
-                    case BelroVan.Pcl.Dto.Supervisor.ENPerfil.Leiturista: nmp = "Leiturista"; break;
-                    case BelroVan.Pcl.Dto.Supervisor.ENPerfil.Supervisor: nmp = "Supervisor"; break;
+                    case BelroVan.Pcl.Dto.Supervisor.ENPerfil.Leitura: nmp = "Leiturista"; break;
+                    case BelroVan.Pcl.Dto.Supervisor.ENPerfil.Supervisao: nmp = "Supervisor"; break;
                 }
 
                 tvnome.Text = SupervisorWf.Nome;
@@ -174,13 +174,13 @@ namespace com.obvovio.droid.agent
                 // logged-in Supervisor profile and another supervisor's panel.
                 grd.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Suprimento", Resource.Drawable.s_paymentssuprimento, "CRIARSUPRIMENTO_WF", () => {
                     Transferencia.CriarTransferencia(this, "Suprimento", Contexto.Ctx.AuthResp.ConfigsSupervisor.Supervisor, SupervisorWf);
-                }, () => Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.HasSupervisor && ((SupervisorBaseWorkForce)Contexto.Ctx.AuthResp.ConfigsSupervisor.Supervisor).Perfil == BelroVan.Pcl.Dto.Supervisor.ENPerfil.Supervisor && !self)));
+                }, () => Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.HasSupervisor && ((SupervisorBaseWorkForce)Contexto.Ctx.AuthResp.ConfigsSupervisor.Supervisor).Perfil == BelroVan.Pcl.Dto.Supervisor.ENPerfil.Supervisao && !self)));
                 
                 // Retirada is the reverse direction, from the viewed supervisor to the logged-in
                 // one, under the same conditions.
                 grd.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Retirada", Resource.Drawable.s_paymentconta, "CRIARRETIRADA_WF", () => {
                     Transferencia.CriarTransferencia(this, "Retirada", SupervisorWf, Contexto.Ctx.AuthResp.ConfigsSupervisor.Supervisor);
-                }, () => Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.HasSupervisor && ((SupervisorBaseWorkForce)Contexto.Ctx.AuthResp.ConfigsSupervisor.Supervisor).Perfil == BelroVan.Pcl.Dto.Supervisor.ENPerfil.Supervisor && !self)));
+                }, () => Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.HasSupervisor && ((SupervisorBaseWorkForce)Contexto.Ctx.AuthResp.ConfigsSupervisor.Supervisor).Perfil == BelroVan.Pcl.Dto.Supervisor.ENPerfil.Supervisao && !self)));
                 
                 // The password change appears only when the logged-in user id equals the viewed
                 // supervisor id.

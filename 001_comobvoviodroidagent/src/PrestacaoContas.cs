@@ -83,7 +83,7 @@ namespace com.obvovio.droid.agent
       l.Add("PRESTACAO DE CONTAS: " + pc.PrestacaoContasId.ToString());
       l.Add("DATA.......: " + pc.Emissao.ToString("dd/MM/yy HH:mm"));
       l.Add("Sup Id.....: " + pc.SupervisorId.ToString() + " " + pc.SupervisorNome);
-      l.Add("Apanha.....: "+(pc.StatusApanha == BelroVan.Pcl.Dto.PrestacaoContas.ENStatusApanha.Confirmado ? "COLETOU OS TICKETS" : "NAO COLETOU OS TICKETS"));
+      l.Add("Apanha.....: "+(pc.StatusApanha == BelroVan.Pcl.Dto.PrestacaoContas.ENStatusApanha.Coletada ? "COLETOU OS TICKETS" : "NAO COLETOU OS TICKETS"));
       // Amounts are formatted with the device culture's separators and aligned to 12 characters by
       // Left.
       l.Add("Sld Inicial: " + pc.VlSaldoInicial.ToString("#,##0.00").Left(12, " ") + " " + pc.DevedorInicial);

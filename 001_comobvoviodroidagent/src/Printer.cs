@@ -67,44 +67,44 @@ namespace com.obvovio.droid.agent
             }
             // The key is "imp_" plus an MD5 hash of the device name, so the lookup depends on the
             // exact name. The Bluetooth device lookup ignores case, but this key does not.
-            ENModelo ret = (ENModelo)Contexto.Ctx.ConfigApp.Load("imp_" + Utils.GerarMD5Hash(nome), Convert.ToInt16(ENModelo.GDesconhecida));
+            ENModelo ret = (ENModelo)Contexto.Ctx.ConfigApp.Load("imp_" + Utils.GerarMD5Hash(nome), Convert.ToInt16(ENModelo.IDesconhecida));
             // Name matching is only a fallback for names with no saved model. Checks run in order
             // and the first substring match wins. A name matching none of them stays
             // GDesconhecida.
-            if (ret == ENModelo.GDesconhecida)
+            if (ret == ENModelo.IDesconhecida)
             {
                 if (nome.ToUpper().IndexOf("DPP-350") >= 0)
                 {
-                    return ENModelo.GDPP350;
+                    return ENModelo.IDPP350;
                 }
                 else if (nome.ToUpper().IndexOf("RPP300") >= 0)
                 {
-                    return ENModelo.GRPP300BU;
+                    return ENModelo.IRPP300BU;
                 }
                 else if (nome.ToUpper().IndexOf("BLUETOOTH PRINTER") >= 0)
                 {
-                    return ENModelo.GPOS8001DD;
+                    return ENModelo.IPOS8001DD;
                 }
                 else if (nome.ToUpper().IndexOf("MTP-3") >= 0)
                 {
-                    return ENModelo.GMTP3;
+                    return ENModelo.IMTP3;
                 }
                 else if (nome.ToUpper().IndexOf("USB:GENERIC-") >= 0)
                 {
-                    return ENModelo.GGenerico;
+                    return ENModelo.IUsbGenerica;
                 }
                 else if (nome.ToUpper().IndexOf("VIRTUAL") >= 0)
                 {
-                    return ENModelo.GIABCT;
+                    return ENModelo.IABCT;
                 }
                 else
                 if (nome.ToUpper().IndexOf("B121") >= 0)
                 {
-                    return ENModelo.GPOS8001DD2;
+                    return ENModelo.IPOS8001DD2;
                 }
                 else if (nome.ToUpper().IndexOf("PRINTER_") >= 0)
                 {
-                    return ENModelo.GPOS8001DD2;
+                    return ENModelo.IPOS8001DD2;
                 }
             }
             return ret;
@@ -152,7 +152,7 @@ namespace com.obvovio.droid.agent
             // Only GGenerico gets a new instance on every call.
             switch (LoadModelo(pnome))
             {
-                case ENModelo.GDesconhecida:
+                case ENModelo.IDesconhecida:
                     if (PrinterIDesconhecida == null)
                     {
                         // The Bluetooth constructors look up the paired device by name and throw
@@ -161,65 +161,65 @@ namespace com.obvovio.droid.agent
                         PrinterIDesconhecida = new GPrinterIDesconhecida(pnome);
                     }
                     return PrinterIDesconhecida;
-                case ENModelo.GDPP350:
+                case ENModelo.IDPP350:
                     if (PrinterIDPP350 == null)
                     {
                         PrinterIDPP350 = new GPrinterIDPP350(pnome);
                     }
                     return PrinterIDPP350;
-                case ENModelo.GRPP300BU:
+                case ENModelo.IRPP300BU:
                     if (PrinterIRPP300BU == null)
                     {
                         PrinterIRPP300BU = new GPrinterIRPP300BU(pnome);
                     }
                     return PrinterIRPP300BU;
-                case ENModelo.GPOS8001DD:
+                case ENModelo.IPOS8001DD:
                     if (PrinterIPOS8001DD == null)
                     {
                         PrinterIPOS8001DD = new GPrinterIPOS8001DD(pnome);
                     }
                     return PrinterIPOS8001DD;
-                case ENModelo.GPOS8001DD2:
+                case ENModelo.IPOS8001DD2:
                     if (PrinterIPOS8001DD2 == null)
                     {
                         PrinterIPOS8001DD2 = new GPrinterIPOS8001DD2(pnome);
                     }
                     return PrinterIPOS8001DD2;
 
-                case ENModelo.GMTP3:
+                case ENModelo.IMTP3:
                     if (PrinterIMTP3 == null)
                     {
                         PrinterIMTP3 = new GPrinterIMTP3(pnome);
                     }
                     return PrinterIMTP3;
 
-                case ENModelo.G58MMA:
+                case ENModelo.I58MMA:
                     if (Printer58MMA == null)
                     {
                         Printer58MMA = new GPrinterI58MMA(pnome);
                     }
                     return Printer58MMA;
-                case ENModelo.G58Gertec:
+                case ENModelo.I58Gertec:
                     if (Printer58Gertec == null)
                     {
                         Printer58Gertec = new GPrinterI58Gertec(pnome);
                     }
                     return Printer58Gertec;
-                case ENModelo.G58LuxPay:
+                case ENModelo.I58LUXPAY:
                     if (Printer58LuxPay == null)
                     {
                         Printer58LuxPay = new GPrinterI58LUXPAY(pnome);
                     }
                     return Printer58LuxPay;
-                case ENModelo.GGenerico:
+                case ENModelo.IUsbGenerica:
                     return new GPrinterIUSBGenerica(pnome);
-                case ENModelo.GIABCT:
+                case ENModelo.IABCT:
                     if (PrinterIABCT == null)
                     {
                         PrinterIABCT = new GPrinterIABCT(pnome);
                     }
                     return PrinterIABCT;
-                case ENModelo.GSunmi:
+                case ENModelo.ISUNMI:
                     if (PrinterSunmi == null)
                     {
                         PrinterSunmi = new GPrinterIsunmi(pnome);
@@ -273,45 +273,45 @@ namespace com.obvovio.droid.agent
         /// The base arguments are model, leading feed lines and trailing feed lines. These apply
         /// when the caller passes -1 for the cuts.
         /// </summary>
-        public GPrinterIDesconhecida(String pnome) : base(pnome, ENModelo.GDesconhecida, 0, 2)
+        public GPrinterIDesconhecida(String pnome) : base(pnome, ENModelo.IDesconhecida, 0, 2)
         {
         }
     }
     public class GPrinterIDPP350 : GPrinterBlueTooth
     {
-        public GPrinterIDPP350(String pnome) : base(pnome, ENModelo.GDPP350, 0, 3)
+        public GPrinterIDPP350(String pnome) : base(pnome, ENModelo.IDPP350, 0, 3)
         {
         }
     }
     public class GPrinterIRPP300BU : GPrinterBlueTooth
     {
-        public GPrinterIRPP300BU(String pnome) : base(pnome, ENModelo.GRPP300BU, 0, 2)
+        public GPrinterIRPP300BU(String pnome) : base(pnome, ENModelo.IRPP300BU, 0, 2)
         {
         }
     }
     public class GPrinterIPOS8001DD : GPrinterBlueTooth
     {
-        public GPrinterIPOS8001DD(String pnome) : base(pnome, ENModelo.GPOS8001DD, 0, 2)
+        public GPrinterIPOS8001DD(String pnome) : base(pnome, ENModelo.IPOS8001DD, 0, 2)
         {
         }
     }
 
     public class GPrinterIPOS8001DD2 : GPrinterBlueTooth
     {
-        public GPrinterIPOS8001DD2(String pnome) : base(pnome, ENModelo.GPOS8001DD2, 0, 2)
+        public GPrinterIPOS8001DD2(String pnome) : base(pnome, ENModelo.IPOS8001DD2, 0, 2)
         {
         }
     }
 
     public class GPrinterIABCT : GPrinterBlueTooth
     {
-        public GPrinterIABCT(String pnome) : base(pnome, ENModelo.GIABCT, 0, 2)
+        public GPrinterIABCT(String pnome) : base(pnome, ENModelo.IABCT, 0, 2)
         {
         }
     }
     public class GPrinterIMTP3 : GPrinterBlueTooth
     {
-        public GPrinterIMTP3(String pnome) : base(pnome, ENModelo.GMTP3, 0, 2)
+        public GPrinterIMTP3(String pnome) : base(pnome, ENModelo.IMTP3, 0, 2)
         {
         }
     }
@@ -516,7 +516,7 @@ namespace com.obvovio.droid.agent
     }
     public class GPrinterIUSBGenerica : GPrinterUsb
     {
-        public GPrinterIUSBGenerica(String pnome) : base(pnome, ENModelo.GGenerico, 0, 2)
+        public GPrinterIUSBGenerica(String pnome) : base(pnome, ENModelo.IUsbGenerica, 0, 2)
         {
         }
 
@@ -524,20 +524,20 @@ namespace com.obvovio.droid.agent
 
     public class GPrinterI58MMA : GPrinterBlueTooth
     {
-        public GPrinterI58MMA(String pnome) : base(pnome, ENModelo.G58MMA, 0, 4)
+        public GPrinterI58MMA(String pnome) : base(pnome, ENModelo.I58MMA, 0, 4)
         {
         }
 
     }
     public class GPrinterIsunmi : GPrinterBlueTooth
     {
-        public GPrinterIsunmi(String pnome) : base(pnome, ENModelo.GSunmi, 0, 4)
+        public GPrinterIsunmi(String pnome) : base(pnome, ENModelo.ISUNMI, 0, 4)
         {
         }
     }
     public class GPrinterI58Gertec : GPrinterBlueTooth
     {
-        public GPrinterI58Gertec(String pnome) : base(pnome, ENModelo.G58Gertec, 0, 6)
+        public GPrinterI58Gertec(String pnome) : base(pnome, ENModelo.I58Gertec, 0, 6)
         {
         }
     }

@@ -220,7 +220,7 @@ namespace com.obvovio.droid.agent
             data = data + Environment.NewLine + "Qtd de Cotas: " + QtCotas.ToString("##0");
 
 
-            Aposta.SolicitarConfirmacaox(DT.TipoAposta.ENTipo.Rifa, Act, data, decimal.Zero, decimal.Zero, async (c) =>
+            Aposta.SolicitarConfirmacaox(DT.TipoAposta.ENTipo.RF, Act, data, decimal.Zero, decimal.Zero, async (c) =>
             {
                 await EnviarRequisicao(c, false);
             });
@@ -234,11 +234,11 @@ namespace com.obvovio.droid.agent
 
                 var Req = new EmitirRifaReq();
                 Req.Origem = DT.Aposta.ENOrigem.PORTALAPOSTAS;
-                if (Contexto.Ctx.ModoOperacao == ENModoOperacao.TREINAMENTO)
+                if (Contexto.Ctx.ModoOperacao == ENModoOperacao.Treinamento)
                 {
                     GToast.Show("Aposta Em MODO TREINAMENTO");
                 }
-                if (cfgconf.DestinoSlip == ENDestinoSlip.IMPRIMIR)
+                if (cfgconf.DestinoSlip == ENDestinoSlip.Impressao)
                 {
                     GToast.Show("Testando Impressora...", true);
                     // The printer is tested before the request is built. If it fails, the
@@ -247,7 +247,7 @@ namespace com.obvovio.droid.agent
                     Req.ModeloImpressora = GPrinter.LoadModelo(Contexto.Ctx.Impressora);
                 }
                 else
-                    Req.ModeloImpressora = DT.Impressora.ENModelo._SemImpressora;
+                    Req.ModeloImpressora = DT.Impressora.ENModelo.Nenhuma;
 
                 Req.Localizacao = Utils.CriarLocalizacao();
 
@@ -257,7 +257,7 @@ namespace com.obvovio.droid.agent
                 Req.UsuarioId = Req.AgenteId;
                 Req.Observacao = "";
                 Req.ModoOperacao = Contexto.Ctx.ModoOperacao;
-                Req.TipoApostaId = DT.TipoAposta.ENTipo.Rifa;
+                Req.TipoApostaId = DT.TipoAposta.ENTipo.RF;
                 Req.DestinoSlip = cfgconf.DestinoSlip;
                 Req.Referencia = tvcliente.Text;
                 // The gross value is computed from the same formula as the screen total. With VlB
@@ -322,7 +322,7 @@ namespace com.obvovio.droid.agent
                     }
                 }
 
-                if (Contexto.Ctx.ModoOperacao == ENModoOperacao.TREINAMENTO)
+                if (Contexto.Ctx.ModoOperacao == ENModoOperacao.Treinamento)
                 {
                     GToast.Show("Aposta Em MODO TREINAMENTO");
                 }
@@ -450,15 +450,15 @@ namespace com.obvovio.droid.agent
         {
 
             // Destinations other than the three listed produce no slip output.
-            if (rs.DestinoSlip == ENDestinoSlip.IMPRIMIR)
+            if (rs.DestinoSlip == ENDestinoSlip.Impressao)
             {
                 await Imprimir(act, rs.ApostaId, rs.Slip, reimprimindo, "");
             }
-            else if (rs.DestinoSlip == ENDestinoSlip.COMPARTILHAR_IMAGEM)
+            else if (rs.DestinoSlip == ENDestinoSlip.CompartilhamentoImagem)
             {
                 await CompartilharImagem(act, rs, reimprimindo, "");
             }
-            else if (rs.DestinoSlip == ENDestinoSlip.COMPARTILHAR_URL)
+            else if (rs.DestinoSlip == ENDestinoSlip.CompartilhamentoLink)
             {
                 await Aposta.CompartilharLinkx(act, new List<long>() { rs.ApostaId }, "Rifa\n" + rs.UrlConsulta + "\n\n", reimprimindo, "");
             }

@@ -374,7 +374,7 @@ namespace com.obvovio.droid.agent
 			}
 			msg += nums;
 
-			Aposta.SolicitarConfirmacaox(BelroVan.Pcl.Dto.TipoAposta.ENTipo.Rifa, act, msg, 0, 0, async (c) =>
+			Aposta.SolicitarConfirmacaox(BelroVan.Pcl.Dto.TipoAposta.ENTipo.RF, act, msg, 0, 0, async (c) =>
 			{
 				await EnviarRequisicao(act, seladp, c, orig, refer, rif, sels);
 			});
@@ -396,7 +396,7 @@ namespace com.obvovio.droid.agent
 				}
 				// For a printed ticket the printer is tested before sending, so a failed test
 				// aborts the sale before anything reaches the server.
-				if (cfgconf.DestinoSlip == ENDestinoSlip.Bilhete)
+				if (cfgconf.DestinoSlip == ENDestinoSlip.Impressao)
 				{
 					GToast.Show("Testando Impressora...");
 					await GPrinter.Criar("").TesteConexaoz();
@@ -405,7 +405,7 @@ namespace com.obvovio.droid.agent
 				else
 				{
 					//se nao for bilhete direto, somente imprime depois...
-					Req.ModeloImpressora = ENModelo.Argox3150_80mm_Lateral;
+					Req.ModeloImpressora = ENModelo.Nenhuma;
 				}
 				Req.Localizacao = Utils.CriarLocalizacao();
 				Req.ClienteId = 0;
@@ -414,7 +414,7 @@ namespace com.obvovio.droid.agent
 				Req.UsuarioId = Contexto.Ctx.AuthResp.Identidade.UsuarioId;
 				Req.Observacao = "";
 				Req.ModoOperacao = Contexto.Ctx.ModoOperacao;
-				Req.TipoApostaId = BelroVan.Pcl.Dto.TipoAposta.ENTipo.Rifa;
+				Req.TipoApostaId = BelroVan.Pcl.Dto.TipoAposta.ENTipo.RF;
 				Req.DestinoSlip = cfgconf.DestinoSlip;
 				Req.Referencia = refe;
 				Req.VlRecebido = rif.VlB * sels.Count;
@@ -582,17 +582,17 @@ namespace com.obvovio.droid.agent
 		/// </summary>
 		public static async Task DirecionarSlip(GActivity act, BelroVan.Pcl.Dto.EmitirRifaResp rs, bool reimprimindo = false, string motivo = "")
 		{
-			if (rs.DestinoSlip == ENDestinoSlip.Bilhete)
+			if (rs.DestinoSlip == ENDestinoSlip.Impressao)
 			{
 				await Imprimir(act, rs.ApostaId, rs.Slip, reimprimindo, "");
 			}
 			else
-			if (rs.DestinoSlip == ENDestinoSlip.ImagemCompartilhamento)
+			if (rs.DestinoSlip == ENDestinoSlip.CompartilhamentoImagem)
 			{
 				await CompartilharImagem(act, rs, reimprimindo, "");
 			}
 			else
-			if (rs.DestinoSlip == ENDestinoSlip.Link)
+			if (rs.DestinoSlip == ENDestinoSlip.CompartilhamentoLink)
 			{
 				await Aposta.CompartilharLinkx(act, new List<long> { rs.ApostaId }, "Rifa\n" + rs.UrlConsulta + "\n\n", reimprimindo, "");
 			}

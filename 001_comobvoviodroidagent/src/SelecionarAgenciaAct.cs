@@ -82,7 +82,7 @@ namespace com.obvovio.droid.agent
 
                 li = "a06";
                 // Any profile other than Leiturista is labelled "Supervisor".
-                this.tvlabel.Text = "Agências do " + ((SupervisorWf.Perfil == BelroVan.Pcl.Dto.Supervisor.ENPerfil.Leiturista) ? "Leiturista" : "Supervisor") + " " + SupervisorWf.Nome;
+                this.tvlabel.Text = "Agências do " + ((SupervisorWf.Perfil == BelroVan.Pcl.Dto.Supervisor.ENPerfil.Leitura) ? "Leiturista" : "Supervisor") + " " + SupervisorWf.Nome;
 
                 li = "a07";
                 // The picker offers only this supervisor's routes, sorted by name.

@@ -49,29 +49,29 @@ namespace com.obvovio.droid.agent {
 			List<ENStatus> r = new List<ENStatus>();
 
 			if (ss.Contains("Aberta")) {
-				r.Add (ENStatus.aberta);
+				r.Add (ENStatus.Aberta);
 			}
 
 			// "Processada" yields two values, paga here and processada below, so one chosen label
 			// adds two entries to Selecionados.
 			if (ss.Contains("Processada")) {
-				r.Add (ENStatus.paga);
+				r.Add (ENStatus.Premiada);
 			}
 
 			if (ss.Contains("Cancelada")) {
-				r.Add (ENStatus.cancelada);
+				r.Add (ENStatus.Cancelada);
 			}
 
 			if (ss.Contains("Estornada")) {
-				r.Add (ENStatus.estornada);
+				r.Add (ENStatus.Estornada);
 			}
 
 			if (ss.Contains("Processada")) {
-				r.Add (ENStatus.processada);
+				r.Add (ENStatus.Apurada);
 			}
 
 			if (ss.Contains("Processamento Parcial")) {
-				r.Add (ENStatus.processamentoparcial);
+				r.Add (ENStatus.ProcessamentoParcial);
 			}
 
 			return r;
@@ -85,19 +85,19 @@ namespace com.obvovio.droid.agent {
 		/// <param name="ss">Ss.</param>
 		public static List<string> StatusE2StatusS(List<ENStatus> ss) {
 			List<string> r = new List<string>();
-			if (ss.Contains (ENStatus.aberta)) {
+			if (ss.Contains (ENStatus.Aberta)) {
 				r.Add ("Aberta");
 			}
-			if (ss.Contains (ENStatus.paga)) {
+			if (ss.Contains (ENStatus.Premiada)) {
 				r.Add ("Processada");
 			}
-			if (ss.Contains (ENStatus.cancelada)) {
+			if (ss.Contains (ENStatus.Cancelada)) {
 				r.Add ("Cancelada");
 			}
-			if (ss.Contains (ENStatus.estornada)) {
+			if (ss.Contains (ENStatus.Estornada)) {
 				r.Add ("Estornada");
 			}
-			if (ss.Contains (ENStatus.processamentoparcial)) {
+			if (ss.Contains (ENStatus.ProcessamentoParcial)) {
 				r.Add ("Processamento Parcial");
 			}
 			return r;

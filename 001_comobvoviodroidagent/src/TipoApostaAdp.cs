@@ -181,12 +181,12 @@ namespace com.obvovio.droid.agent
 
             switch (item)
             {
-                case TipoAposta.ENTipo.Voadora:
+                case TipoAposta.ENTipo.AE:
                     holder.tvnome.Text = "AE";
                     holder.iv.SetImageResource(Resource.Drawable.rty);
                     holder.iv.Visibility = ViewStates.Visible;
                     break;
-                case TipoAposta.ENTipo.AVoadora:
+                case TipoAposta.ENTipo.AV:
                     holder.tvnome.Text = "AV";
                     holder.iv.SetImageResource(Resource.Drawable.rty);
                     holder.iv.Visibility = ViewStates.Visible;
@@ -196,98 +196,98 @@ namespace com.obvovio.droid.agent
                     holder.iv.SetImageResource(Resource.Drawable.jblogo);
                     holder.iv.Visibility = ViewStates.Visible;
                     break;
-                case TipoAposta.ENTipo.Super5:
+                case TipoAposta.ENTipo.S5:
                     holder.tvnome.Text = "Super 5";
                     holder.iv.SetImageResource(Resource.Drawable.super5logo);
                     holder.iv.Visibility = ViewStates.Visible;
                     break;
-                case TipoAposta.ENTipo.Super6:
+                case TipoAposta.ENTipo.S6:
                     holder.tvnome.Text = "Super 6";
                     holder.iv.SetImageResource(Resource.Drawable.super6logo);
                     holder.iv.Visibility = ViewStates.Visible;
                     break;
 
-                case TipoAposta.ENTipo.RifaOuro:
+                case TipoAposta.ENTipo.RF:
                     holder.tvnome.Text = "Rifa";
                     holder.iv.SetImageResource(Resource.Drawable.agtii2);
                     holder.iv.Visibility = ViewStates.Visible;
                     break;
-                case TipoAposta.ENTipo.BolaoAE:
+                case TipoAposta.ENTipo.BN:
                     holder.tvnome.Text = "Bolão AE";
                     holder.iv.SetImageResource(Resource.Drawable.bolaologo);
                     holder.iv.Visibility = ViewStates.Visible;
                     break;
-                case TipoAposta.ENTipo.Bolao:
+                case TipoAposta.ENTipo.BO:
                     holder.tvnome.Text = "Bolão";
                     holder.iv.SetImageResource(Resource.Drawable.bolaologo2);
                     holder.iv.Visibility = ViewStates.Visible;
                     break;
-                case TipoAposta.ENTipo.MatinalDezena:
+                case TipoAposta.ENTipo.BD:
                     holder.tvnome.Text = "Bolão Dezena";
                     holder.iv.SetImageResource(Resource.Drawable.bolaologo3);
                     holder.iv.Visibility = ViewStates.Visible;
                     break;
-                case TipoAposta.ENTipo.Keno:
+                case TipoAposta.ENTipo.KE:
                     holder.tvnome.Text = "Keno do Zenvivik";
                     holder.iv.SetImageResource(Resource.Drawable.kenologo);
                     holder.iv.Visibility = ViewStates.Visible;
                     break;
-                case TipoAposta.ENTipo.LoteriaMania:
+                case TipoAposta.ENTipo.QS:
                     holder.tvnome.Text = "Quina do Zenvivik";
                     holder.iv.SetImageResource(Resource.Drawable.loteriamanialogo);
                     holder.iv.Visibility = ViewStates.Visible;
                     break;
-                case TipoAposta.ENTipo.Seninha:
+                case TipoAposta.ENTipo.SS:
                     holder.tvnome.Text = "Sena do Zenvivik";
                     holder.iv.SetImageResource(Resource.Drawable.mlogo);
                     holder.iv.Visibility = ViewStates.Visible;
                     break;
-                case TipoAposta.ENTipo.TimeMania:
+                case TipoAposta.ENTipo.TC:
                     holder.tvnome.Text = "Time Certo do Zenvivik";
                     holder.iv.SetImageResource(Resource.Drawable.timemanialogo);
                     holder.iv.Visibility = ViewStates.Visible;
                     break;
-                case TipoAposta.ENTipo.LoteriasCaixa:
-                    holder.tvnome.Text = TipoAposta.ENTipo.LoteriasCaixa.GetLabel();
-                    holder.iv.SetImageResource(TipoAposta.ENTipo.LoteriasCaixa.GetIcon());
+                case TipoAposta.ENTipo.RD:
+                    holder.tvnome.Text = TipoAposta.ENTipo.RD.GetLabel();
+                    holder.iv.SetImageResource(TipoAposta.ENTipo.RD.GetIcon());
                     holder.iv.Visibility = ViewStates.Visible;
                     break;
-                case TipoAposta.ENTipo.Lotinha:
+                case TipoAposta.ENTipo.LT:
                     holder.tvnome.Text = "Lotinha";
                     holder.iv.SetImageResource(Resource.Drawable.lotinhadeouro);
                     holder.iv.Visibility = ViewStates.Visible;
                     break;
-                case TipoAposta.ENTipo.LotinhaAdvs:
-                    holder.tvnome.Text = TipoAposta.ENTipo.LotinhaAdvs.GetLabel();
-                    holder.iv.SetImageResource(TipoAposta.ENTipo.LotinhaAdvs.GetIcon());
+                case TipoAposta.ENTipo.RG:
+                    holder.tvnome.Text = TipoAposta.ENTipo.RG.GetLabel();
+                    holder.iv.SetImageResource(TipoAposta.ENTipo.RG.GetIcon());
                     holder.iv.Visibility = ViewStates.Visible;
                     break;
-                case TipoAposta.ENTipo.BingoCasa:
-                    holder.tvnome.Text = TipoAposta.ENTipo.BingoCasa.GetLabel();
-                    holder.iv.SetImageResource(TipoAposta.ENTipo.BingoCasa.GetIcon());
+                case TipoAposta.ENTipo.RC:
+                    holder.tvnome.Text = TipoAposta.ENTipo.RC.GetLabel();
+                    holder.iv.SetImageResource(TipoAposta.ENTipo.RC.GetIcon());
                     holder.iv.Visibility = ViewStates.Visible;
                     break;
-                case TipoAposta.ENTipo.SuperShow7Gols:
-                    holder.tvnome.Text = TipoAposta.ENTipo.SuperShow7Gols.GetLabel();
-                    holder.iv.SetImageResource(TipoAposta.ENTipo.SuperShow7Gols.GetIcon());
+                case TipoAposta.ENTipo.RM:
+                    holder.tvnome.Text = TipoAposta.ENTipo.RM.GetLabel();
+                    holder.iv.SetImageResource(TipoAposta.ENTipo.RM.GetIcon());
                     holder.iv.Visibility = ViewStates.Visible;
                     break;
-                case TipoAposta.ENTipo.SuperShowOriginal:
+                case TipoAposta.ENTipo.SR:
                     holder.tvnome.Text = "Super Show";
                     holder.iv.SetImageResource(Resource.Drawable.supershowlogo);
                     holder.iv.Visibility = ViewStates.Visible;
                     break;
-                case TipoAposta.ENTipo.LotinhaEspecial:
+                case TipoAposta.ENTipo.LD:
                     holder.tvnome.Text = "Lotinha Zenvivik";
                     holder.iv.SetImageResource(Resource.Drawable.lotinhaespecial);
                     holder.iv.Visibility = ViewStates.Visible;
                     break;
-                case TipoAposta.ENTipo.Bingo:
+                case TipoAposta.ENTipo.BI:
                     holder.tvnome.Text = "Bingo";
                     holder.iv.SetImageResource(Resource.Drawable.bingologo);
                     holder.iv.Visibility = ViewStates.Visible;
                     break;
-                case TipoAposta.ENTipo.SuperShowPeninha:
+                case TipoAposta.ENTipo.SM:
                     holder.tvnome.Text = "Super Mania";
                     holder.iv.SetImageResource(Resource.Drawable.supershowlogo_peninha);
                     holder.iv.Visibility = ViewStates.Visible;

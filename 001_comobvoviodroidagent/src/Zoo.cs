@@ -78,7 +78,7 @@ namespace com.obvovio.droid.agent
             // while still pending; with a tolerance of 5 and DL at 14:00 it disappears at 14:05.
             // Sorting by D, then No, then EI keeps draws with equal date and name in a stable
             // order.
-            var extrs = Contexto.Ctx.ExtracoesZoox.Where(x => x.DL.AddMinutes(Contexto.Ctx.ToleranciaExtracaoMinutosx()) > DateTime.Now && x.St == Extracao.ENStatus.Pendente).OrderBy(x => x.D).ThenBy(x => x.No).ThenBy(x => x.EI).ToList();
+            var extrs = Contexto.Ctx.ExtracoesZoox.Where(x => x.DL.AddMinutes(Contexto.Ctx.ToleranciaExtracaoMinutosx()) > DateTime.Now && x.St == Extracao.ENStatus.Aberta).OrderBy(x => x.D).ThenBy(x => x.No).ThenBy(x => x.EI).ToList();
             itens.Clear();
             // Without a ticket there are no bets to check, so every open draw is shown.
             if (Act.Aposta == null)

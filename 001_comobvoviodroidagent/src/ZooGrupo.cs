@@ -23,7 +23,7 @@ namespace com.obvovio.droid.agent
 
             if (g == "") return;
 
-            NomeBicho = ENModalidadeZoo.GetNomeGrupoFromGrupo(Grupo);
+            NomeBicho = GetNomeGrupoFromGrupo(Grupo);
         }
 
         public string NomeGrupo()

@@ -55,12 +55,12 @@ namespace com.obvovio.droid.agent
 			// The two middle quick buttons take their draw string from Tag. The click handlers and
 			// the highlight check compare Corridas with that Tag, so Tag must be set for every
 			// mode. In other modes it is empty, and those buttons stay hidden.
-			if (detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.ZootecaSesoes) {
+			if (detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.DG) {
 				btxaycorridas.Text = "1 e 2";
 				btxaycorridas.Tag = "12";
 				btzawcorridas.Text = "4 e 5";
 				btzawcorridas.Tag = "45";
-			}else if (detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.ViraTrio) {
+			}else if (detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.TG) {
 				btxaycorridas.Text = "1 a 3";
 				btxaycorridas.Tag = "123";
 				btzawcorridas.Text = "3 a 5";
@@ -85,7 +85,7 @@ namespace com.obvovio.droid.agent
 			btaddpassevv = this.v.FindViewById<Button>(Resource.Id.buttonEZCAdppassevv);
 			btaddinvertido = this.v.FindViewById<Button>(Resource.Id.buttonEZCAdpinvertido);
 
-			gv.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.APOSTA_NORMAL);
+			gv.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.Padrao);
 			itens = new List<string> ();
 			// Each code in the range's Corridas becomes a one-char string. Grid positions follow
 			// that order, and these strings are matched by char against detalhe.Corridas.
@@ -234,45 +234,45 @@ namespace com.obvovio.droid.agent
 		{
 			base.NotifyDataSetChanged ();
 
-			bt1corridas.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.COMISSAO_DESCONTO);
+			bt1corridas.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.Alternativa);
 			CorBotao(bt1corridas, detalhe.Corridas == "1");
 			// The "1 to 5" presets appear only when the range has more than five draws.
-			bt1a5corridas.Visibility = Utils.ViewStateTrueVisibleFalseGone(detalhe.ModalidadeZooId != ModalidadeZoo.ENModalidadeZoo.ZootecaSesoes && detalhe.ModalidadeZooId != ModalidadeZoo.ENModalidadeZoo.ViraTrio && detalhe.FaixaZoo.Corridas.Length > 5);
+			bt1a5corridas.Visibility = Utils.ViewStateTrueVisibleFalseGone(detalhe.ModalidadeZooId != ModalidadeZoo.ENModalidadeZoo.DG && detalhe.ModalidadeZooId != ModalidadeZoo.ENModalidadeZoo.TG && detalhe.FaixaZoo.Corridas.Length > 5);
 			CorBotao(bt1a5corridas, detalhe.Corridas == "12345");
-			bttodascorridas.Visibility = Utils.ViewStateTrueVisibleFalseGone(detalhe.ModalidadeZooId != ModalidadeZoo.ENModalidadeZoo.ZootecaSesoes && detalhe.ModalidadeZooId != ModalidadeZoo.ENModalidadeZoo.ViraTrio);
+			bttodascorridas.Visibility = Utils.ViewStateTrueVisibleFalseGone(detalhe.ModalidadeZooId != ModalidadeZoo.ENModalidadeZoo.DG && detalhe.ModalidadeZooId != ModalidadeZoo.ENModalidadeZoo.TG);
 			bttodascorridas.Text = "1º ao " + detalhe.FaixaZoo.getLastCorrida () + "º";
 			CorBotao(bttodascorridas, detalhe.Corridas == detalhe.FaixaZoo.Corridas);
-			btxaycorridas.Visibility = Utils.ViewStateTrueVisibleFalseGone(detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.ZootecaSesoes || detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.ViraTrio);
+			btxaycorridas.Visibility = Utils.ViewStateTrueVisibleFalseGone(detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.DG || detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.TG);
 			CorBotao(btxaycorridas, detalhe.Corridas == btxaycorridas.Tag.ToString());
-			btzawcorridas.Visibility = Utils.ViewStateTrueVisibleFalseGone(detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.ZootecaSesoes || detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.ViraTrio);
+			btzawcorridas.Visibility = Utils.ViewStateTrueVisibleFalseGone(detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.DG || detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.TG);
 			CorBotao(btzawcorridas, detalhe.Corridas == btzawcorridas.Tag.ToString());
-			bttodassequenciais.Visibility = Utils.ViewStateTrueVisibleFalseGone(detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.ZootecaSesoes || detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.ViraTrio);
-			bttodascompletas.Visibility = Utils.ViewStateTrueVisibleFalseGone(detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.ZootecaSesoes || detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.ViraTrio);
+			bttodassequenciais.Visibility = Utils.ViewStateTrueVisibleFalseGone(detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.DG || detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.TG);
+			bttodascompletas.Visibility = Utils.ViewStateTrueVisibleFalseGone(detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.DG || detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.TG);
 			CorBotao(bttodassequenciais,detalhe.Corridas.StartsWith("aoS"));
 			CorBotao(bttodascompletas,detalhe.Corridas.StartsWith("aoC"));
-			btaddseco.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.APOSTA_NORMAL && detalhe.FaixaZoo.PermiteSeco);
+			btaddseco.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.Padrao && detalhe.FaixaZoo.PermiteSeco);
 			CorBotao(btaddseco,detalhe.AddSeco);
-			btaddseco1a5corridas.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.APOSTA_NORMAL && detalhe.FaixaZoo.PermiteSeco && detalhe.FaixaZoo.Corridas.Length > 5);
+			btaddseco1a5corridas.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.Padrao && detalhe.FaixaZoo.PermiteSeco && detalhe.FaixaZoo.Corridas.Length > 5);
 			CorBotao(btaddseco1a5corridas,detalhe.AddSeco && detalhe.Corridas == "12345");
-			btaddseco2a5corridas.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.APOSTA_NORMAL && detalhe.FaixaZoo.PermiteSeco && detalhe.FaixaZoo.Corridas.Length > 5);
+			btaddseco2a5corridas.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.Padrao && detalhe.FaixaZoo.PermiteSeco && detalhe.FaixaZoo.Corridas.Length > 5);
 			CorBotao(btaddseco2a5corridas,detalhe.AddSeco && detalhe.Corridas == "2345");
 			// A container is shown only when at least one of its buttons is visible. So the
 			// buttons must be updated before their container, as they are here.
-			lladdseco1a5corridas.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.APOSTA_NORMAL && (btaddseco2a5corridas.Visibility == ViewStates.Visible || btaddseco2a5corridas.Visibility == ViewStates.Visible));
-			btaddsecotodascorridas.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.APOSTA_NORMAL && detalhe.FaixaZoo.PermiteSeco);
+			lladdseco1a5corridas.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.Padrao && (btaddseco2a5corridas.Visibility == ViewStates.Visible || btaddseco2a5corridas.Visibility == ViewStates.Visible));
+			btaddsecotodascorridas.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.Padrao && detalhe.FaixaZoo.PermiteSeco);
 			btaddsecotodascorridas.Text = "Seco + 1º ao " + detalhe.FaixaZoo.getLastCorrida () + "º";
 			CorBotao(btaddsecotodascorridas,detalhe.AddSeco && detalhe.Corridas == detalhe.FaixaZoo.Corridas);
-			btaddseco2todascorridas.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.APOSTA_NORMAL && detalhe.FaixaZoo.PermiteSeco);
+			btaddseco2todascorridas.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.Padrao && detalhe.FaixaZoo.PermiteSeco);
 			btaddseco2todascorridas.Text = "Seco + 2º ao " + detalhe.FaixaZoo.getLastCorrida () + "º";
 			CorBotao(btaddseco2todascorridas,detalhe.AddSeco && detalhe.Corridas == detalhe.FaixaZoo.Corridas.Substring(1));
-			btaddinvertido.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.APOSTA_NORMAL && (detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.Zootemas || detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.TeoremasZoo || detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.TeoAlistossis));
+			btaddinvertido.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.Padrao && (detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.M || detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.C || detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.MC));
 			CorBotao(btaddinvertido,detalhe.AddInvertido);
-			lladdsecotodascorridas.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.APOSTA_NORMAL && (btaddsecotodascorridas.Visibility == ViewStates.Visible || btaddseco2todascorridas.Visibility == ViewStates.Visible));
-			btaddgrupo.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.APOSTA_NORMAL && detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.ZootecaTodasCorridas);
+			lladdsecotodascorridas.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.Padrao && (btaddsecotodascorridas.Visibility == ViewStates.Visible || btaddseco2todascorridas.Visibility == ViewStates.Visible));
+			btaddgrupo.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.Padrao && detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.DZ);
 			CorBotao(btaddgrupo,detalhe.AddGrupo);
-			btaddpasse.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.APOSTA_NORMAL && detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.ZootecaSesoes);
+			btaddpasse.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.Padrao && detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.DG);
 			CorBotao(btaddpasse,detalhe.AddPasse);
-			btaddpassevv.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.APOSTA_NORMAL && detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.ZootecaSesoes);
+			btaddpassevv.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.PadraoAgenteLogado.TabelaZoo.Operacao == TabelaZoo.ENOperacao.Padrao && detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.DG);
 			CorBotao(btaddpassevv,detalhe.AddPasseVV);
 			// The extras row is hidden when none of its four toggles applies to the current mode
 			// and operation.
@@ -281,10 +281,10 @@ namespace com.obvovio.droid.agent
 			// into the "aoC" form by clicking that button in code. Its handler sets Corridas to
 			// "aoC" plus the length and calls this method again. The check then fails, so the
 			// recursion stops after one extra pass.
-			if (detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.ZootecaSesoes) {
+			if (detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.DG) {
 				if (detalhe.Corridas == detalhe.FaixaZoo.Corridas)
 					bttodascompletas.PerformClick ();
-			} else if (detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.ViraTrio) {
+			} else if (detalhe.ModalidadeZooId == ModalidadeZoo.ENModalidadeZoo.TG) {
 				if (detalhe.Corridas == detalhe.FaixaZoo.Corridas)
 					bttodascompletas.PerformClick ();
 			}

@@ -34,6 +34,11 @@ Public Class Aposta
         Padrao
         PreVenda
         Rapidinha
+        Aplicativo
+        Tablet
+        AM
+        EMISSOR
+        PORTALAPOSTAS
     End Enum
     Public Shared Function GetStatusNome(ByVal s As Aposta.ENStatus) As String
         Dim tmp As String

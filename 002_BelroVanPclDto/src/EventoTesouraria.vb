@@ -3,6 +3,11 @@ Public Class EventoTesouraria
         Debito = 0
         Credito = 1
         Transferencia = 2
+        SuprimentoEspecie = 3
+        SuprimentoBonus = 4
+        RetiradaEspecie = 5
+        RetiradaBonus = 6
+        CambioPremio = 7
     End Enum
 
     Public Property EventoTesourariaId As Integer

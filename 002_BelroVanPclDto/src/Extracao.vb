@@ -24,6 +24,18 @@ Public Class Extracao
         SR = 10
         LD = 11
         SM = 12
+        LT24 = 13
+        LT_FEDERAL = 14
+        LT_LOTECE = 15
+        LT_LOTEP = 16
+        LT_LOTERJ = 17
+        LT_LOTESC = 18
+        LT_LOTIMANIA = 19
+        LT_MINASNOITE = 20
+        LT_NACIONAL = 21
+        LT_NORDESTE = 22
+        LT_TIMEMANIA = 23
+        LT_TRIPLAL = 24
     End Enum
 
 

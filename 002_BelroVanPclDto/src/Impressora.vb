@@ -17,6 +17,7 @@ Public Class Impressora
         I58Gertec
         I58LUXPAY
         ISUNMI
+        Nenhuma = 12
     End Enum
 
 End Class

@@ -3,6 +3,7 @@ Public Class Mercado
     Public Enum ENCobertura
         PM = 0
         AV = 1
+        Todas = 2
     End Enum
     Public Property MercadoId As Integer
     Public Property Nome As String

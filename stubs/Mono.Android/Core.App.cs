@@ -40,6 +40,8 @@ namespace Android.App
 		public Intent Intent { get; set; }
 		public string Title { get; set; }
 		public bool IsFinishing { get; internal set; }
+		/// <summary>True while this is the resumed activity in front.</summary>
+		public bool HasWindowFocus => Resumed && AndroidHost.TopActivity == this;
 		public Application Application => AndroidHost.Application;
 		public ActionBar ActionBar => actionBar ??= new ActionBar();
 		public Window Window { get; } = new Window();
@@ -77,7 +79,6 @@ namespace Android.App
 		}
 
 		public override void StartActivity(Intent intent) => AndroidHost.Start(this, intent, -1);
-		public void StartActivity(Type type) => StartActivity(new Intent(this, type));
 		public void StartActivityForResult(Intent intent, int requestCode) => AndroidHost.Start(this, intent, requestCode);
 		public void SetResult(Result resultCode) { ResultCode = resultCode; ResultData = null; }
 		public void SetResult(Result resultCode, Intent data) { ResultCode = resultCode; ResultData = data; }
@@ -112,7 +113,7 @@ namespace Android.App
 	}
 
 	[Flags]
-	public enum PendingIntentFlags { UpdateCurrent = 0x8000000, Immutable = 0x4000000 }
+	public enum PendingIntentFlags { UpdateCurrent = 0x8000000 }
 
 	/// <summary>A window over the activity: shown, it is the top of AndroidHost.Windows until dismissed.</summary>
 	public partial class Dialog : Java.Lang.Object
@@ -121,7 +122,6 @@ namespace Android.App
 		bool cancelable = true;
 
 		public Dialog(Context context) { Context = context; }
-		public Dialog(Context context, int themeResId) : this(context) { }
 
 		public Context Context { get; }
 		public bool IsShowing { get; private set; }
@@ -133,12 +133,9 @@ namespace Android.App
 		public bool HostCancelable => cancelable;
 
 		public event EventHandler DismissEvent;
-		public event EventHandler CancelEvent;
 
 		public virtual void SetTitle(string title) { HostTitle = title; }
 		public void SetContentView(View view) { HostView = view; }
-		public void SetContentView(int layoutResID) { HostView = LayoutInflater.From(Context).Inflate(layoutResID, null); }
-		public T FindViewById<T>(int id) where T : View => HostView?.FindViewById<T>(id);
 		public void SetCancelable(bool flag) { cancelable = flag; }
 		public void SetCanceledOnTouchOutside(bool cancel) { }
 		public bool RequestWindowFeature(int featureId) => true;
@@ -157,12 +154,6 @@ namespace Android.App
 			AndroidHost.Windows.Remove(this);
 			DismissEvent?.Invoke(this, EventArgs.Empty);
 		}
-
-		public void Cancel()
-		{
-			CancelEvent?.Invoke(this, EventArgs.Empty);
-			Dismiss();
-		}
 	}
 
 	public partial class AlertDialog : Dialog
@@ -171,7 +162,6 @@ namespace Android.App
 
 		public void SetMessage(string message) { HostMessage = message; }
 		public void SetMessage(Java.Lang.ICharSequence message) { HostMessage = message?.ToString(); }
-		public void SetView(View view) { HostView = view; }
 		public void SetButton(string text, EventHandler<DialogClickEventArgs> handler) { AddButton(text, -1, handler); }
 
 		/// <summary>A press runs the handler and then dismisses the dialog, as Android does.</summary>
@@ -188,17 +178,10 @@ namespace Android.App
 		{
 			readonly AlertDialog dialog;
 			public Builder(Context context) { dialog = new AlertDialog(context); }
-			public Builder(Context context, int themeResId) : this(context) { }
 
 			public Builder SetTitle(string title) { dialog.SetTitle(title); return this; }
 			public Builder SetMessage(string message) { dialog.SetMessage(message); return this; }
-			public Builder SetView(View view) { dialog.SetView(view); return this; }
 			public Builder SetCancelable(bool cancelable) { dialog.SetCancelable(cancelable); return this; }
-			public Builder SetItems(string[] items, EventHandler<DialogClickEventArgs> handler)
-			{
-				for (int i = 0; i < items.Length; i++) dialog.AddButton(items[i], i, handler);
-				return this;
-			}
 			/// <summary>Choosing an item runs the handler and leaves the dialog open, as Android does.</summary>
 			public Builder SetSingleChoiceItems(string[] items, int checkedItem, EventHandler<DialogClickEventArgs> handler)
 			{

@@ -3,7 +3,6 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using System.Xml.Linq;
 using Android.App;
 using Android.OS;
@@ -21,9 +20,10 @@ namespace Android.Content
 		public virtual string PackageName => AndroidHost.PackageName;
 		public virtual PM.PackageManager PackageManager => AndroidHost.PackageManagerInstance;
 		public virtual Res.Resources Resources => Res.Resources.Instance;
+		/// <summary>The app's cache folder, in the data folder.</summary>
+		public virtual Java.IO.File CacheDir { get { var f = new Java.IO.File(System.IO.Path.Combine(AndroidHost.DataDir, "cache")); System.IO.Directory.CreateDirectory(f.AbsolutePath); return f; } }
 		public string GetString(int resId) => Resources.GetString(resId);
 
-		public virtual ContentResolver ContentResolver => ContentResolver.Instance;
 		public virtual Java.Lang.Object GetSystemService(string name) => AndroidHost.GetService(name);
 
 		public virtual void StartActivity(Intent intent) => AndroidHost.Start(null, intent, -1);
@@ -31,13 +31,8 @@ namespace Android.Content
 
 	public partial class ContextWrapper : Context { }
 
-	public partial class ContentResolver : Java.Lang.Object
-	{
-		internal static readonly ContentResolver Instance = new ContentResolver();
-	}
-
 	[Flags]
-	public enum ActivityFlags { NoAnimation = 0x10000, ClearTop = 0x4000000, NewTask = 0x10000000, SingleTop = 0x20000000, ClearTask = 0x8000 }
+	public enum ActivityFlags { NoAnimation = 0x10000, ReorderToFront = 0x20000, ClearTop = 0x4000000, SingleTop = 0x20000000 }
 
 	/// <summary>Names the activity to start (its type) or an action no activity of the app handles; keeps its extras.</summary>
 	public partial class Intent : Java.Lang.Object
@@ -45,12 +40,34 @@ namespace Android.Content
 		internal Type Component;
 		public Intent() { }
 		public Intent(string action) { Action = action; }
+		public Intent(string action, Android.Net.Uri uri) { Action = action; Data = uri; }
 		public Intent(Context packageContext, Type type) { Component = type; }
+
+		public const string ActionView = "android.intent.action.VIEW";
+		public const string ActionSend = "android.intent.action.SEND";
+		public const string ActionSendMultiple = "android.intent.action.SEND_MULTIPLE";
+		public const string ExtraStream = "android.intent.extra.STREAM";
+		public const string ExtraSubject = "android.intent.extra.SUBJECT";
+		public const string ExtraText = "android.intent.extra.TEXT";
+
 		public string Action { get; set; }
+		public Android.Net.Uri Data { get; set; }
+		public string Type { get; private set; }
 		public ActivityFlags Flags { get; set; }
 		public Bundle Extras { get; private set; }
 
 		public Intent AddFlags(ActivityFlags flags) { Flags |= flags; return this; }
+		public Intent SetType(string type) { Type = type; return this; }
+		public Intent PutParcelableArrayListExtra(string name, IList<IParcelable> value) { (Extras ??= new Bundle()).Values[name] = value; return this; }
+
+		/// <summary>The system's "share with" chooser over the target intent.</summary>
+		public static Intent CreateChooser(Intent target, string title) => new Intent("android.intent.action.CHOOSER") { chooserTarget = target };
+		Intent chooserTarget;
+
+		/// <summary>How the device log shows an intent no activity of the app handles.</summary>
+		public override string ToString() =>
+			chooserTarget != null ? Action + " " + chooserTarget
+			: string.Join(" ", new[] { Action, Data?.ToString(), Type }.Concat(Extras?.Values.Select(kv => kv.Key + "=" + (kv.Value is System.Collections.IEnumerable e && !(kv.Value is string) ? string.Join(",", e.Cast<object>()) : kv.Value)) ?? Enumerable.Empty<string>()).Where(x => !string.IsNullOrEmpty(x)));
 		public Intent PutExtra(string name, string value) { (Extras ??= new Bundle()).PutString(name, value); return this; }
 		public string GetStringExtra(string name) => Extras?.GetString(name);
 	}
@@ -58,25 +75,16 @@ namespace Android.Content
 
 namespace Android.Content.Res
 {
-	public enum Orientation { Undefined = 0, Portrait = 1, Landscape = 2 }
-
-	public partial class Configuration : Java.Lang.Object
-	{
-		public Orientation Orientation { get; set; } = Orientation.Portrait;
-	}
+	public partial class Configuration : Java.Lang.Object { }
 
 	/// <summary>The app's resources: strings from Resources/values/*.xml found by the app's Resource.String ids.</summary>
 	public partial class Resources : Java.Lang.Object
 	{
 		internal static readonly Resources Instance = new Resources();
-		Dictionary<int, string> names;
+		public Android.Util.DisplayMetrics DisplayMetrics { get; } = new Android.Util.DisplayMetrics();
 		Dictionary<string, string> strings;
 
-		internal static Type AppResourceClass(string nested) =>
-			AppDomain.CurrentDomain.GetAssemblies().Where(a => !a.IsDynamic && a.GetName().Name != "Mono.Android")
-				.SelectMany(a => { try { return a.GetTypes(); } catch (ReflectionTypeLoadException e) { return e.Types.Where(t => t != null); } })
-				.FirstOrDefault(t => t.DeclaringType != null && t.Name == nested && t.DeclaringType.FullName.EndsWith(".Resource") && t.DeclaringType.DeclaringType == null);
-
+		/// <summary>The value of &lt;string name="…"&gt; in Resources/values/*.xml beside the program; null when there is none.</summary>
 		internal string GetStringByName(string name)
 		{
 			if (strings == null)
@@ -94,13 +102,7 @@ namespace Android.Content.Res
 
 		public string GetString(int id)
 		{
-			if (names == null)
-			{
-				var t = AppResourceClass("String");
-				names = t == null ? new Dictionary<int, string>() : t.GetFields(BindingFlags.Public | BindingFlags.Static).Where(f => f.FieldType == typeof(int))
-					.GroupBy(f => (int)f.GetValue(null)).ToDictionary(g => g.Key, g => g.First().Name);
-			}
-			if (!names.TryGetValue(id, out var name)) throw new NotFoundException("String resource ID #0x" + id.ToString("x"));
+			var name = Android.Views.ResourceNames.Name("String", id) ?? throw new NotFoundException("String resource ID #0x" + id.ToString("x"));
 			return GetStringByName(name) ?? throw new NotFoundException("String resource " + name);
 		}
 
@@ -115,8 +117,8 @@ namespace Android.Content.PM
 {
 	[Flags]
 	public enum ConfigChanges { Orientation = 0x80, KeyboardHidden = 0x20, ScreenSize = 0x400 }
-	public enum LaunchMode { Multiple = 0, SingleTop = 1, SingleTask = 2, SingleInstance = 3 }
-	public enum ScreenOrientation { Unspecified = -1, Landscape = 0, Portrait = 1, SensorPortrait = 7 }
+	public enum LaunchMode { SingleTop = 1, SingleTask = 2, SingleInstance = 3 }
+	public enum ScreenOrientation { Portrait = 1, SensorPortrait = 7 }
 
 	public partial class PackageInfo : Java.Lang.Object
 	{

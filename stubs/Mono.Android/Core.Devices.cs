@@ -38,11 +38,9 @@ namespace Android.Locations
 	{
 		public const string GpsProvider = "gps";
 		static readonly List<ILocationListener> listeners = new List<ILocationListener>();
-		static Location last;
 
 		public bool IsProviderEnabled(string provider) => provider == GpsProvider;
 		public IList<string> GetProviders(Criteria criteria, bool enabledOnly) => new List<string> { GpsProvider };
-		public Location GetLastKnownLocation(string provider) => provider == GpsProvider ? last : null;
 		public void RequestLocationUpdates(string provider, long minTime, float minDistance, ILocationListener listener)
 		{
 			lock (listeners) if (!listeners.Contains(listener)) listeners.Add(listener);
@@ -55,7 +53,6 @@ namespace Android.Locations
 		internal static void SetFix(double lat, double lon)
 		{
 			var loc = new Location(GpsProvider) { Latitude = lat, Longitude = lon, Time = DateTimeOffset.UtcNow.ToUnixTimeMilliseconds() };
-			last = loc;
 			ILocationListener[] to;
 			lock (listeners) to = listeners.ToArray();
 			foreach (var l in to) l.OnLocationChanged(loc);
@@ -69,30 +66,27 @@ namespace Android.Bluetooth
 	public sealed partial class BluetoothAdapter : Java.Lang.Object
 	{
 		public static BluetoothAdapter DefaultAdapter { get; } = new BluetoothAdapter();
-		static readonly BluetoothDevice printer = new BluetoothDevice("BLUETOOTH PRINTER", "00:11:22:33:44:55");
+		static readonly BluetoothDevice printer = new BluetoothDevice("BLUETOOTH PRINTER");
 		public bool IsEnabled => true;
 		public ICollection<BluetoothDevice> BondedDevices => new List<BluetoothDevice> { printer };
 	}
 
 	public sealed partial class BluetoothDevice : Java.Lang.Object
 	{
-		internal BluetoothDevice(string name, string address) { Name = name; Address = address; }
+		internal BluetoothDevice(string name) { Name = name; }
 		public string Name { get; }
-		public string Address { get; }
 		public BluetoothSocket CreateRfcommSocketToServiceRecord(Java.Util.UUID uuid) => new BluetoothSocket();
 	}
 
-	/// <summary>Connected, its output stream appends to AndroidHost.PrinterFile; its input stream has nothing to read.</summary>
+	/// <summary>Connected, its output stream appends to AndroidHost.PrinterFile.</summary>
 	public sealed partial class BluetoothSocket : Java.Lang.Object
 	{
 		public bool IsConnected { get; private set; }
 		public Stream OutputStream { get; private set; }
-		public Stream InputStream { get; private set; }
 
-		public void Connect()
+		void Connect()
 		{
 			OutputStream = new FileStream(AndroidHost.PrinterFile, FileMode.Append, FileAccess.Write, FileShare.ReadWrite);
-			InputStream = new MemoryStream(new byte[0], false);
 			IsConnected = true;
 		}
 		public Task ConnectAsync() => Task.Run(Connect);

@@ -40,6 +40,10 @@ namespace Android.App
 		{
 			DataDir = Path.GetFullPath(dataDir);
 			Directory.CreateDirectory(DataDir);
+			// As on Android, the personal folder (Environment.SpecialFolder.Personal) is the app's files folder in the data folder.
+			Directory.CreateDirectory(Path.Combine(DataDir, "files"));
+			Environment.SetEnvironmentVariable("HOME", Path.Combine(DataDir, "files"));
+			Environment.SetEnvironmentVariable("XDG_DOCUMENTS_DIR", Path.Combine(DataDir, "files"));
 			VersionName = versionName;
 			PackageName = mainActivity.Namespace;
 			Looper.Prepare();
@@ -74,7 +78,7 @@ namespace Android.App
 			Run(() =>
 			{
 				var w = Windows.LastOrDefault();
-				if (w is Dialog d) { if (d.HostCancelable) d.Cancel(); }
+				if (w is Dialog d) { if (d.HostCancelable) d.Dismiss(); }
 				else if (w != null) w.GetType().GetMethod("Dismiss", Type.EmptyTypes)?.Invoke(w, null);
 				else TopActivity?.OnBackPressed();
 			});
@@ -113,22 +117,43 @@ namespace Android.App
 			}
 		}
 
+		/// <summary>Starts the activity the intent names, on the UI thread after the caller's code, as Android does.
+		/// An open activity of that type comes back to the front instead with ReorderToFront, with ClearTop or launch mode
+		/// SingleTask/SingleInstance (which first finish those above it), and with SingleTop when it is already in front.
+		/// An intent naming no activity of the app (an action for the system) is only written to the log.</summary>
 		internal static void Start(Activity caller, Intent intent, int requestCode)
 		{
 			if (intent.Component == null)
 			{
-				Log.Add("intent: " + intent.Action);
+				Log.Add("intent: " + intent);
 				return;
 			}
 			new Handler(Looper.MainLooper).Post(() =>
 			{
 				var below = TopActivity;
+				var attr = intent.Component.GetCustomAttribute<ActivityAttribute>();
+				var mode = attr?.LaunchMode ?? 0;
+				bool clearTop = (intent.Flags & ActivityFlags.ClearTop) != 0 || mode == Android.Content.PM.LaunchMode.SingleTask || mode == Android.Content.PM.LaunchMode.SingleInstance;
+				var open = clearTop || (intent.Flags & ActivityFlags.ReorderToFront) != 0 ? Activities.LastOrDefault(a => a.GetType() == intent.Component && !a.IsFinishing)
+					: (mode == Android.Content.PM.LaunchMode.SingleTop || (intent.Flags & ActivityFlags.SingleTop) != 0) && below?.GetType() == intent.Component ? below : null;
+				if (open != null)
+				{
+					if (clearTop)
+						foreach (var a in Activities.Reverse().TakeWhile(a => a != open)) { Remove(a); a.HostDestroy(); }
+					else if (open != below)
+					{
+						if (below != null && below.Resumed) below.HostPause();
+						lock (stack) { stack.Remove(open); stack.Add(open); }
+					}
+					if (!open.Resumed) open.HostResume();
+					return;
+				}
 				if (below != null && below.Resumed) below.HostPause();
 				var act = (Activity)Activator.CreateInstance(intent.Component);
 				act.Intent = intent;
 				act.Caller = caller;
 				act.RequestCode = requestCode;
-				var label = intent.Component.GetCustomAttribute<ActivityAttribute>()?.Label;
+				var label = attr?.Label;
 				act.Title = label != null && label.StartsWith("@string/") ? Android.Content.Res.Resources.Instance.GetStringByName(label.Substring(8)) : label;
 				lock (stack) stack.Add(act);
 				act.HostCreate();
@@ -138,27 +163,32 @@ namespace Android.App
 			});
 		}
 
+		/// <summary>Finishes the activity on the UI thread: pauses it, gives its result to the activity that started it for one,
+		/// resumes the one below and destroys it.</summary>
 		internal static void Finish(Activity act)
 		{
 			act.IsFinishing = true;
 			new Handler(Looper.MainLooper).Post(() =>
 			{
-				bool wasTop;
-				lock (stack)
-				{
-					if (!stack.Contains(act)) return;
-					wasTop = stack.Last() == act;
-				}
-				if (act.Resumed) act.HostPause();
-				lock (stack) stack.Remove(act);
-				var caller = act.Caller;
-				if (act.RequestCode >= 0 && caller != null && Activities.Contains(caller))
-					caller.HostResult(act.RequestCode, act.ResultCode, act.ResultData);
+				if (!Activities.Contains(act)) return;
+				bool wasTop = TopActivity == act;
+				Remove(act);
 				var top = TopActivity;
 				if (wasTop && top != null && !top.Resumed && !top.IsFinishing) top.HostResume();
 				act.HostDestroy();
 				if (top == null) Log.Add("app: closed");
 			});
+		}
+
+		/// <summary>Pauses the activity, takes it off the stack and gives its result to the activity that started it for one.</summary>
+		static void Remove(Activity act)
+		{
+			act.IsFinishing = true;
+			if (act.Resumed) act.HostPause();
+			lock (stack) stack.Remove(act);
+			var caller = act.Caller;
+			if (act.RequestCode >= 0 && caller != null && Activities.Contains(caller))
+				caller.HostResult(act.RequestCode, act.ResultCode, act.ResultData);
 		}
 
 		sealed class SyncList<T> : IList<T>

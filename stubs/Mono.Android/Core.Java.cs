@@ -60,6 +60,15 @@ namespace Java.Lang
 	}
 }
 
+namespace Java.IO
+{
+	public partial class File : Java.Lang.Object
+	{
+		public File(string pathname) { AbsolutePath = System.IO.Path.GetFullPath(pathname); }
+		public string AbsolutePath { get; }
+	}
+}
+
 namespace Java.Util
 {
 	public sealed partial class UUID : Java.Lang.Object

@@ -14,7 +14,6 @@ namespace Android.Speech { internal static class CoreNamespace { } }
 namespace Android.Telephony { internal static class CoreNamespace { } }
 namespace AndroidX.Core.App { internal static class CoreNamespace { } }
 namespace AndroidX.Work { internal static class CoreNamespace { } }
-namespace Java.IO { internal static class CoreNamespace { } }
 namespace Java.Interop { internal static class CoreNamespace { } }
 namespace Java.Net { internal static class CoreNamespace { } }
 namespace Java.Security { internal static class CoreNamespace { } }

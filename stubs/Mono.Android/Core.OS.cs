@@ -7,21 +7,14 @@ using System.Threading;
 namespace Android.OS
 {
 	public partial interface IBinder : Android.Runtime.IJavaObject { }
+	public partial interface IParcelable : Android.Runtime.IJavaObject { }
 
 	public sealed partial class Bundle : Java.Lang.Object
 	{
 		internal readonly Dictionary<string, object> Values = new Dictionary<string, object>();
-		public Bundle() { }
-		public Bundle(Bundle b) { if (b != null) foreach (var kv in b.Values) Values[kv.Key] = kv.Value; }
 		public bool ContainsKey(string key) => Values.ContainsKey(key);
-		public ICollection<string> KeySet() => Values.Keys;
 		public void PutString(string key, string value) => Values[key] = value;
 		public string GetString(string key) => Values.TryGetValue(key, out var v) ? v as string : null;
-		public string GetString(string key, string defaultValue) => GetString(key) ?? defaultValue;
-		public void PutInt(string key, int value) => Values[key] = value;
-		public int GetInt(string key, int defaultValue = 0) => Values.TryGetValue(key, out var v) && v is int i ? i : defaultValue;
-		public void PutBoolean(string key, bool value) => Values[key] = value;
-		public bool GetBoolean(string key, bool defaultValue = false) => Values.TryGetValue(key, out var v) && v is bool b ? b : defaultValue;
 	}
 
 	/// <summary>The one UI thread: a queue run by a thread that carries this SynchronizationContext.</summary>
@@ -55,18 +48,6 @@ namespace Android.OS
 			queue.Add((d, state));
 		}
 
-		public override void Send(SendOrPostCallback d, object state)
-		{
-			if (Thread.CurrentThread == Thread) { d(state); return; }
-			Exception error = null;
-			using (var done = new ManualResetEventSlim())
-			{
-				Post(_ => { try { d(state); } catch (Exception e) { error = e; } finally { done.Set(); } }, null);
-				done.Wait();
-			}
-			if (error != null) throw new AggregateException(error);
-		}
-
 		public override void OperationStarted() => Interlocked.Increment(ref Operations);
 		public override void OperationCompleted() => Interlocked.Decrement(ref Operations);
 		public override SynchronizationContext CreateCopy() => this;
@@ -79,39 +60,25 @@ namespace Android.OS
 		static Looper main;
 		public static Looper MainLooper => main;
 		internal static void Prepare() { main = new Looper(new UiLoop()); }
-		public static Looper MyLooper() => main != null && Thread.CurrentThread == main.Loop.Thread ? main : null;
+		internal static Looper MyLooper() => main != null && Thread.CurrentThread == main.Loop.Thread ? main : null;
 	}
 
 	public partial class Handler : Java.Lang.Object
 	{
 		readonly Looper looper;
-		public Handler() : this(Looper.MainLooper) { }
-		public Handler(Looper looper) { this.looper = looper ?? Looper.MainLooper; }
+		public Handler(Looper looper) { this.looper = looper; }
 		public bool Post(Action action)
 		{
 			looper.Loop.Post(_ => action(), null);
 			return true;
 		}
-		public bool PostDelayed(Action action, long delayMillis)
-		{
-			var loop = looper.Loop;
-			System.Threading.Tasks.Task.Delay(TimeSpan.FromMilliseconds(Math.Max(0, delayMillis))).ContinueWith(_ => loop.Post(s => action(), null));
-			return true;
-		}
 	}
-
-	public enum BuildVersionCodes { M = 23, N = 24, O = 26, P = 28, Q = 29, R = 30 }
 
 	/// <summary>Fixed, plain values of the stand-in device.</summary>
 	public static partial class Build
 	{
-		public static string Manufacturer => "Stand-in";
-		public static string Model => "AndroidDevice";
-		public static string Brand => "stand-in";
-		public static string Serial => "STANDIN0001";
 		public static partial class VERSION
 		{
-			public static BuildVersionCodes SdkInt => BuildVersionCodes.R;
 			public static string Release => "11";
 		}
 	}

@@ -7,11 +7,12 @@ namespace Android.Util
 
 	public enum ComplexUnitType { Px = 0, Dip = 1, Sp = 2, Pt = 3, In = 4, Mm = 5 }
 
-	/// <summary>The stand-in screen: 720 x 1280 pixels.</summary>
+	/// <summary>The stand-in screen: 720 x 1280 pixels at density 2.</summary>
 	public partial class DisplayMetrics : Java.Lang.Object
 	{
 		public int WidthPixels { get; set; } = 720;
 		public int HeightPixels { get; set; } = 1280;
+		public float Density { get; set; } = 2f;
 	}
 
 	/// <summary>Each call appends "log: X/tag: message" to the device log.</summary>

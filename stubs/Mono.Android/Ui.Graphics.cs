@@ -24,8 +24,6 @@ namespace Android.Graphics
 		public override string ToString() => "#" + ((uint)argb).ToString("x8");
 
 		public static Color FromArgb(int argb) => new Color(argb);
-		public static Color Argb(int a, int r, int g, int b) => new Color(r, g, b, a);
-		public static Color Rgb(int r, int g, int b) => new Color(r, g, b);
 
 		static readonly Dictionary<string, int> names = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase)
 		{
@@ -45,15 +43,9 @@ namespace Android.Graphics
 			throw new ArgumentException("Unknown color");
 		}
 
-		public static Color Black => new Color(names["black"]);
-		public static Color DarkGray => new Color(names["darkgray"]);
-		public static Color Gray => new Color(names["gray"]);
-		public static Color LightGray => new Color(names["lightgray"]);
 		public static Color White => new Color(names["white"]);
 		public static Color Red => new Color(names["red"]);
 		public static Color Green => new Color(names["green"]);
-		public static Color Blue => new Color(names["blue"]);
-		public static Color Yellow => new Color(names["yellow"]);
 		public static Color Transparent => new Color(0);
 	}
 }

@@ -39,10 +39,10 @@ namespace Android.Views
 		{
 			lock (byId)
 			{
-				if (byId.ContainsKey(kind)) return;
+				if (byId.ContainsKey(kind) || Resource == null) return;
 				var ids = new Dictionary<int, string>();
 				var names = new Dictionary<string, int>();
-				var nested = Resource?.GetNestedType(kind);
+				var nested = Resource.GetNestedType(kind);
 				if (nested != null)
 					foreach (var f in nested.GetFields(BindingFlags.Public | BindingFlags.Static).Where(f => f.FieldType == typeof(int)))
 					{
@@ -56,9 +56,9 @@ namespace Android.Views
 		}
 
 		/// <summary>The name of a resource id of a kind ("Id", "Layout", "Drawable", "String"…); null when unknown.</summary>
-		public static string Name(string kind, int id) { Load(kind); return byId[kind].TryGetValue(id, out var n) ? n : null; }
+		public static string Name(string kind, int id) { Load(kind); lock (byId) return byId.TryGetValue(kind, out var d) && d.TryGetValue(id, out var n) ? n : null; }
 		/// <summary>The value of a named resource of a kind; 0 when unknown.</summary>
-		public static int Value(string kind, string name) { Load(kind); return name != null && byName[kind].TryGetValue(name, out var v) ? v : 0; }
+		public static int Value(string kind, string name) { Load(kind); lock (byId) return name != null && byName.TryGetValue(kind, out var d) && d.TryGetValue(name, out var v) ? v : 0; }
 
 		public static string IdName(int id) => Name("Id", id);
 		public static string LayoutName(int id) => Name("Layout", id);
@@ -83,12 +83,6 @@ namespace Android.Views
 		public View Inflate(int resource, ViewGroup root, bool attachToRoot)
 		{
 			var xml = LoadLayout(resource);
-			if (xml.Name.LocalName == "merge")
-			{
-				if (root == null || !attachToRoot) throw new InflateException("<merge /> can be used only with a valid ViewGroup root and attachToRoot=true");
-				AddChildren(xml, root);
-				return root;
-			}
 			var v = Build(xml);
 			if (root == null) return v;
 			if (attachToRoot) { root.AddView(v, Params(xml, root)); return root; }
@@ -111,24 +105,11 @@ namespace Android.Views
 
 		View Build(XElement e)
 		{
-			if (e.Name.LocalName == "include")
-			{
-				var lay = Attr(e, "layout", false);
-				var inc = LoadLayout(ResourceNames.Value("Layout", RefName(lay)));
-				var iv = Build(inc);
-				var iid = Attr(e, "id");
-				if (iid != null) iv.Id = ResourceNames.Value("Id", RefName(iid));
-				return iv;
-			}
 			var v = Create(e);
 			Apply(e, v);
-			if (v is ViewGroup g) AddChildren(e, g);
+			if (v is ViewGroup g)
+				foreach (var c in e.Elements()) g.AddView(Build(c), Params(c, g));
 			return v;
-		}
-
-		void AddChildren(XElement e, ViewGroup g)
-		{
-			foreach (var c in e.Elements()) g.AddView(Build(c), Params(c, g));
 		}
 
 		/// <summary>layout_width/height (match_parent, wrap_content or a size), as the parent's kind of LayoutParams.</summary>
@@ -152,8 +133,7 @@ namespace Android.Views
 			return double.TryParse(num, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, out var d) ? (int)(d * (v.EndsWith("px") ? 1 : 2)) : ViewGroup.LayoutParams.WrapContent;
 		}
 
-		static string Attr(XElement e, string name, bool android = true)
-			=> (android ? e.Attribute(XName.Get(name, AndroidNs)) : e.Attribute(name) ?? e.Attribute(XName.Get(name, AndroidNs)))?.Value;
+		static string Attr(XElement e, string name) => e.Attribute(XName.Get(name, AndroidNs))?.Value;
 		static string RefName(string r) => r?.Substring(r.IndexOf('/') + 1);
 
 		static readonly Dictionary<string, string> strings = LoadStrings();

@@ -19,20 +19,20 @@ namespace Android.Views
 	{
 		public WindowManagerLayoutParams() : base(MatchParent, MatchParent) { }
 		public WindowManagerFlags Flags { get; set; }
-		public SoftInput SoftInputMode { get; set; }
+		public GravityFlags Gravity { get; set; }
+		public int X { get; set; }
+		public int Y { get; set; }
 	}
 
-	/// <summary>An activity's or dialog's window: keeps its flags, size and soft-input mode.</summary>
+	/// <summary>An activity's or dialog's window: keeps its flags, size and gravity.</summary>
 	public partial class Window : Java.Lang.Object
 	{
-		public WindowManagerLayoutParams Attributes { get; } = new WindowManagerLayoutParams();
+		public WindowManagerLayoutParams Attributes { get; set; } = new WindowManagerLayoutParams();
 		public void AddFlags(WindowManagerFlags flags) => Attributes.Flags |= flags;
 		public void ClearFlags(WindowManagerFlags flags) => Attributes.Flags &= ~flags;
 		public void SetFlags(WindowManagerFlags flags, WindowManagerFlags mask) => Attributes.Flags = (Attributes.Flags & ~mask) | (flags & mask);
 		public void SetLayout(int width, int height) { Attributes.Width = width; Attributes.Height = height; }
-		public void SetSoftInputMode(SoftInput mode) => Attributes.SoftInputMode = mode;
-		public void SetBackgroundDrawable(Drawable d) { BackgroundDrawable = d; }
-		public Drawable BackgroundDrawable { get; private set; }
+		public void SetGravity(GravityFlags gravity) => Attributes.Gravity = gravity;
 	}
 
 	/// <summary>The stand-in screen (see DisplayMetrics), upright.</summary>
@@ -76,30 +76,19 @@ namespace Android.Views.Animations
 {
 	public enum RepeatMode { Restart = 1, Reverse = 2 }
 
-	/// <summary>No drawing happens: starting an animation posts its end (AnimationStart, then AnimationEnd) to the UI thread.</summary>
+	/// <summary>No drawing happens: starting an animation posts its end (AnimationEnd) to the UI thread.</summary>
 	public abstract partial class Animation : Java.Lang.Object
 	{
 		public long Duration { get; set; }
 		public long StartOffset { get; set; }
 		public RepeatMode RepeatMode { get; set; } = RepeatMode.Restart;
 		public int RepeatCount { get; set; }
-		public bool FillAfter { get; set; }
-		public event EventHandler<AnimationStartEventArgs> AnimationStart;
 		public event EventHandler<AnimationEndEventArgs> AnimationEnd;
-		public event EventHandler<AnimationRepeatEventArgs> AnimationRepeat;
 		internal void RunOn(View v)
 		{
-			AnimationStart?.Invoke(this, new AnimationStartEventArgs(this));
-			if (RepeatCount < 0) return;
-			v.Post(() =>
-			{
-				for (int i = 0; i < RepeatCount; i++) AnimationRepeat?.Invoke(this, new AnimationRepeatEventArgs(this));
-				AnimationEnd?.Invoke(this, new AnimationEndEventArgs(this));
-			});
+			if (RepeatCount >= 0) v.Post(() => AnimationEnd?.Invoke(this, new AnimationEndEventArgs(this)));
 		}
-		public partial class AnimationStartEventArgs : EventArgs { public AnimationStartEventArgs(Animation a) { Animation = a; } public Animation Animation { get; private set; } }
 		public partial class AnimationEndEventArgs : EventArgs { public AnimationEndEventArgs(Animation a) { Animation = a; } public Animation Animation { get; private set; } }
-		public partial class AnimationRepeatEventArgs : EventArgs { public AnimationRepeatEventArgs(Animation a) { Animation = a; } public Animation Animation { get; private set; } }
 	}
 
 	public partial class AlphaAnimation : Animation
@@ -124,31 +113,19 @@ namespace Android.Widget
 		public ToastLength Duration { get; set; }
 		public static Toast MakeText(Context context, string text, ToastLength duration) => new Toast(context) { Text = text, Duration = duration };
 		public static Toast MakeText(Context context, Java.Lang.ICharSequence text, ToastLength duration) => MakeText(context, text?.ToString(), duration);
-		public static Toast MakeText(Context context, int resId, ToastLength duration) => MakeText(context, context.Resources.GetString(resId), duration);
 		public void SetText(string text) => Text = text;
-		public void SetText(int resId) => Text = Android.App.Application.Context.Resources.GetString(resId);
 		public void Show() { lock (Android.App.AndroidHost.Log) Android.App.AndroidHost.Log.Add("toast: " + Text); }
-		public void Cancel() { }
 	}
 
 	/// <summary>A pop-up over the activity: ShowAsDropDown/ShowAtLocation make it the top window in AndroidHost.Windows, Dismiss removes it.</summary>
 	public partial class PopupWindow : Java.Lang.Object
 	{
-		public PopupWindow() { }
-		public PopupWindow(Context context) { }
-		public PopupWindow(View contentView) { ContentView = contentView; }
-		public PopupWindow(View contentView, int width, int height) : this(contentView, width, height, false) { }
 		public PopupWindow(View contentView, int width, int height, bool focusable) { ContentView = contentView; Width = width; Height = height; Focusable = focusable; }
-		public PopupWindow(int width, int height) { Width = width; Height = height; }
 		public View ContentView { get; set; }
 		public int Width { get; set; }
 		public int Height { get; set; }
 		public bool Focusable { get; set; }
-		public bool OutsideTouchable { get; set; }
-		public bool Touchable { get; set; } = true;
-		public int AnimationStyle { get; set; }
 		public bool IsShowing { get; private set; }
-		public void SetBackgroundDrawable(Drawable d) { }
 		public event EventHandler DismissEvent;
 
 		void Open()
@@ -158,10 +135,7 @@ namespace Android.Widget
 			lock (Android.App.AndroidHost.Windows) Android.App.AndroidHost.Windows.Add(this);
 		}
 		public void ShowAsDropDown(View anchor) => Open();
-		public void ShowAsDropDown(View anchor, int xoff, int yoff) => Open();
-		public void ShowAsDropDown(View anchor, int xoff, int yoff, GravityFlags gravity) => Open();
 		public void ShowAtLocation(View parent, GravityFlags gravity, int x, int y) => Open();
-		public void Update() { }
 		public void Dismiss()
 		{
 			if (!IsShowing) return;
@@ -189,21 +163,8 @@ namespace Android.Webkit
 			if (url == Url) return;
 			history.Add(url);
 		}
-		/// <summary>A link tapped in the page: the client may take it (ShouldOverrideUrlLoading true); otherwise the view loads it.</summary>
-		public void HostNavigate(string url)
-		{
-			if (WebViewClient != null && WebViewClient.ShouldOverrideUrlLoading(this, new HostWebResourceRequest(url))) return;
-			LoadUrl(url);
-		}
 		public bool CanGoBack() => history.Count > 1;
 		public void GoBack() { if (CanGoBack()) history.RemoveAt(history.Count - 1); }
-		public void Reload() { }
-
-		sealed class HostWebResourceRequest : Java.Lang.Object, IWebResourceRequest
-		{
-			public HostWebResourceRequest(string url) { Url = Android.Net.Uri.Parse(url); }
-			public Android.Net.Uri Url { get; private set; }
-		}
 	}
 
 	public partial class WebSettings : Java.Lang.Object
@@ -225,33 +186,36 @@ namespace Android.Webkit
 
 namespace Android.Graphics
 {
-	public enum TypefaceStyle { Normal = 0, Bold = 1, Italic = 2, BoldItalic = 3 }
-
-	public partial class Typeface : Java.Lang.Object
-	{
-		Typeface(TypefaceStyle style) { Style = style; }
-		public TypefaceStyle Style { get; private set; }
-		public static Typeface Default { get; } = new Typeface(TypefaceStyle.Normal);
-		public static Typeface DefaultBold { get; } = new Typeface(TypefaceStyle.Bold);
-		public static Typeface Create(Typeface family, TypefaceStyle style) => new Typeface(style);
-	}
-
-	/// <summary>A width x height grid of ARGB pixels.</summary>
+	/// <summary>A decoded image: its size and the file it came from (nothing is drawn).</summary>
 	public sealed partial class Bitmap : Java.Lang.Object
 	{
-		Bitmap(int width, int height) { Width = width; Height = height; pixels = new int[width * height]; }
-		readonly int[] pixels;
+		internal Bitmap(int width, int height, string source) { Width = width; Height = height; Source = source; }
 		public int Width { get; private set; }
 		public int Height { get; private set; }
-		public static Bitmap CreateBitmap(int width, int height, Config config) => new Bitmap(width, height);
-		public int GetPixel(int x, int y) => pixels[y * Width + x];
-		public void SetPixel(int x, int y, int color) => pixels[y * Width + x] = color;
-		public void Recycle() { }
+		public string Source { get; private set; }
+	}
 
-		public sealed partial class Config : Java.Lang.Object
+	public static partial class BitmapFactory
+	{
+		/// <summary>Reads a PNG, JPEG or GIF file's size; null when the file is missing or no such image, as Android.</summary>
+		public static Bitmap DecodeFile(string pathName)
 		{
-			Config() { }
-			public static Config Argb8888 { get; } = new Config();
+			byte[] b;
+			try { b = System.IO.File.ReadAllBytes(pathName); } catch (System.IO.IOException) { return null; } catch (UnauthorizedAccessException) { return null; }
+			int Be16(int i) => b[i] << 8 | b[i + 1];
+			if (b.Length >= 24 && b[0] == 0x89 && b[1] == (byte)'P' && b[2] == (byte)'N' && b[3] == (byte)'G')
+				return new Bitmap(Be16(16) << 16 | Be16(18), Be16(20) << 16 | Be16(22), pathName);
+			if (b.Length >= 10 && b[0] == (byte)'G' && b[1] == (byte)'I' && b[2] == (byte)'F')
+				return new Bitmap(b[6] | b[7] << 8, b[8] | b[9] << 8, pathName);
+			if (b.Length >= 4 && b[0] == 0xFF && b[1] == 0xD8)
+				for (int i = 2; i + 9 < b.Length && b[i] == 0xFF;)
+				{
+					int marker = b[i + 1];
+					if (marker >= 0xC0 && marker <= 0xCF && marker != 0xC4 && marker != 0xC8 && marker != 0xCC)
+						return new Bitmap(Be16(i + 7), Be16(i + 5), pathName);
+					i += 2 + Be16(i + 2);
+				}
+			return null;
 		}
 	}
 }
@@ -261,6 +225,7 @@ namespace Android.Graphics.Drawables
 	public partial class BitmapDrawable : Drawable
 	{
 		public BitmapDrawable(Bitmap bitmap) { Bitmap = bitmap; }
+		public BitmapDrawable(Android.Content.Res.Resources res, Bitmap bitmap) : this(bitmap) { }
 		public Bitmap Bitmap { get; private set; }
 	}
 }

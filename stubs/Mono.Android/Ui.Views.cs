@@ -32,18 +32,17 @@ namespace Android.Views
 		protected View(IntPtr javaReference, Android.Runtime.JniHandleOwnership transfer) { }
 
 		public Context Context { get; private set; }
+		public Android.Content.Res.Resources Resources => Context?.Resources;
 		public virtual int Id { get; set; } = -1;
 		public virtual ViewStates Visibility { get; set; }
 		public virtual bool Enabled { get; set; } = true;
 		public virtual bool Selected { get; set; }
 		public virtual bool Clickable { get; set; } = true;
-		public virtual bool Focusable { get; set; } = true;
 		public virtual Java.Lang.Object Tag { get; set; }
 		public virtual ViewGroup.LayoutParams LayoutParameters { get; set; }
 		public IViewParent Parent { get; internal set; }
-		public virtual float Alpha { get; set; } = 1f;
-		public virtual int Width { get; set; }
-		public virtual int Height { get; set; }
+		public int Width => MeasuredWidth;
+		public int Height => MeasuredHeight;
 		public int PaddingLeft { get; private set; }
 		public int PaddingTop { get; private set; }
 		public int PaddingRight { get; private set; }
@@ -64,9 +63,7 @@ namespace Android.Views
 
 		public event EventHandler Click;
 		public event EventHandler<LongClickEventArgs> LongClick;
-		public event EventHandler<TouchEventArgs> Touch;
 		public event EventHandler<FocusChangeEventArgs> FocusChange;
-		public event EventHandler<KeyEventArgs> KeyPress;
 
 		IOnClickListener clickListener;
 		IOnLongClickListener longClickListener;
@@ -93,16 +90,6 @@ namespace Android.Views
 			return e.Handled;
 		}
 
-		/// <summary>Delivers a touch to the Touch handlers; true when one handled it.</summary>
-		public virtual bool DispatchTouchEvent(MotionEvent e)
-		{
-			if (Touch == null) return OnTouchEvent(e);
-			var a = new TouchEventArgs(true, e);
-			Touch(this, a);
-			return a.Handled;
-		}
-		public virtual bool OnTouchEvent(MotionEvent e) => false;
-
 		public virtual bool RequestFocus()
 		{
 			if (IsFocused) return true;
@@ -125,8 +112,6 @@ namespace Android.Views
 		public T FindViewById<T>(int id) where T : View => FindViewTraversal(id) as T;
 		public View FindViewById(int id) => FindViewTraversal(id);
 		protected internal virtual View FindViewTraversal(int id) => id == Id ? this : null;
-		public View FindViewWithTag(Java.Lang.Object tag) => FindViewWithTagTraversal(tag);
-		protected internal virtual View FindViewWithTagTraversal(Java.Lang.Object tag) => Tag != null && Equals(Tag?.ToString(), tag?.ToString()) ? this : null;
 
 		public bool Post(Action action) => new Android.OS.Handler(Android.OS.Looper.MainLooper).Post(action);
 
@@ -141,10 +126,8 @@ namespace Android.Views
 		internal virtual int HostContentWidth() => PaddingLeft + PaddingRight;
 		internal virtual int HostContentHeight() => PaddingTop + PaddingBottom;
 
-		public virtual void Invalidate() { }
 		public virtual void RequestLayout() { }
 		public virtual void StartAnimation(Animations.Animation animation) => animation?.RunOn(this);
-		public virtual void ClearAnimation() { }
 
 		public partial interface IOnClickListener { void OnClick(View v); }
 		public partial interface IOnLongClickListener { bool OnLongClick(View v); }
@@ -154,23 +137,10 @@ namespace Android.Views
 			public LongClickEventArgs(bool handled) { Handled = handled; }
 			public bool Handled { get; set; }
 		}
-		public partial class TouchEventArgs : EventArgs
-		{
-			public TouchEventArgs(bool handled, MotionEvent e) { Handled = handled; Event = e; }
-			public bool Handled { get; set; }
-			public MotionEvent Event { get; private set; }
-		}
 		public partial class FocusChangeEventArgs : EventArgs
 		{
 			public FocusChangeEventArgs(bool hasFocus) { HasFocus = hasFocus; }
 			public bool HasFocus { get; private set; }
-		}
-		public partial class KeyEventArgs : EventArgs
-		{
-			public KeyEventArgs(bool handled, Keycode keyCode, KeyEvent e) { Handled = handled; KeyCode = keyCode; Event = e; }
-			public bool Handled { get; set; }
-			public Keycode KeyCode { get; private set; }
-			public KeyEvent Event { get; private set; }
 		}
 	}
 
@@ -184,7 +154,6 @@ namespace Android.Views
 		readonly List<View> children = new List<View>();
 		public int ChildCount => children.Count;
 		public View GetChildAt(int index) => index >= 0 && index < children.Count ? children[index] : null;
-		public int IndexOfChild(View child) => children.IndexOf(child);
 
 		public virtual void AddView(View child) => AddView(child, -1, child?.LayoutParameters);
 		public virtual void AddView(View child, int index) => AddView(child, index, child?.LayoutParameters);
@@ -202,7 +171,6 @@ namespace Android.Views
 		{
 			if (child != null && children.Remove(child)) child.Parent = null;
 		}
-		public virtual void RemoveViewAt(int index) => RemoveView(GetChildAt(index));
 		public virtual void RemoveAllViews()
 		{
 			foreach (var c in children) c.Parent = null;
@@ -231,17 +199,6 @@ namespace Android.Views
 			foreach (var c in children.ToArray())
 			{
 				var v = c.FindViewTraversal(id);
-				if (v != null) return v;
-			}
-			return null;
-		}
-		protected internal override View FindViewWithTagTraversal(Java.Lang.Object tag)
-		{
-			var me = base.FindViewWithTagTraversal(tag);
-			if (me != null) return me;
-			foreach (var c in children.ToArray())
-			{
-				var v = c.FindViewWithTagTraversal(tag);
 				if (v != null) return v;
 			}
 			return null;
@@ -280,24 +237,8 @@ namespace Android.Views
 		}
 	}
 
-	public enum MotionEventActions { Down = 0, Up = 1, Move = 2, Cancel = 3, Outside = 4 }
-
-	public partial class MotionEvent : Java.Lang.Object
-	{
-		public MotionEvent(MotionEventActions action, float x = 0, float y = 0) { Action = action; ActionMasked = action; RawX = X = x; RawY = Y = y; }
-		public static MotionEvent Obtain(long downTime, long eventTime, MotionEventActions action, float x, float y, int metaState) => new MotionEvent(action, x, y);
-		public MotionEventActions Action { get; private set; }
-		public MotionEventActions ActionMasked { get; private set; }
-		public float X { get; private set; }
-		public float Y { get; private set; }
-		public float RawX { get; private set; }
-		public float RawY { get; private set; }
-		public float GetX() => X;
-		public float GetY() => Y;
-	}
-
-	public enum Keycode { Unknown = 0, Back = 4, Num0 = 7, Num1 = 8, Num2 = 9, Num3 = 10, Num4 = 11, Num5 = 12, Num6 = 13, Num7 = 14, Num8 = 15, Num9 = 16, Del = 67, Enter = 66, Menu = 82, Search = 84 }
-	public enum KeyEventActions { Down = 0, Up = 1, Multiple = 2 }
+	public enum Keycode { Unknown = 0, Enter = 66 }
+	public enum KeyEventActions { Down = 0, Up = 1 }
 
 	public partial class KeyEvent : Java.Lang.Object
 	{

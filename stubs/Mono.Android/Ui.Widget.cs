@@ -50,18 +50,20 @@ namespace Android.Widget
 					if (r != null) { value = r; s = r.ToString(); }
 				}
 			var old = text;
-			BeforeTextChanged?.Invoke(this, new TextChangedEventArgs(old, 0, old.Length, s.Length));
 			text = s;
 			formatted = value is ISpanned ? value : null;
 			SelectionStart = SelectionEnd = System.Math.Min(cursor, s.Length);
 			TextChanged?.Invoke(this, new TextChangedEventArgs(s, 0, old.Length, s.Length));
-			AfterTextChanged?.Invoke(this, new AfterTextChangedEventArgs(null));
 		}
 
-		public void SetText(string t, BufferType type) => Text = t;
-		public void SetText(ICharSequence t, BufferType type) => TextFormatted = t;
-		public void SetText(int resid) => Text = Context?.Resources?.GetString(resid);
-		public void Append(string t) => Text = text + t;
+
+		/// <summary>The user clears the field (select all, delete) and types <paramref name="chars"/>.</summary>
+		public void HostReplace(string chars)
+		{
+			RequestFocus();
+			if (text.Length > 0) SetTextCore(new Java.Lang.String(""), false, 0);
+			HostType(chars);
+		}
 
 		/// <summary>The keyboard's delete key: removes the character before the cursor.</summary>
 		public void HostDelete()
@@ -73,6 +75,8 @@ namespace Android.Widget
 		/// <summary>Types the characters one by one as the keyboard would: each passes the input filters against the text so far.</summary>
 		public void HostType(string chars)
 		{
+			RequestFocus();
+			SelectionStart = SelectionEnd = text.Length;
 			foreach (var c in chars ?? "")
 			{
 				ICharSequence src = new Java.Lang.String(c.ToString());
@@ -90,34 +94,23 @@ namespace Android.Widget
 		}
 
 		public string Hint { get; set; }
-		public ICharSequence HintFormatted { get => Hint == null ? null : new Java.Lang.String(Hint); set => Hint = value?.ToString(); }
 		public Color? TextColor { get; private set; }
 		public virtual void SetTextColor(Color color) { TextColor = color; }
-		public virtual void SetHintTextColor(Color color) { }
 		public float TextSize { get; set; } = 14f;
 		public virtual void SetTextSize(ComplexUnitType unit, float size) { TextSize = size; }
 		public GravityFlags Gravity { get; set; }
 		public void SetGravity(GravityFlags g) => Gravity = g;
-		public Typeface Typeface { get; set; }
-		public void SetTypeface(Typeface tf, TypefaceStyle style) { Typeface = tf; }
-		public InputTypes InputType { get; set; }
 		public ImeAction ImeOptions { get; set; }
 		public Android.Text.Method.IMovementMethod MovementMethod { get; set; }
 		public int SelectionStart { get; private set; }
 		public int SelectionEnd { get; private set; }
-		public void SetSingleLine(bool single) { }
-		public void SetLines(int lines) { }
-		public void SetMaxLines(int lines) { }
 
 		internal override int HostContentHeight() => (text.Split('\n').Length) * (int)System.Math.Ceiling(TextSize * 2.4) + PaddingTop + PaddingBottom;
 		internal override int HostContentWidth() => text.Split('\n').Max(l => l.Length) * (int)System.Math.Ceiling(TextSize * 1.2) + PaddingLeft + PaddingRight;
 
 		public void SetFilters(IInputFilter[] f) { filters = f ?? new IInputFilter[0]; }
-		public IInputFilter[] GetFilters() => filters;
 
 		public event EventHandler<TextChangedEventArgs> TextChanged;
-		public event EventHandler<TextChangedEventArgs> BeforeTextChanged;
-		public event EventHandler<AfterTextChangedEventArgs> AfterTextChanged;
 		public event EventHandler<EditorActionEventArgs> EditorAction;
 
 		/// <summary>The keyboard's action key as the view's ImeOptions name it (Done when unspecified).</summary>
@@ -144,8 +137,6 @@ namespace Android.Widget
 			public KeyEvent Event { get; private set; }
 		}
 
-		public enum BufferType { Normal = 0, Spannable = 1, Editable = 2 }
-
 		internal void Select(int start, int end) { SelectionStart = start; SelectionEnd = end; }
 	}
 
@@ -156,8 +147,6 @@ namespace Android.Widget
 		public EditText(Context context, IAttributeSet attrs, int defStyleAttr) : base(context, attrs, defStyleAttr) { }
 		protected EditText(IntPtr javaReference, Android.Runtime.JniHandleOwnership transfer) : base(javaReference, transfer) { }
 		public void SetSelection(int index) { if (index < 0 || index > Text.Length) throw new IndexOutOfRangeException(); Select(index, index); }
-		public void SetSelection(int start, int stop) { Select(start, stop); }
-		public void SelectAll() => Select(0, Text.Length);
 	}
 
 	public partial class Button : TextView
@@ -236,11 +225,6 @@ namespace Android.Widget
 		public virtual void SetImageURI(Android.Net.Uri uri) { ImageUri = uri; ImageResource = 0; ImageBitmap = null; Drawable = null; }
 		public Android.Net.Uri ImageUri { get; private set; }
 		public virtual void SetImageDrawable(Drawable d) { Drawable = d; ImageResource = d?.ResourceId ?? 0; ImageBitmap = (d as BitmapDrawable)?.Bitmap; }
-		public ScaleType GetScaleType() => scaleType;
-		public void SetScaleType(ScaleType t) { scaleType = t; }
-		ScaleType scaleType = ScaleType.FitCenter;
-
-		public enum ScaleType { Matrix = 0, FitXy = 1, FitStart = 2, FitCenter = 3, FitEnd = 4, Center = 5, CenterCrop = 6, CenterInside = 7 }
 	}
 
 	public partial class ImageButton : ImageView
@@ -258,7 +242,6 @@ namespace Android.Widget
 		public Orientation Orientation { get; set; }
 		public GravityFlags Gravity { get; set; }
 		public void SetGravity(GravityFlags g) => Gravity = g;
-		public float WeightSum { get; set; }
 
 		public new partial class LayoutParams : MarginLayoutParams
 		{
@@ -295,16 +278,6 @@ namespace Android.Widget
 	{
 		public ScrollView(Context context) : base(context) { }
 		public ScrollView(Context context, IAttributeSet attrs) : base(context, attrs) { }
-		public int ScrollY { get; private set; }
-		public void ScrollTo(int x, int y) { ScrollY = y; }
-		public void SmoothScrollTo(int x, int y) { ScrollY = y; }
-		public bool FullScroll(FocusSearchDirection direction) { ScrollY = direction == FocusSearchDirection.Up ? 0 : int.MaxValue; return true; }
-	}
-
-	public partial class HorizontalScrollView : FrameLayout
-	{
-		public HorizontalScrollView(Context context) : base(context) { }
-		public HorizontalScrollView(Context context, IAttributeSet attrs) : base(context, attrs) { }
 	}
 
 	public partial class RadioGroup : LinearLayout
@@ -312,7 +285,6 @@ namespace Android.Widget
 		public RadioGroup(Context context) : base(context) { }
 		public RadioGroup(Context context, IAttributeSet attrs) : base(context, attrs) { }
 		public int CheckedRadioButtonId { get; private set; } = -1;
-		public void Check(int id) { if (FindViewById(id) is RadioButton rb) rb.Checked = true; else SetChecked(id); }
 		public void ClearCheck()
 		{
 			for (int i = 0; i < ChildCount; i++) if (GetChildAt(i) is RadioButton rb) rb.Checked = false;
@@ -380,20 +352,25 @@ namespace Android.Widget
 		public DatePicker(Context context, IAttributeSet attrs) : base(context, attrs) { }
 		DateTime date = DateTime.Today;
 		/// <summary>Bounds in milliseconds since 1970-01-01, as Android keeps them.</summary>
-		public long MinDate { get; set; } = long.MinValue;
-		public long MaxDate { get; set; } = long.MaxValue;
+		long minDate = long.MinValue, maxDate = long.MaxValue;
+		public long MinDate { get => minDate; set { minDate = value; UpdateDate(Year, Month, DayOfMonth); } }
+		public long MaxDate { get => maxDate; set { maxDate = value; UpdateDate(Year, Month, DayOfMonth); } }
+		static readonly DateTime epoch = new DateTime(1970, 1, 1);
+		static long Ms(DateTime d) => (long)(d - epoch).TotalMilliseconds;
 		public int Year => date.Year;
 		/// <summary>Zero-based month, as Android.</summary>
 		public int Month => date.Month - 1;
 		public int DayOfMonth => date.Day;
 		public DateTime DateTime { get => date; set => UpdateDate(value.Year, value.Month - 1, value.Day); }
-		public void UpdateDate(int year, int month, int dayOfMonth) { date = new DateTime(year, month + 1, dayOfMonth); }
+		/// <summary>Sets the date, kept within MinDate..MaxDate as Android's picker does.</summary>
+		public void UpdateDate(int year, int month, int dayOfMonth)
+		{
+			var d = new DateTime(year, month + 1, dayOfMonth);
+			if (Ms(d) < minDate) d = epoch.AddMilliseconds(minDate).Date;
+			else if (Ms(d) > maxDate) d = epoch.AddMilliseconds(maxDate).Date;
+			date = d;
+		}
 		public void Init(int year, int monthOfYear, int dayOfMonth, IOnDateChangedListener listener) { UpdateDate(year, monthOfYear, dayOfMonth); }
 		public partial interface IOnDateChangedListener { void OnDateChanged(DatePicker view, int year, int monthOfYear, int dayOfMonth); }
 	}
-}
-
-namespace Android.Views
-{
-	public enum FocusSearchDirection { Backward = 1, Forward = 2, Left = 17, Up = 33, Right = 66, Down = 130 }
 }

@@ -132,4 +132,43 @@ Public Class RegrasTests
         Assert.Equal("ESPANHA (45-46-47)", lista.First(Function(c) c.Dezena = "85").GetLabel())
     End Sub
 
+    <Theory>
+    <InlineData("|ERR|falha", "ERR", "falha")>
+    <InlineData("||falha", "", "falha")>
+    <InlineData("|falha", "", "|falha")>
+    <InlineData("ok", "", "ok")>
+    Public Sub GMsg_SplitsTypePrefix(texto As String, tipo As String, msg As String)
+        Dim g = GMsg.create(texto)
+        Assert.Equal(tipo, g.Tipo)
+        Assert.Equal(msg, g.Msg)
+    End Sub
+
+    <Fact>
+    Public Sub PrizeTiers_PrizeIsMaxStakeTimesFactorInEitherOrder()
+        Dim a As New FaixaLotinhaZenvivik With {.FtPremio = 100, .VlApostaMaxima = 2.5D}
+        Dim b As New FaixaQuinaSorte With {.VlApostaMaxima = 50, .FtPremio = 20}
+        Dim c As New FaixaSenaSorte With {.FtPremio = 300, .VlApostaMaxima = 10}
+        Assert.Equal(250D, a.VlPremio)
+        Assert.Equal(1000D, b.VlPremio)
+        Assert.Equal(3000D, c.VlPremio)
+        c.FtPremio = 0
+        Assert.Equal(0D, c.VlPremio)
+    End Sub
+
+    <Theory>
+    <InlineData(4, True, True, True, False, True, True, False)>
+    <InlineData(5, True, False, False, True, False, False, True)>
+    <InlineData(11, True, False, False, True, False, False, True)>
+    <InlineData(12, True, False, True, False, True, True, True)>
+    <InlineData(7, False, False, False, False, False, False, False)>
+    Public Sub Regulamento_BolaoRulesByType(id As Integer, bolao As Boolean, fator As Boolean, garantido As Boolean, fixo As Boolean, rateio As Boolean, percentual As Boolean, valor As Boolean)
+        Assert.Equal(bolao, Regulamento.IsBolao(id))
+        Assert.Equal(fator, Regulamento.BolaoEditaFatorEvento(id))
+        Assert.Equal(garantido, Regulamento.BolaoEditaGarantido(id))
+        Assert.Equal(fixo, Regulamento.BolaoEFixo(id))
+        Assert.Equal(rateio, Regulamento.BolaoEditaRateioAcumulado(id))
+        Assert.Equal(percentual, Regulamento.BolaoEditaPercentualPremio(id))
+        Assert.Equal(valor, Regulamento.BolaoEditaValorPremio(id))
+    End Sub
+
 End Class

@@ -1253,6 +1253,9 @@ namespace com.obvovio.droid.agent
 			// aapt resource value: 0x7F0800C0
 			public const int et_text = 2131230912;
 			
+			// aapt resource value: 0x7F0802BF
+			public const int etconfirmacao = 2131231423;
+			
 			// aapt resource value: 0x7F0800C1
 			public const int etdia = 2131230913;
 			
@@ -1271,6 +1274,9 @@ namespace com.obvovio.droid.agent
 			// aapt resource value: 0x7F0800C6
 			public const int etnome = 2131230918;
 			
+			// aapt resource value: 0x7F0802C0
+			public const int etnovasenha = 2131231424;
+			
 			// aapt resource value: 0x7F0800E2
 			public const int etobs = 2131230946;
 			
@@ -1282,6 +1288,9 @@ namespace com.obvovio.droid.agent
 			
 			// aapt resource value: 0x7F0800C9
 			public const int etsenha2 = 2131230921;
+			
+			// aapt resource value: 0x7F0802C1
+			public const int etsenhaatual = 2131231425;
 			
 			// aapt resource value: 0x7F0800CA
 			public const int ettelefone = 2131230922;
@@ -2261,6 +2270,9 @@ namespace com.obvovio.droid.agent
 			// aapt resource value: 0x7F080229
 			public const int tvcontaf = 2131231273;
 			
+			// aapt resource value: 0x7F0802B9
+			public const int tvcotacao = 2131231417;
+			
 			// aapt resource value: 0x7F08022A
 			public const int tvcotas = 2131231274;
 			
@@ -2423,6 +2435,9 @@ namespace com.obvovio.droid.agent
 			// aapt resource value: 0x7F08025F
 			public const int tvltotal = 2131231327;
 			
+			// aapt resource value: 0x7F0802BA
+			public const int tvmais = 2131231418;
+			
 			// aapt resource value: 0x7F080260
 			public const int tvmilhar = 2131231328;
 			
@@ -2438,6 +2453,9 @@ namespace com.obvovio.droid.agent
 			// aapt resource value: 0x7F080264
 			public const int tvnumero = 2131231332;
 			
+			// aapt resource value: 0x7F0802C2
+			public const int tvobs = 2131231426;
+			
 			// aapt resource value: 0x7F080265
 			public const int tvobs1x = 2131231333;
 			
@@ -2446,6 +2464,18 @@ namespace com.obvovio.droid.agent
 			
 			// aapt resource value: 0x7F080267
 			public const int tvobservacao = 2131231335;
+			
+			// aapt resource value: 0x7F0802BB
+			public const int tvodd = 2131231419;
+			
+			// aapt resource value: 0x7F0802BC
+			public const int tvodd1 = 2131231420;
+			
+			// aapt resource value: 0x7F0802BD
+			public const int tvodd2 = 2131231421;
+			
+			// aapt resource value: 0x7F0802BE
+			public const int tvodd3 = 2131231422;
 			
 			// aapt resource value: 0x7F080268
 			public const int tvoddcotacaomais = 2131231336;
@@ -2662,6 +2692,9 @@ namespace com.obvovio.droid.agent
 			
 			// aapt resource value: 0x7F0802B3
 			public const int webview = 2131231411;
+			
+			// aapt resource value: 0x7F0802C3
+			public const int wv = 2131231427;
 			
 			// aapt resource value: 0x7F0802B5
 			public const int x_btn = 2131231413;
@@ -2983,8 +3016,26 @@ namespace com.obvovio.droid.agent
 			// aapt resource value: 0x7F0A0045
 			public const int detalhes_complemento_simples = 2131361861;
 			
+			// aapt resource value: 0x7F0A00BB
+			public const int dialogoalterarsenha = 2131361979;
+			
+			// aapt resource value: 0x7F0A00BC
+			public const int dialogoimagem = 2131361980;
+			
 			// aapt resource value: 0x7F0A0046
 			public const int dialogoinformarfiltropesquisa = 2131361862;
+			
+			// aapt resource value: 0x7F0A00BD
+			public const int dialogoinformarsenha = 2131361981;
+			
+			// aapt resource value: 0x7F0A00BE
+			public const int dialogoinformarvalor = 2131361982;
+			
+			// aapt resource value: 0x7F0A00BF
+			public const int dialogopopup = 2131361983;
+			
+			// aapt resource value: 0x7F0A00C0
+			public const int dialogowebview = 2131361984;
 			
 			// aapt resource value: 0x7F0A0047
 			public const int emitiraformbingo = 2131361863;
@@ -3001,8 +3052,14 @@ namespace com.obvovio.droid.agent
 			// aapt resource value: 0x7F0A0054
 			public const int emitirbolaoresumo_page = 2131361876;
 			
+			// aapt resource value: 0x7F0A00B9
+			public const int emitirralrozaeventositem = 2131361977;
+			
 			// aapt resource value: 0x7F0A0057
 			public const int emitirralrozafiltrositem = 2131361879;
+			
+			// aapt resource value: 0x7F0A00BA
+			public const int emitirralrozafinalizaroddsitem = 2131361978;
 			
 			// aapt resource value: 0x7F0A0059
 			public const int emitirrifacentena_itemcentena = 2131361881;
