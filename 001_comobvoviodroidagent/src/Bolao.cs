@@ -436,7 +436,7 @@ namespace com.obvovio.droid.agent
                 }
 
                 Req.Localizacao = Utils.CriarLocalizacao();
-                Req.ClienteId = Convert.ToInt64(0);
+                Req.ClienteId = Convert.ToInt32(0);
                 Req.AgenciaId = Contexto.Ctx.AuthResp.ConfigsAgente.Agencia.AgenciaId;
                 Req.AgenteId = Contexto.Ctx.AuthResp.Identidade.UsuarioId;
                 Req.UsuarioId = Contexto.Ctx.AuthResp.Identidade.UsuarioId;

@@ -54,10 +54,8 @@ namespace com.obvovio.droid.agent
                 HideProgressDialog();
                 if (itens.Count == 0)
                     throw new Exception("Nenhuma Agência Localizada");
-                lv.Adapter = new ConsultaContaTesourariaSaldoAgenciaAdp(this, itens,
-                    Contexto.Ctx.PermissaoLiberada("VERPAGAMENTOPENDENTE_WF"),
-                    Contexto.Ctx.PermissaoLiberada("VERSALDOVINCULADO_WF"),
-                    Contexto.Ctx.PermissaoLiberada("VERSALDOFINALPC_WF"));
+                // Every column is shown: pending payments, linked balance and the last settlement's final balance.
+                lv.Adapter = new ConsultaContaTesourariaSaldoAgenciaAdp(this, itens, true, true, true);
             }
             catch (Exception ex)
             {

@@ -107,7 +107,7 @@ namespace com.obvovio.droid.agent
         public event WaitChangedEventHandler WaitChanged;
 
         private bool inLogon = false;
-        public void Wait(bool waiting)
+        public void Wait(bool waiting = true)
         {
             if (WaitChanged != null)
             {
@@ -281,7 +281,7 @@ namespace com.obvovio.droid.agent
         int qtagimp = 0;
         public List<SupervisorBaseWorkForce> xSupervisoresGeral;
         int qtsupimp = 0;
-        ENModoOperacao pModoOperacao = null;
+        ENModoOperacao pModoOperacao = ENModoOperacao.Normal;
 
         long eio;
         EventoWorkForce eo;

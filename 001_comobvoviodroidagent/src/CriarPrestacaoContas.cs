@@ -154,7 +154,7 @@ namespace com.obvovio.droid.agent
             try
             {
                 this.act.ShowProgressDialog(string.Empty,true);
-                var pcid = await Contexto.Ctx.RestClient.Post<PrestacaoContas, long>("api/v1/root/prestacaocontas", this.Pc);
+                var pcid = await Contexto.Ctx.RestClient.Post<BelroVan.Pcl.Dto.PrestacaoContas, long>("api/v1/root/prestacaocontas", this.Pc);
                 this.act.HideProgressDialog();
                 Contexto.Ctx.ConfigApp.Save("ultimaprestacaocontasresp",pcid.ToString(), true);
                 Contexto.Ctx.SaveTpUltDoc("prestacaocontas");

@@ -460,7 +460,7 @@ namespace com.obvovio.droid.agent
 				GDialog.ShowErrorx(x, "Erro Reimpressão de P.Contas");
 			}
 		}
-		public static async Task ImprimirPrestacaoContas(long pcid, bool reimp, bool completa)
+		public static async Task ImprimirPrestacaoContas(long pcid, bool reimp = false, bool completa = false)
 		{
 			try
 			{

@@ -295,7 +295,7 @@ namespace com.obvovio.droid.agent
                     Req.Referencia = BingoAct.tvcliente.Text;
                 }
                 Req.VlRecebido = this.VlApostaBruta;
-                Req.FinalizadoraId = FinalizadoraId.Especie;
+                Req.FinalizadoraId = Finalizadora.FinalizadoraIdEspecie;
                 Req.QtJogo = QtJogo;
                 Req.VlApostaBruta = VlApostaBruta;
                 Req.VlComissaoColocacao = VlComissaoColocacao;

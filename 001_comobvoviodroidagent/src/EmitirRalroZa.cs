@@ -551,7 +551,7 @@ namespace com.obvovio.droid.agent
 
                 // The bet type follows the coverage of the first odd. Mixed coverage cannot occur
                 // because of the clearing in ClicouOddz.
-                var tipo = Odds.Count > 0 && Odds[0].Cobertura == BelroVan.Pcl.Dto.Mercado.ENCobertura.PM ? TipoAposta.ENTipo.AE : TipoAposta.ENTipo.ProtecaoPremio;
+                var tipo = Odds.Count > 0 && Odds[0].Cobertura == BelroVan.Pcl.Dto.Mercado.ENCobertura.PM ? TipoAposta.ENTipo.AE : TipoAposta.ENTipo.AV;
 
                 Calcular();
                 var Req = new EmitirApostaReq();

@@ -423,7 +423,7 @@ namespace com.obvovio.droid.agent
         /// counted from the minimum. With a minimum of 1.00 and a step of 0.50, 2.50 is accepted (3
         /// steps) and 2.20 is rejected (2.4 steps).
         /// </summary>
-        public bool ValidarValor(decimal vl, bool throwError)
+        public bool ValidarValor(decimal vl, bool throwError = false)
         {
             string erro = "";
             if (vl < Contexto.Ctx.PadraoAgenteLogado.TabelaRifaMilhar.VlApostaMinima)

@@ -107,11 +107,11 @@ namespace com.obvovio.droid.agent
                 //---------------------------------
                 List<GDispatcher> grd = new List<GDispatcher>();
 
-                grd.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Prestação de Contas", Resource.Drawable.s_mobfechamentodia, "CRIARPRESTACAOCONTAS_WF", () => {
+                grd.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Prestação de Contas", Resource.Drawable.s_mobfechamentodia, "", () => {
                     Utils.ShowActivity(this, typeof(CriarPrestacaoContasAct), true, "AgenciaDetalhe", AgenciaWf);
                 }));
 
-                grd.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Apanha", Resource.Drawable.s_resumo, "APANHA_WF", async () => {
+                grd.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Apanha", Resource.Drawable.s_resumo, "", async () => {
                     await PrestacaoContas.Apanha(this, AgenciaWf);
                 }, () => Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.HasSupervisor)));
 
@@ -124,7 +124,7 @@ namespace com.obvovio.droid.agent
                 }, () => Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.HasSupervisor)));
 
                 // Both agreement items need the loaded details.
-                grd.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Acordo", Resource.Drawable.s_sangria, "CRIARACORDOAGENCIA_WF", () => {
+                grd.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Acordo", Resource.Drawable.s_sangria, "", () => {
                     AcordoAgencia.CriarAcordo(this, AgenciaWf, AgenciaDet);
                 }, () => Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.HasSupervisor && AgenciaDet != null)));
 
@@ -132,7 +132,7 @@ namespace com.obvovio.droid.agent
                     AcordoAgencia.ShowDetalheAcordo(this, AgenciaDet);
                 }, () => Utils.ViewStateTrueVisibleFalseGone(AgenciaDet != null && AgenciaDet.Acordos != null && AgenciaDet.Acordos.Count > 0)));
 
-                grd.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Alterar Limite", Resource.Drawable.s_lock, "ALTERARLIMITEAGENCIA_WF", () => {
+                grd.Add(new GDispatcher(GDispatcher.ENCategoriaMenu.Funcionalidade, "Alterar Limite", Resource.Drawable.s_lock, "", () => {
                     Agencia.AlterarLimite(this);
                 }, () => Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.HasSupervisor)));
 

@@ -343,7 +343,7 @@ namespace com.obvovio.droid.agent
 		public static void AtualizarOdd(this EmitirApostaOddAux o, decimal cotacao)
 		{
 			if (cotacao == o.Cotacao) return;
-			o.Di = cotacao > o.Cotacao ? EventoOddRootWorkForce.ENDirecao.Cima : EventoOddRootWorkForce.ENDirecao.Baixo;
+			o.Di = cotacao > o.Cotacao ? EventoOddRootWorkForce.ENDirecao.Aumento : EventoOddRootWorkForce.ENDirecao.Reducao;
 			o.CoAnt = o.Cotacao;
 			o.CoAlt = DateTime.Now;
 			o.Cotacao = cotacao;

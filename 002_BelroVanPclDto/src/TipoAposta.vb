@@ -35,7 +35,6 @@ Public Class TipoAposta
         LD = 22 'Loto do Zenvivik
         SM = 23 'Super Mania
 
-        ProtecaoPremio = 24
     End Enum
 
     <JsonProperty("TipoApostaId")>

@@ -1,0 +1,175 @@
+// Stand-in for the Android device: boots the app's MainLauncher activity on the Mono.Android stand-in, then
+// takes typed commands (a tap, typed text, a scanned code, a GPS fix, a push message) and shows the screen.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Text;
+using System.Xml.Linq;
+using Android.App;
+using Android.Views;
+using Android.Widget;
+
+namespace AndroidDevice
+{
+	public class Device
+	{
+		int logSeen;
+
+		public Device(string dataDir)
+		{
+			var app = typeof(com.obvovio.droid.agent.MainActivity).Assembly;
+			var main = app.GetTypes().First(t => t.GetCustomAttribute<ActivityAttribute>()?.MainLauncher == true);
+			var manifest = XDocument.Load(Path.Combine(AppContext.BaseDirectory, "Properties", "AndroidManifest.xml"));
+			var version = (string)manifest.Root.Attribute(XName.Get("versionName", "http://schemas.android.com/apk/res/android"));
+			AndroidHost.Boot(main, dataDir, version);
+		}
+
+		/// <summary>Runs one command line and returns the screen after it.</summary>
+		public string Do(string line)
+		{
+			var p = line.Trim().Split(' ', 3, StringSplitOptions.RemoveEmptyEntries);
+			if (p.Length == 0) return Screen();
+			string Arg(int i) => p.Length > i ? p[i] : throw new ArgumentException("usage: " + p[0] + " needs more arguments");
+			switch (p[0])
+			{
+				case "screen": break;
+				case "tap": AndroidHost.Run(() => Find(Arg(1)).PerformClick()); break;
+				case "type":
+					var rest = line.Trim().Split(' ', 3);
+					AndroidHost.Run(() => ((TextView)Find(Arg(1))).Text = rest.Length > 2 ? rest[2] : ""); break;
+				case "item":
+					var list = (AdapterView)Find(Arg(1));
+					int n = int.Parse(Arg(2));
+					AndroidHost.Run(() => list.PerformItemClick(list.GetChildAt(n), n, n)); break;
+				case "button":
+					var text = line.Trim().Substring(7).Trim();
+					var b = (TopWindow() as Dialog)?.HostButtons.FirstOrDefault(x => x.Text == text) ?? throw new ArgumentException("no button " + text);
+					AndroidHost.Run(b.Press); break;
+				case "back": AndroidHost.Back(); break;
+				case "scan": AndroidHost.Scan(Arg(1)); AndroidHost.Run(null); break;
+				case "gps": AndroidHost.SetLocation(double.Parse(Arg(1)), double.Parse(Arg(2))); AndroidHost.Run(null); break;
+				case "printed": return Printed();
+				case "push": AndroidHost.Run(() => Pushwoosh.PushNotificationsManager.Deliver(line.Trim().Substring(5))); break;
+				default: throw new ArgumentException("unknown command: " + p[0]);
+			}
+			return Screen();
+		}
+
+		object TopWindow() => AndroidHost.Windows.LastOrDefault();
+
+		/// <summary>The view with that id name: in the top window when one is open, else in the top activity.</summary>
+		View Find(string idName)
+		{
+			int id = ResourceNames.Value("Id", idName);
+			View found = null;
+			foreach (var root in Roots())
+				if ((found = Search(root, id)) != null) break;
+			return found ?? throw new ArgumentException("no view " + idName);
+		}
+
+		static View Search(View v, int id)
+		{
+			if (v == null) return null;
+			if (v.Id == id) return v;
+			if (v is ViewGroup g)
+				for (int i = 0; i < g.ChildCount; i++)
+				{
+					var r = Search(g.GetChildAt(i), id);
+					if (r != null) return r;
+				}
+			return null;
+		}
+
+		IEnumerable<View> Roots()
+		{
+			var w = TopWindow();
+			if (w is Dialog d) return new[] { d.HostView };
+			if (w is PopupWindow pw) return new[] { pw.ContentView };
+			var a = AndroidHost.TopActivity;
+			return new[] { ActionBarView(a), a?.HostContentView };
+		}
+
+		static View ActionBarView(Activity a) => a?.ActionBar != null && a.ActionBar.IsShowing ? a.ActionBar.CustomView : null;
+
+		public string Screen()
+		{
+			var sb = new StringBuilder();
+			var a = AndroidHost.TopActivity;
+			sb.AppendLine("== " + (a == null ? "(no activity)" : a.GetType().Name + ": " + a.Title));
+			if (a != null)
+			{
+				Print(sb, ActionBarView(a), 1);
+				Print(sb, a.HostContentView, 1);
+			}
+			foreach (var w in AndroidHost.Windows.ToArray())
+			{
+				if (w is Dialog d)
+				{
+					sb.AppendLine("-- dialog: " + d.HostTitle + (string.IsNullOrEmpty(d.HostMessage) ? "" : " | " + d.HostMessage));
+					Print(sb, d.HostView, 1);
+					if (d.HostButtons.Count > 0)
+						sb.AppendLine("   buttons: " + string.Join(" ", d.HostButtons.Select(x => "[" + x.Text + "]")));
+				}
+				else if (w is PopupWindow pw)
+				{
+					sb.AppendLine("-- popup");
+					Print(sb, pw.ContentView, 1);
+				}
+			}
+			var log = AndroidHost.Log.ToArray();
+			foreach (var l in log.Skip(logSeen)) sb.AppendLine("   " + l);
+			logSeen = log.Length;
+			return sb.ToString();
+		}
+
+		static void Print(StringBuilder sb, View v, int depth)
+		{
+			if (v == null) return;
+			var name = ResourceNames.IdName(v.Id);
+			var text = v is TextView tv ? tv.Text : null;
+			bool shown = name != null || !string.IsNullOrEmpty(text);
+			if (shown)
+			{
+				sb.Append(new string(' ', depth * 2)).Append(name ?? "-").Append(' ').Append(v.GetType().Name);
+				if (!string.IsNullOrEmpty(text)) sb.Append(" \"").Append(text.Replace("\n", "\\n")).Append('"');
+				if (v is CompoundButton cb) sb.Append(cb.Checked ? " [x]" : " [ ]");
+				if (v.Visibility != ViewStates.Visible) sb.Append(" (").Append(v.Visibility.ToString().ToLower()).Append(')');
+				sb.AppendLine();
+			}
+			if (v.Visibility == ViewStates.Gone) return;
+			if (v is ViewGroup g)
+				for (int i = 0; i < g.ChildCount; i++)
+				{
+					if (v is AdapterView) sb.Append(new string(' ', depth * 2 + 2)).AppendLine("#" + i);
+					Print(sb, g.GetChildAt(i), depth + (shown ? 1 : 0) + (v is AdapterView ? 1 : 0));
+				}
+		}
+
+		/// <summary>What the Bluetooth printer got, as text: printable characters and line breaks, control codes left out.</summary>
+		static string Printed()
+		{
+			if (!File.Exists(AndroidHost.PrinterFile)) return "(nothing printed)\n";
+			var bytes = File.ReadAllBytes(AndroidHost.PrinterFile);
+			var text = Encoding.Latin1.GetString(bytes);
+			return new string(text.Where(c => c == '\n' || (c >= ' ' && c != '\x7f')).ToArray()) + "\n";
+		}
+	}
+
+	public static class Program
+	{
+		public static int Main(string[] args)
+		{
+			var device = new Device(args.Length > 0 ? args[0] : "device-data");
+			Console.Write(device.Screen());
+			string line;
+			while ((line = Console.ReadLine()) != null && line.Trim() != "quit")
+			{
+				try { Console.Write(device.Do(line)); }
+				catch (Exception e) { Console.WriteLine("! " + e.Message); }
+			}
+			return 0;
+		}
+	}
+}
