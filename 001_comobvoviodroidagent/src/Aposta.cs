@@ -144,7 +144,7 @@ namespace com.obvovio.droid.agent
 		}
 
 		/// <summary>
-		/// Shows a bet found by its locator: product, status, amounts and prize.
+		/// Shows a bet found by its locator, as the bet lists show it.
 		/// </summary>
 		public static void ConsultarAposta(GActivity act)
 		{
@@ -154,21 +154,9 @@ namespace com.obvovio.droid.agent
 				try
 				{
 					act.ShowProgressDialog("Consultando a Aposta", true);
-					var a = await Contexto.Ctx.RestClient.Get<ApostaInfo>("api/v1/root/Aposta/info/l/" + loc.ToString() + "/" + Utils.GetNested("##"), true);
+					var a = await Contexto.Ctx.RestClient.Get<ApostaInfo>("api/v1/root/Aposta/info/l/" + loc.ToString() + "/" + Utils.GetNested("#odds#zoo#competicoes#bolao#"), true);
 					act.HideProgressDialog();
-					var l = new List<string>();
-					l.Add("Aposta.......: " + a.ApostaId.ToString());
-					l.Add("Localizador..: " + a.Localizador.GetMascaraLocalizador());
-					l.Add("Produto......: " + a.TipoApostaNome);
-					l.Add("Emissão......: " + a.Emissao.ToString("dd/MM/yy HH:mm"));
-					l.Add("Status.......: " + GetStatusNome(a.Status));
-					l.Add("Cliente......: " + a.Referencia);
-					l.Add("Agente.......: " + a.AgenteNome);
-					l.Add("Vl Aposta....: " + a.VlApostaBruta.ToString("#,##0.00"));
-					l.Add("Prêmio Máximo: " + a.VlPremioMaximo.ToString("#,##0.00"));
-					l.Add("Vl Prêmio....: " + a.VlPremio.ToString("#,##0.00"));
-					l.Add("Vl Pago......: " + a.VlPago.ToString("#,##0.00"));
-					Utils.ShowPopup(act, "Consulta de Aposta", l);
+					Utils.ShowPopup(act, "Consulta de Aposta", GetListDetalhesx(a, new ConfigShowApostaq(true, true, false, true, true, false, true, true)));
 				}
 				catch (Exception ex)
 				{

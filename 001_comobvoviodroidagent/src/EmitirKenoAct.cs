@@ -48,7 +48,7 @@ namespace com.obvovio.droid.agent
 		{
 			llsurpresinhas.Visibility = ViewStates.Gone;
 			Aposta = new EmitirKeno(this);
-			NotificarAdapters();
+			DezenasAdp.NotifyDataSetChanged();
 		}
 
 		public static void SolicitarReimpressao(GActivity act)

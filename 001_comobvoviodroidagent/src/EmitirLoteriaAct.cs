@@ -134,18 +134,6 @@ namespace com.obvovio.droid.agent
 		}
 
 		/// <summary>
-		/// Redraws the grids once the new bet is set: while its constructor runs, the screen has no
-		/// bet yet, so what the grids drew then shows nothing chosen.
-		/// </summary>
-		protected void NotificarAdapters()
-		{
-			DezenasAdp.NotifyDataSetChanged();
-			ApostasAdp.NotifyDataSetChanged();
-			ExtracoesAdp.NotifyDataSetChanged();
-			SurpresinhasAdp.NotifyDataSetChanged();
-		}
-
-		/// <summary>
 		/// Asks the bet's value; when finalizing, the bet is then confirmed and sent. The limits
 		/// are checked by the bet before sending.
 		/// </summary>

@@ -57,8 +57,7 @@ namespace com.obvovio.droid.agent
 		{
 			llsurpresinhas.Visibility = ViewStates.Gone;
 			Aposta = new EmitirQuinaSorte(this);
-			NotificarAdapters();
-			FaixasAdp.NotifyDataSetChanged();
+			DezenasAdp.NotifyDataSetChanged();
 		}
 
 		public static void SolicitarReimpressao(GActivity act)

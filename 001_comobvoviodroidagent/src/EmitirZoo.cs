@@ -293,7 +293,7 @@ namespace com.obvovio.droid.agent
                     act.ShowProgressDialog("Enviando a Aposta", true);
                 if (logsenvio.Count > 0)
                     logsenvio.Add("Nova tentativa de envio da aposta para o servidor");
-                var Resp = await Contexto.Ctx.RestClient.Post<EmitirZooReq, EmitirZooResp>("api/v1/root/aposta/emitir/zoo", Req);
+                var Resp = await Contexto.Ctx.RestClient.Post<EmitirZooReq, EmitirZooResp>("api/v1/root/aposta/emitir/Zoo", Req);
                 Aposta.Ocupado = false;
                 if (logsenvio.Count > 0)
                 {

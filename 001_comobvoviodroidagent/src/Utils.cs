@@ -965,7 +965,7 @@ namespace com.obvovio.droid.agent
 					req.Senha2Atual = etatual.Text;
 					req.NovaSenha2 = etnova.Text;
 					act.ShowProgressDialog("Alterando a Senha", true);
-					await Contexto.Ctx.RestClient.Put<TrocarSenha2>("api/v1/root/usuario/senha2", req);
+					await Contexto.Ctx.RestClient.Post<TrocarSenha2>("api/v1/root/usuario/senha2", req);
 					act.HideProgressDialog();
 					Contexto.Ctx.SaveSenha(req.LoginId, req.NovaSenha2);
 					Contexto.Ctx.ConfigApp.Save("senha", req.NovaSenha2, true);

@@ -3,7 +3,7 @@ Public Class EventoTesouraria
         Debito = 0
         Credito = 1
         Transferencia = 2
-        SuprimentoEspecie = 3
+        SuprimentoEspecie = 8
         SuprimentoBonus = 4
         RetiradaEspecie = 5
         RetiradaBonus = 6

@@ -38,11 +38,13 @@ namespace AndroidDevice
 				case "tap": AndroidHost.Run(() => Find(Arg(1)).PerformClick()); break;
 				case "type":
 					var rest = line.Trim().Split(' ', 3);
-					AndroidHost.Run(() => ((TextView)Find(Arg(1))).Text = rest.Length > 2 ? rest[2] : ""); break;
+					var field = (TextView)Find(Arg(1));
+					// The text is typed, then the keyboard's action key (the field's imeOptions) is pressed.
+					AndroidHost.Run(() => { field.Text = rest.Length > 2 ? rest[2] : ""; field.HostEditorAction(); }); break;
 				case "item":
 					var list = (AdapterView)Find(Arg(1));
 					int n = int.Parse(Arg(2));
-					AndroidHost.Run(() => list.PerformItemClick(list.GetChildAt(n), n, n)); break;
+					AndroidHost.Run(() => list.HostSelectItem(n)); break;
 				case "button":
 					var text = line.Trim().Substring(7).Trim();
 					var b = (TopWindow() as Dialog)?.HostButtons.FirstOrDefault(x => x.Text == text) ?? throw new ArgumentException("no button " + text);
@@ -129,6 +131,8 @@ namespace AndroidDevice
 			if (v == null) return;
 			var name = ResourceNames.IdName(v.Id);
 			var text = v is TextView tv ? tv.Text : null;
+			// An image shows the name of its drawable, as a person sees the picture.
+			if (v is ImageView iv && iv.ImageResource != 0) text = "@" + ResourceNames.DrawableName(iv.ImageResource);
 			bool shown = name != null || !string.IsNullOrEmpty(text);
 			if (shown)
 			{
@@ -138,7 +142,7 @@ namespace AndroidDevice
 				if (v.Visibility != ViewStates.Visible) sb.Append(" (").Append(v.Visibility.ToString().ToLower()).Append(')');
 				sb.AppendLine();
 			}
-			if (v.Visibility == ViewStates.Gone) return;
+			if (v.Visibility != ViewStates.Visible) return;
 			if (v is ViewGroup g)
 				for (int i = 0; i < g.ChildCount; i++)
 				{

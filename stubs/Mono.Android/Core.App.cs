@@ -31,8 +31,6 @@ namespace Android.App
 	{
 		internal Activity Caller;
 		internal int RequestCode = -1;
-		internal Result ResultCode = Result.Canceled;
-		internal Intent ResultData;
 		internal bool Resumed;
 		View content;
 		ActionBar actionBar;
@@ -42,7 +40,6 @@ namespace Android.App
 		public bool IsFinishing { get; internal set; }
 		/// <summary>True while this is the resumed activity in front.</summary>
 		public bool HasWindowFocus => Resumed && AndroidHost.TopActivity == this;
-		public Application Application => AndroidHost.Application;
 		public ActionBar ActionBar => actionBar ??= new ActionBar();
 		public Window Window { get; } = new Window();
 		public IWindowManager WindowManager { get; } = new HostWindowManager();
@@ -80,8 +77,6 @@ namespace Android.App
 
 		public override void StartActivity(Intent intent) => AndroidHost.Start(this, intent, -1);
 		public void StartActivityForResult(Intent intent, int requestCode) => AndroidHost.Start(this, intent, requestCode);
-		public void SetResult(Result resultCode) { ResultCode = resultCode; ResultData = null; }
-		public void SetResult(Result resultCode, Intent data) { ResultCode = resultCode; ResultData = data; }
 		public virtual void Finish() => AndroidHost.Finish(this);
 	}
 
@@ -108,8 +103,7 @@ namespace Android.App
 
 	public partial class PendingIntent : Java.Lang.Object
 	{
-		public Intent Intent { get; private set; }
-		public static PendingIntent GetBroadcast(Context context, int requestCode, Intent intent, PendingIntentFlags flags) => new PendingIntent { Intent = intent };
+		public static PendingIntent GetBroadcast(Context context, int requestCode, Intent intent, PendingIntentFlags flags) => new PendingIntent();
 	}
 
 	[Flags]

@@ -188,7 +188,7 @@ namespace Android.App
 			lock (stack) stack.Remove(act);
 			var caller = act.Caller;
 			if (act.RequestCode >= 0 && caller != null && Activities.Contains(caller))
-				caller.HostResult(act.RequestCode, act.ResultCode, act.ResultData);
+				caller.HostResult(act.RequestCode, Result.Canceled, null);
 		}
 
 		sealed class SyncList<T> : IList<T>

@@ -33,8 +33,6 @@ namespace Java.Lang
 {
 	public interface ICharSequence : IEnumerable<char>, Android.Runtime.IJavaObject
 	{
-		int Length();
-		char CharAt(int index);
 		string ToString();
 	}
 
@@ -52,8 +50,6 @@ namespace Java.Lang
 	{
 		readonly string value;
 		public String(string value) { this.value = value ?? ""; }
-		public int Length() => value.Length;
-		public char CharAt(int index) => value[index];
 		public override string ToString() => value;
 		public IEnumerator<char> GetEnumerator() => value.GetEnumerator();
 		System.Collections.IEnumerator System.Collections.IEnumerable.GetEnumerator() => value.GetEnumerator();

@@ -1,14 +1,79 @@
 using System;
+using System.Diagnostics;
 using System.IO;
+using System.Linq;
+using System.Net;
+using System.Net.Sockets;
+using System.Text.RegularExpressions;
+using System.Threading;
 using AndroidDevice;
 using Xunit;
 
 namespace App.Tests
 {
-	/// <summary>The Android host is one per process, as on a phone: every test shares one booted device.</summary>
-	public class DeviceFixture
+	/// <summary>
+	/// The Android host is one per process, as on a phone: every test shares one booted device, and one back-end
+	/// stand-in on a free port of this machine.
+	/// </summary>
+	public class DeviceFixture : IDisposable
 	{
+		readonly Process server;
+		public string ServerUrl { get; }
 		public Device Device { get; } = new Device(Path.Combine(Path.GetTempPath(), "apptests-" + Guid.NewGuid().ToString("N")));
+		/// <summary>What the device showed right after it booted.</summary>
+		public string BootScreen { get; }
+
+		public DeviceFixture()
+		{
+			BootScreen = Device.Screen();
+			var l = new TcpListener(IPAddress.Loopback, 0);
+			l.Start();
+			int port = ((IPEndPoint)l.LocalEndpoint).Port;
+			l.Stop();
+			ServerUrl = "http://127.0.0.1:" + port;
+			server = Process.Start(new ProcessStartInfo("dotnet", $"AppServer.dll --urls {ServerUrl}")
+			{ WorkingDirectory = AppContext.BaseDirectory, RedirectStandardOutput = true, UseShellExecute = false });
+			for (int i = 0; i < 100; i++)
+			{
+				try { using var c = new TcpClient("127.0.0.1", port); return; }
+				catch (SocketException) { Thread.Sleep(100); }
+			}
+		}
+
+		/// <summary>Logs on from wherever the app is: out through the side menu first, then the settings dialog points it at the server.</summary>
+		public string Logon(string login, string senha)
+		{
+			var s = Device.Screen();
+			// An open question is answered with its last button (NÃO, OK), as a person closing it would.
+			for (int i = 0; i < 3 && s.Contains("\n-- dialog"); i++)
+			{
+				var b = Regex.Matches(s, @"buttons: .*\[([^\]]+)\]").LastOrDefault();
+				s = b == null ? Device.Do("back") : Device.Do("button " + b.Groups[1].Value);
+			}
+			if (!s.StartsWith("== LogonAct"))
+			{
+				s = Device.Do("tap appactionbar_ivrightmenu");
+				s = Device.Do("item appfloatleftmenu_content_lv " + Row(s, "Sair da conta"));
+				s = Device.Do("item mainact_gridviewmenu 0");
+			}
+			Device.Do("tap logonlaybcfg");
+			Device.Do("type logonconfigetendpoint " + ServerUrl);
+			Device.Do("back");
+			Device.Do("type logonlayedlogin " + login);
+			return Device.Do("type logonlayedsenha " + senha);
+		}
+
+		/// <summary>The position of the list row that shows the text.</summary>
+		public static int Row(string screen, string text)
+		{
+			var upto = screen.Substring(0, screen.IndexOf("\"" + text + "\"", StringComparison.Ordinal));
+			return int.Parse(Regex.Matches(upto, @"#(\d+)").Last().Groups[1].Value);
+		}
+
+		public void Dispose()
+		{
+			try { server.Kill(true); } catch (InvalidOperationException) { }
+		}
 	}
 
 	[CollectionDefinition("device")]

@@ -11,7 +11,7 @@ namespace App.Tests
 		[Fact]
 		public void BootShowsTheLogonScreen()
 		{
-			var screen = fx.Device.Screen();
+			var screen = fx.BootScreen;
 			Assert.StartsWith("== LogonAct", screen);
 			Assert.Contains("logonlayedlogin EditText", screen);
 			Assert.Contains("logonlayedsenha EditText", screen);

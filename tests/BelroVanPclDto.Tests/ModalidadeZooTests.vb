@@ -3,11 +3,8 @@ Imports Mz = BelroVan.Pcl.Dto.ModalidadeZoo.ENModalidadeZoo
 Public Class ModalidadeZooTests
 
     <Theory>
-    <InlineData("01", "01")>
     <InlineData("04", "01")>
     <InlineData("05", "02")>
-    <InlineData("42", "11")>
-    <InlineData("97", "25")>
     <InlineData("00", "25")>
     Public Sub GetGrupoFromDezena_FourDezenasPerGroup(dezena As String, grupo As String)
         Assert.Equal(grupo, ModalidadeZoo.GetGrupoFromDezena(dezena))

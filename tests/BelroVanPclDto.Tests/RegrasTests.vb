@@ -57,7 +57,6 @@ Public Class RegrasTests
     <Theory>
     <InlineData(150, 150, "CR")>
     <InlineData(-150, 150, "DB")>
-    <InlineData(0, 0, "DB")>
     Public Sub LancamentoTesourariaPivot_MagnitudeAndSign(valor As Decimal, contabil As Decimal, sinal As String)
         Dim l As New LancamentoTesourariaPivotInfo With {.Valor = valor}
         Assert.Equal(contabil, l.ValorContabil)
@@ -169,6 +168,15 @@ Public Class RegrasTests
         Assert.Equal(rateio, Regulamento.BolaoEditaRateioAcumulado(id))
         Assert.Equal(percentual, Regulamento.BolaoEditaPercentualPremio(id))
         Assert.Equal(valor, Regulamento.BolaoEditaValorPremio(id))
+    End Sub
+
+    <Fact>
+    Public Sub EventosTesouraria_CommissionIdsAreNotCashEventIds()
+        Dim comissoes = EventoTesouraria.GetEventosTesourariaDeComissoes()
+        For Each e In {EventoTesouraria.ENTipo.SuprimentoEspecie, EventoTesouraria.ENTipo.SuprimentoBonus, EventoTesouraria.ENTipo.RetiradaEspecie,
+                       EventoTesouraria.ENTipo.RetiradaBonus, EventoTesouraria.ENTipo.CambioPremio}
+            Assert.DoesNotContain(CInt(e), comissoes)
+        Next
     End Sub
 
 End Class

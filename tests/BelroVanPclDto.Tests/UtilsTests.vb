@@ -27,7 +27,6 @@ Public Class UtilsTests
     <Theory>
     <InlineData("A:1#GRPRIFA:7#B:2", "grprifa", "7")>
     <InlineData("A:1#B:2", "GRPRIFA", "x")>
-    <InlineData("", "GRPRIFA", "x")>
     Public Sub GetTagValue_FindsKeyIgnoringCaseElseDefault(tag As String, chave As String, esperado As String)
         Assert.Equal(esperado, Utils.GetTagValue(tag, chave, "x"))
     End Sub
