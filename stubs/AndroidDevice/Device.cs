@@ -138,6 +138,7 @@ namespace AndroidDevice
 			{
 				sb.Append(new string(' ', depth * 2)).Append(name ?? "-").Append(' ').Append(v.GetType().Name);
 				if (!string.IsNullOrEmpty(text)) sb.Append(" \"").Append(text.Replace("\n", "\\n")).Append('"');
+				else if (v is EditText et && !string.IsNullOrEmpty(et.Hint)) sb.Append(" (").Append(et.Hint).Append(')');
 				if (v is CompoundButton cb) sb.Append(cb.Checked ? " [x]" : " [ ]");
 				if (v.Visibility != ViewStates.Visible) sb.Append(" (").Append(v.Visibility.ToString().ToLower()).Append(')');
 				sb.AppendLine();

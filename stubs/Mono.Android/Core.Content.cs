@@ -54,7 +54,7 @@ namespace Android.Content
 		public Android.Net.Uri Data { get; set; }
 		public string Type { get; private set; }
 		public ActivityFlags Flags { get; set; }
-		public Bundle Extras { get; private set; }
+		internal Bundle Extras { get; private set; }
 
 		public Intent AddFlags(ActivityFlags flags) { Flags |= flags; return this; }
 		public Intent SetType(string type) { Type = type; return this; }

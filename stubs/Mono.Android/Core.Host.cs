@@ -200,7 +200,8 @@ namespace Android.App
 			public void Add(T item) { lock (items) items.Add(item); }
 			public void Clear() { lock (items) items.Clear(); }
 			public bool Contains(T item) { lock (items) return items.Contains(item); }
-			public void CopyTo(T[] array, int arrayIndex) { lock (items) items.CopyTo(array, arrayIndex); }
+			/// <summary>Copies what fits, so a copy sized by an earlier Count holds while other threads add.</summary>
+			public void CopyTo(T[] array, int arrayIndex) { lock (items) items.CopyTo(0, array, arrayIndex, Math.Min(items.Count, array.Length - arrayIndex)); }
 			public int IndexOf(T item) { lock (items) return items.IndexOf(item); }
 			public void Insert(int index, T item) { lock (items) items.Insert(index, item); }
 			public bool Remove(T item) { lock (items) return items.Remove(item); }
