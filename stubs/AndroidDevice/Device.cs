@@ -40,7 +40,7 @@ namespace AndroidDevice
 					var rest = line.Trim().Split(' ', 3);
 					var field = (TextView)Find(Arg(1));
 					// The text is typed, then the keyboard's action key (the field's imeOptions) is pressed.
-					AndroidHost.Run(() => { field.Text = rest.Length > 2 ? rest[2] : ""; field.HostEditorAction(); }); break;
+					AndroidHost.Run(() => { field.HostReplace(rest.Length > 2 ? rest[2] : ""); field.HostEditorAction(); }); break;
 				case "item":
 					var list = (AdapterView)Find(Arg(1));
 					int n = int.Parse(Arg(2));
@@ -64,7 +64,8 @@ namespace AndroidDevice
 		/// <summary>The view with that id name: in the top window when one is open, else in the top activity.</summary>
 		View Find(string idName)
 		{
-			int id = ResourceNames.Value("Id", idName);
+			// "@name": the shown image of that drawable, for an icon that has no id.
+			int id = idName.StartsWith('@') ? -ResourceNames.Value("Drawable", idName[1..]) : ResourceNames.Value("Id", idName);
 			View found = null;
 			foreach (var root in Roots())
 				if ((found = Search(root, id)) != null) break;
@@ -74,7 +75,7 @@ namespace AndroidDevice
 		static View Search(View v, int id)
 		{
 			if (v == null) return null;
-			if (v.Id == id) return v;
+			if (v.Id == id || (id < 0 && v is ImageView iv && iv.ImageResource == -id && v.Visibility == ViewStates.Visible)) return v;
 			if (v is ViewGroup g)
 				for (int i = 0; i < g.ChildCount; i++)
 				{
@@ -140,6 +141,7 @@ namespace AndroidDevice
 				if (!string.IsNullOrEmpty(text)) sb.Append(" \"").Append(text.Replace("\n", "\\n")).Append('"');
 				else if (v is EditText et && !string.IsNullOrEmpty(et.Hint)) sb.Append(" (").Append(et.Hint).Append(')');
 				if (v is CompoundButton cb) sb.Append(cb.Checked ? " [x]" : " [ ]");
+				if (v is Spinner sp) sb.Append(" selected #").Append(sp.SelectedItemPosition);
 				if (v.Visibility != ViewStates.Visible) sb.Append(" (").Append(v.Visibility.ToString().ToLower()).Append(')');
 				sb.AppendLine();
 			}

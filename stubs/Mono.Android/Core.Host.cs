@@ -72,14 +72,14 @@ namespace Android.App
 			}
 		}
 
-		/// <summary>The back key: cancels a cancelable top dialog, dismisses another top window, else goes to the top activity.</summary>
+		/// <summary>The back key: closes a cancelable top dialog or a pop-up, else goes to the top activity.</summary>
 		public static void Back()
 		{
 			Run(() =>
 			{
 				var w = Windows.LastOrDefault();
 				if (w is Dialog d) { if (d.HostCancelable) d.Dismiss(); }
-				else if (w != null) w.GetType().GetMethod("Dismiss", Type.EmptyTypes)?.Invoke(w, null);
+				else if (w is Android.Widget.PopupWindow p) p.Dismiss();
 				else TopActivity?.OnBackPressed();
 			});
 		}
@@ -108,7 +108,7 @@ namespace Android.App
 					{
 						Context.LocationService => new Android.Locations.LocationManager(),
 						Context.UsbService => new Android.Hardware.Usb.UsbManager(),
-						Context.InputMethodService => (Java.Lang.Object)Activator.CreateInstance(typeof(AndroidHost).Assembly.GetType("Android.Views.InputMethods.InputMethodManager"), true),
+						Context.InputMethodService => new Android.Views.InputMethods.InputMethodManager(),
 						_ => null,
 					};
 					services[name] = s;
@@ -163,7 +163,7 @@ namespace Android.App
 			});
 		}
 
-		/// <summary>Finishes the activity on the UI thread: pauses it, gives its result to the activity that started it for one,
+		/// <summary>Finishes the activity on the UI thread: pauses it, tells the activity that started it for a result,
 		/// resumes the one below and destroys it.</summary>
 		internal static void Finish(Activity act)
 		{
@@ -180,7 +180,8 @@ namespace Android.App
 			});
 		}
 
-		/// <summary>Pauses the activity, takes it off the stack and gives its result to the activity that started it for one.</summary>
+		/// <summary>Pauses the activity, takes it off the stack and tells the activity that started it for a result
+		/// (Canceled: the app sets none).</summary>
 		static void Remove(Activity act)
 		{
 			act.IsFinishing = true;
