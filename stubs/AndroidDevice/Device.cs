@@ -2,6 +2,7 @@
 // takes typed commands (a tap, typed text, a scanned code, a GPS fix, a push message) and shows the screen.
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -19,6 +20,8 @@ namespace AndroidDevice
 
 		public Device(string dataDir)
 		{
+			// The phone's language and region: Brazilian Portuguese, as the app's users' phones are.
+			CultureInfo.DefaultThreadCurrentCulture = CultureInfo.DefaultThreadCurrentUICulture = new CultureInfo("pt-BR");
 			var app = typeof(com.obvovio.droid.agent.MainActivity).Assembly;
 			var main = app.GetTypes().First(t => t.GetCustomAttribute<ActivityAttribute>()?.MainLauncher == true);
 			var manifest = XDocument.Load(Path.Combine(AppContext.BaseDirectory, "Properties", "AndroidManifest.xml"));

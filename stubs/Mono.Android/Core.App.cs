@@ -7,7 +7,7 @@ using Android.Views;
 
 namespace Android.App
 {
-	public enum Result { Canceled = 0, Ok = -1, FirstUser = 1 }
+	public enum Result { Canceled = 0 }
 
 	[AttributeUsage(AttributeTargets.Class, AllowMultiple = false, Inherited = false)]
 	public sealed partial class ActivityAttribute : Attribute
@@ -35,7 +35,7 @@ namespace Android.App
 		View content;
 		ActionBar actionBar;
 
-		public Intent Intent { get; set; }
+		public Intent Intent { get; internal set; }
 		public string Title { get; set; }
 		public bool IsFinishing { get; internal set; }
 		/// <summary>True while this is the resumed activity in front.</summary>

@@ -38,7 +38,6 @@ namespace Android.Content
 	public partial class Intent : Java.Lang.Object
 	{
 		internal Type Component;
-		public Intent() { }
 		public Intent(string action) { Action = action; }
 		public Intent(string action, Android.Net.Uri uri) { Action = action; Data = uri; }
 		public Intent(Context packageContext, Type type) { Component = type; }
@@ -50,15 +49,17 @@ namespace Android.Content
 		public const string ExtraSubject = "android.intent.extra.SUBJECT";
 		public const string ExtraText = "android.intent.extra.TEXT";
 
-		public string Action { get; set; }
-		public Android.Net.Uri Data { get; set; }
+		public string Action { get; }
+		public Android.Net.Uri Data { get; }
 		public string Type { get; private set; }
-		public ActivityFlags Flags { get; set; }
+		public ActivityFlags Flags { get; private set; }
 		internal Bundle Extras { get; private set; }
 
 		public Intent AddFlags(ActivityFlags flags) { Flags |= flags; return this; }
 		public Intent SetType(string type) { Type = type; return this; }
+		public Intent PutExtra(string name, string value) { (Extras ??= new Bundle()).PutString(name, value); return this; }
 		public Intent PutParcelableArrayListExtra(string name, IList<IParcelable> value) { (Extras ??= new Bundle()).Values[name] = value; return this; }
+		public string GetStringExtra(string name) => Extras?.GetString(name);
 
 		/// <summary>The system's "share with" chooser over the target intent.</summary>
 		public static Intent CreateChooser(Intent target, string title) => new Intent("android.intent.action.CHOOSER") { chooserTarget = target };
@@ -68,8 +69,6 @@ namespace Android.Content
 		public override string ToString() =>
 			chooserTarget != null ? Action + " " + chooserTarget
 			: string.Join(" ", new[] { Action, Data?.ToString(), Type }.Concat(Extras?.Values.Select(kv => kv.Key + "=" + (kv.Value is System.Collections.IEnumerable e && !(kv.Value is string) ? string.Join(",", e.Cast<object>()) : kv.Value)) ?? Enumerable.Empty<string>()).Where(x => !string.IsNullOrEmpty(x)));
-		public Intent PutExtra(string name, string value) { (Extras ??= new Bundle()).PutString(name, value); return this; }
-		public string GetStringExtra(string name) => Extras?.GetString(name);
 	}
 }
 
