@@ -313,9 +313,8 @@ namespace com.obvovio.droid.agent
                         GToast.Show(exg, "Logando Igual Autorizada");
                     }
                 }
-                // Kept for the reprint of EmitirZooAct.SolicitarReimpressao, which looks for "zoo".
                 Contexto.Ctx.ConfigApp.Save("ultimazooresp", Utils.SerializeToString(Resp));
-                Contexto.Ctx.SaveTpUltDoc("zoo");
+                Contexto.Ctx.SaveTpUltDoc("jb");
                 Contexto.Ctx.ConfigApp.Save("hashultimazoo", hashaposta);
                 var locs = "Localizadores:" + Environment.NewLine;
                 foreach (var ar in Resp.Detalhes)

@@ -411,7 +411,7 @@ namespace com.obvovio.droid.agent
             {
                 // If the last document was not an animal-lottery ticket, the generic reprint
                 // handles it instead.
-                if (Contexto.Ctx.LoadTpUltDoc() != "zoo")
+                if (Contexto.Ctx.LoadTpUltDoc() != "jb")
                 {
                     Contexto.Ctx.ReimpressaoUltimoDocumento(act);
                     return;

@@ -162,7 +162,7 @@ namespace AndroidDevice
 		{
 			if (!File.Exists(AndroidHost.PrinterFile)) return "(nothing printed)\n";
 			var bytes = File.ReadAllBytes(AndroidHost.PrinterFile);
-			var text = Encoding.Latin1.GetString(bytes);
+			var text = Encoding.UTF8.GetString(bytes);
 			return new string(text.Where(c => c == '\n' || (c >= ' ' && c != '\x7f')).ToArray()) + "\n";
 		}
 	}
