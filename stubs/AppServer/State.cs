@@ -64,6 +64,8 @@ public class BolaoDezenaDado : BolaoDezenaWorkForce
 public class Dados
 {
 	public DateTime Hoje;
+	// The app version the back-end offers; an accounting compares it with the one the tablet logged on with.
+	public string AppVersao = "";
 	public List<Usuario> Usuarios = new();
 	public List<AgenteWorkForceII> Agentes = new();
 	public List<AgenciaWorkForceII> Agencias = new();
@@ -100,6 +102,7 @@ public class Sessao
 {
 	public string Token;
 	public Usuario Usuario;
+	public string AppVersao;
 }
 
 public partial class State
@@ -151,6 +154,14 @@ public partial class State
 	public ContaTesourariaSaldoInfo Conta(int id) => D.Contas.FirstOrDefault(c => c.ContaTesourariaId == id) ?? throw new ApiErro(404, "Conta " + id + " não localizada");
 	public decimal Saldo(int conta) => Conta(conta).VlSaldo + Lancamentos.Where(l => l.ContaTesourariaId == conta).Sum(l => l.Valor);
 
+	// The treasury events' ids, fixed as the app knows them: the kinds of EventoTesouraria.ENTipo where one fits.
+	static readonly Dictionary<string, int> Eventos = new()
+	{
+		["Suprimento"] = (int)EventoTesouraria.ENTipo.SuprimentoEspecie, ["Retirada"] = (int)EventoTesouraria.ENTipo.RetiradaEspecie,
+		["Pagamento de Prêmio"] = (int)EventoTesouraria.ENTipo.CambioPremio, ["Transferência"] = (int)EventoTesouraria.ENTipo.Transferencia,
+		["Venda de Aposta"] = 10, ["Cancelamento de Aposta"] = 11, ["Depósito de Cliente"] = 12, ["Saque de Cliente"] = 13, ["Acordo de Agência"] = 14, ["Apanha"] = 15
+	};
+
 	// Books value on conta (and its opposite on destino when given); returns the entry on conta.
 	public LancamentoTesourariaInfo Lancar(int conta, decimal valor, string historico, string evento, int destino = 0, long apostaId = 0, string referencia = "")
 	{
@@ -158,7 +169,7 @@ public partial class State
 		LancamentoTesourariaInfo L(int c, decimal v, int outra) => new()
 		{
 			LancamentoTesourariaId = id, Data = DateTime.Now, ContaTesourariaId = c, ContaTesourariaDestinoId = outra, Valor = v,
-			Historico = historico, EventoTesourariaNome = evento, EventoTesourariaId = Math.Abs(evento.GetHashCode() % 1000),
+			Historico = historico, EventoTesourariaNome = evento, EventoTesourariaId = Eventos.TryGetValue(evento, out var ev) ? ev : 99,
 			ContaTesourariaNome = Conta(c).Nome, ContaTesourariaDestinoNome = outra == 0 ? "" : Conta(outra).Nome, ApostaId = apostaId, Referencia = referencia, Origem = evento, Tag = ""
 		};
 		var l = L(conta, valor, destino);

@@ -93,7 +93,7 @@ namespace Android.Content.Res
 				if (Directory.Exists(dir))
 					foreach (var f in Directory.GetFiles(dir, "*.xml"))
 						foreach (var e in XDocument.Load(f).Descendants("string"))
-							found[(string)e.Attribute("name")] = e.Value;
+							found[(string)e.Attribute("name")] = e.Value.Replace("\\n", "\n").Replace("\\'", "'").Replace("\\\"", "\"");
 				strings = found;
 			}
 			return strings.TryGetValue(name, out var v) ? v : null;

@@ -136,18 +136,7 @@ namespace Android.Views
 		static string Attr(XElement e, string name) => e.Attribute(XName.Get(name, AndroidNs))?.Value;
 		static string RefName(string r) => r?.Substring(r.IndexOf('/') + 1);
 
-		static readonly Dictionary<string, string> strings = LoadStrings();
-		static Dictionary<string, string> LoadStrings()
-		{
-			var d = new Dictionary<string, string>();
-			var dir = Path.Combine(AppContext.BaseDirectory, "Resources", "values");
-			if (Directory.Exists(dir))
-				foreach (var f in Directory.GetFiles(dir, "*.xml"))
-					foreach (var s in XDocument.Load(f).Root.Elements("string"))
-						d[(string)s.Attribute("name")] = s.Value.Replace("\\n", "\n").Replace("\\'", "'").Replace("\\\"", "\"");
-			return d;
-		}
-		static string Text(string v) => v != null && v.StartsWith("@string/") ? (strings.TryGetValue(RefName(v), out var s) ? s : v) : v;
+		static string Text(string v) => v != null && v.StartsWith("@string/") ? Android.Content.Res.Resources.Instance.GetStringByName(RefName(v)) ?? v : v;
 
 		static void Apply(XElement e, View v)
 		{
