@@ -246,12 +246,14 @@ namespace com.obvovio.droid.agent
 		{
 			if (msg == null) return "";
 			var m = msg.ToLower();
-			if (m.Contains("task was canceled") || m.Contains("timed out") || m.Contains("timeout")) return "Tempo de resposta esgotado." + Environment.NewLine + msg;
-			if (m.Contains("name or service not known") || m.Contains("no such host") || m.Contains("name resolution")) return "Servidor não encontrado." + Environment.NewLine + msg;
-			if (m.Contains("connection refused")) return "Conexão recusada pelo servidor." + Environment.NewLine + msg;
-			if (m.Contains("network is unreachable")) return "Rede inacessível." + Environment.NewLine + msg;
-			if (m.Contains("connection reset")) return "Conexão interrompida." + Environment.NewLine + msg;
-			return msg;
+			string t = null;
+			if (m.Contains("task was canceled") || m.Contains("timed out") || m.Contains("timeout")) t = "Tempo de resposta esgotado.";
+			else if (m.Contains("name or service not known") || m.Contains("no such host") || m.Contains("name resolution")) t = "Servidor não encontrado.";
+			else if (m.Contains("connection refused")) t = "Conexão recusada pelo servidor.";
+			else if (m.Contains("network is unreachable")) t = "Rede inacessível.";
+			else if (m.Contains("connection reset")) t = "Conexão interrompida.";
+			// RestClient translates a server's message and then the failure that carries it: translated once.
+			return t == null || msg.StartsWith(t) ? msg : t + Environment.NewLine + msg;
 		}
 
 		public static string HttpErroNome(HttpStatusCode sc)
