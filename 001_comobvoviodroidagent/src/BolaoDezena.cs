@@ -412,6 +412,7 @@ namespace com.obvovio.droid.agent
 				var Resp = await Contexto.Ctx.RestClient.Post<EmitirBolaoDezenaReq, EmitirBolaoDezenaResp>(
 						  "api/v1/root/aposta/emitir/BolaoDezena", Req, true,
 						  null, RestClient.ENCompress.Default);
+				Aposta.Ocupado = false;
 
 				// Logs exist only when an earlier attempt failed, so a first-try success uploads
 				// nothing.
@@ -461,6 +462,7 @@ namespace com.obvovio.droid.agent
 				// carries the same identity.
 				logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores." + ex.Message + " " + ex.StackTrace);
 				Act.HideProgressDialog();
+				Aposta.Ocupado = false;
 				GDialog.ShowOptions(Act, $"Houve um erro enviando a aposta para os nosso servidores.{Environment.NewLine}{Environment.NewLine}" + ex.Message, "Atenção!!!", "Repetir", async () =>
 				{
 					await EnviarRequisicaoCore(cfgconf, apostaigualautorizada, hashaposta, Req);

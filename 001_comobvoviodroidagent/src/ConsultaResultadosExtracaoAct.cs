@@ -76,7 +76,7 @@ namespace com.obvovio.droid.agent
                 textpk.ValidarSelecao();
 
                 QueryReq req = Utils.CriarQueryReq(perpk.GetBetween("Data"), "", "");
-                req.AddWhere(textpk.GetIn(false, "Tipo"), "And");
+                req.AddWhere(textpk.GetIn(false, "Tipo", false), "And");
                 req.AddWhere(Contexto.Ctx.PracaExtracaoIdIn("PracaExtracaoId"), "And");
                 loc = "2";
                 ShowProgressDialog("", true);

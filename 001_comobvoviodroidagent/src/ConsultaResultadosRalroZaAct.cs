@@ -135,8 +135,8 @@ namespace com.obvovio.droid.agent
                 tornpk.ValidarSelecao();
 
                 QueryReq req = Utils.CriarQueryReq(perpk.GetBetween("InicioEvento"), "", "");
-                req.AddWhere(modapk.GetIn(false, "ModalidadeId"), "And");
-                req.AddWhere(tornpk.GetIn(false, "TorneioId"), "And");
+                req.AddWhere(modapk.GetIn(false, "ModalidadeId", false), "And");
+                req.AddWhere(tornpk.GetIn(false, "TorneioId", false), "And");
 
                 ShowProgressDialog("Carregando Resultados", true);
 

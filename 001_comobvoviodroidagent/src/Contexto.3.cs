@@ -192,6 +192,9 @@ namespace com.obvovio.droid.agent {
                     case "rc":
                         EmitirRifaCentenaAct.SolicitarReimpressao(act);
                         break;
+                    case "rg":
+                        EmitirRifaGrupoAct.SolicitarReimpressao(act);
+                        break;
                     case "rm":
                         EmitirRifaMilharAct.SolicitarReimpressao(act);
                         break;

@@ -137,6 +137,8 @@ namespace AndroidDevice
 			var text = v is TextView tv ? tv.Text : null;
 			// An image shows the name of its drawable, as a person sees the picture.
 			if (v is ImageView iv && iv.ImageResource != 0) text = "@" + ResourceNames.DrawableName(iv.ImageResource);
+			// A web page shows the address it was asked to load.
+			if (v is Android.Webkit.WebView wv) text = wv.Url;
 			bool shown = name != null || !string.IsNullOrEmpty(text);
 			if (shown)
 			{

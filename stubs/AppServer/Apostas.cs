@@ -32,7 +32,7 @@ public partial class State
 			var id = NextId();
 			var i = new ApostaInfo
 			{
-				ApostaId = id, SequenciaId = id, Localizador = 10000000 + id * 37, Referencia = q.Referencia ?? "", ClienteId = q.ClienteId,
+				ApostaId = id, SequenciaId = id, Localizador = 1000000000000 + id * 37, Referencia = q.Referencia ?? "", ClienteId = q.ClienteId,
 				AgenciaId = ag.AgenciaId, AgenciaNome = ag.Nome, AgenteId = q.AgenteId, AgenteNome = Agente(q.AgenteId)?.Nome ?? u.Nome, Emissao = DateTime.Now,
 				Status = Aposta.ENStatus.Aberta, QtJogo = q.QtJogo, TipoApostaId = q.TipoApostaId, TipoApostaNome = q.TipoApostaId.ToString(),
 				VlApostaBruta = q.VlApostaBruta / n, VlApostaLiquida = q.VlApostaLiquida / n, VlComissaoColocacao = q.VlComissaoColocacao / n, VlRecebido = q.VlRecebido / n,

@@ -23,6 +23,8 @@ public class Usuario
 	public bool Administrador;
 	public List<string> Permissoes = new();
 	public string ExigenciaLocalizacao = "";
+	// The message the user is shown at logon ("#novidade" in it opens the news page).
+	public string Mensagem = "";
 	public int AgenteId, SupervisorId;
 	public List<UsuarioContaTesourariaWorkforce> ContasHabilitadas = new();
 }
@@ -85,6 +87,8 @@ public class Dados
 	public List<BolaoDezenaDado> BolaoDezenas = new();
 	public List<ContaTesourariaSaldoInfo> Contas = new();
 	public List<Cliente> Clientes = new();
+	// Bets already placed before the server starts (settled against their draws like any other).
+	public List<Registro> Apostas = new();
 	public List<CampanhaNacionalCap> Campanhas = new();
 	public JArray Destaques = new();
 }
@@ -133,7 +137,7 @@ public partial class State
 			v.Value = ((DateTime)v.Value).Add(shift);
 		var d = o.ToObject<Dados>(js);
 		foreach (var e in d.Extracoes.Where(e => e.Minutos != 0)) e.D = DateTime.Now.AddMinutes(e.Minutos);
-		return new State { D = d };
+		return new State { D = d, Apostas = d.Apostas };
 	}
 
 	// ---- lookups ----
