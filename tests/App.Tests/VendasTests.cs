@@ -41,8 +41,11 @@ namespace App.Tests
 			{
 				s = Do("item mainact_gridviewmenu " + DeviceFixture.Row(s, "@" + icone));
 				// "item <list> =<text>" taps the row that shows the text.
-				foreach (var p in passos.Select(x => Regex.Match(x, "^(item \\S+) =(.+)$")))
-					s = Do(p.Groups[2].Success ? p.Groups[1].Value + " " + DeviceFixture.Row(s, p.Groups[2].Value) : p.Value);
+				foreach (var p in passos)
+				{
+					var m = Regex.Match(p, "^(item \\S+) =(.+)$");
+					s = Do(m.Success ? m.Groups[1].Value + " " + DeviceFixture.Row(s, m.Groups[2].Value) : p);
+				}
 				Assert.Contains("toast: Imprimindo...", s);
 			}
 			finally
