@@ -47,6 +47,7 @@ namespace AndroidDevice
 				case "item":
 					var list = (AdapterView)Find(Arg(1));
 					int n = int.Parse(Arg(2));
+					if (n < 0 || n >= list.ChildCount) throw new ArgumentException(Arg(1) + " has no row " + n);
 					AndroidHost.Run(() => list.HostSelectItem(n)); break;
 				case "button":
 					var text = line.Trim().Substring(7).Trim();
@@ -72,13 +73,14 @@ namespace AndroidDevice
 			View found = null;
 			foreach (var root in Roots())
 				if ((found = Search(root, id)) != null) break;
-			return found ?? throw new ArgumentException("no view " + idName);
+			return found ?? throw new ArgumentException("no view shown: " + idName);
 		}
 
 		static View Search(View v, int id)
 		{
-			if (v == null) return null;
-			if (v.Id == id || (id < 0 && v is ImageView iv && iv.ImageResource == -id && v.Visibility == ViewStates.Visible)) return v;
+			// A person reaches only what is shown.
+			if (v == null || v.Visibility != ViewStates.Visible) return null;
+			if (v.Id == id || (id < 0 && v is ImageView iv && iv.ImageResource == -id)) return v;
 			if (v is ViewGroup g)
 				for (int i = 0; i < g.ChildCount; i++)
 				{
