@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Concurrent;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
@@ -18,6 +19,7 @@ namespace App.Tests
 	public class DeviceFixture : IDisposable
 	{
 		readonly Process server;
+		readonly BlockingCollection<string> serverOutput = new BlockingCollection<string>();
 		public string ServerUrl { get; }
 		public Device Device { get; } = new Device(Path.Combine(Path.GetTempPath(), "apptests-" + Guid.NewGuid().ToString("N")));
 		/// <summary>What the device showed right after it booted.</summary>
@@ -33,6 +35,8 @@ namespace App.Tests
 			ServerUrl = "http://127.0.0.1:" + port;
 			server = Process.Start(new ProcessStartInfo("dotnet", $"AppServer.dll --urls {ServerUrl}")
 			{ WorkingDirectory = AppContext.BaseDirectory, RedirectStandardOutput = true, UseShellExecute = false });
+			server.OutputDataReceived += (s, e) => { if (e.Data != null) serverOutput.Add(e.Data); };
+			server.BeginOutputReadLine();
 			for (int i = 0; i < 100; i++)
 			{
 				try { using var c = new TcpClient("127.0.0.1", port); return; }
@@ -61,6 +65,14 @@ namespace App.Tests
 			Device.Do("back");
 			Device.Do("type logonlayedlogin " + login);
 			return Device.Do("type logonlayedsenha " + senha);
+		}
+
+		/// <summary>The next line the server writes that holds the text (the stand-in writes the SMS it would send there).</summary>
+		public string ServerLine(string text)
+		{
+			while (serverOutput.TryTake(out var l, 10000))
+				if (l.Contains(text)) return l;
+			throw new TimeoutException("the server wrote no line with " + text);
 		}
 
 		/// <summary>The position of the list row that shows the text.</summary>

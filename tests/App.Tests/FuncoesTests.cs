@@ -1,7 +1,6 @@
 using System;
 using System.Diagnostics;
 using System.Linq;
-using System.Reflection;
 using System.Text.RegularExpressions;
 using Xunit;
 
@@ -65,16 +64,7 @@ namespace App.Tests
 		static string Brl(decimal v) => v.ToString("#,##0.00", new System.Globalization.CultureInfo("pt-BR"));
 
 		/// <summary>The last number of the SMS the back-end sends to the client's phone (the stand-in writes it to its output).</summary>
-		string Sms(string texto)
-		{
-			var server = (Process)typeof(DeviceFixture).GetField("server", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(fx);
-			while (true)
-			{
-				var linha = server.StandardOutput.ReadLineAsync();
-				Assert.True(linha.Wait(10000) && linha.Result != null, "no SMS " + texto);
-				if (linha.Result.Contains(texto)) return linha.Result.Split(' ').Last();
-			}
-		}
+		string Sms(string texto) => fx.ServerLine(texto).Split(' ').Last();
 
 		// ---------------- agent 33333 ----------------
 
