@@ -5,9 +5,9 @@ Public Class EventoTesouraria
         Transferencia = 2
         SuprimentoEspecie = 8
         SuprimentoBonus = 4
-        RetiradaEspecie = 5
-        RetiradaBonus = 6
-        CambioPremio = 7
+        RetiradaEspecie = 6
+        RetiradaBonus = 7
+        CambioPremio = 5
     End Enum
 
     Public Property EventoTesourariaId As Integer
