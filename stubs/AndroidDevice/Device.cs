@@ -7,6 +7,7 @@ using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Text;
+using System.Threading;
 using System.Xml.Linq;
 using Android.App;
 using Android.Views;
@@ -70,10 +71,17 @@ namespace AndroidDevice
 		{
 			// "@name": the shown image of that drawable, for an icon that has no id.
 			int id = idName.StartsWith('@') ? -ResourceNames.Value("Drawable", idName[1..]) : ResourceNames.Value("Id", idName);
-			View found = null;
-			foreach (var root in Roots())
-				if ((found = Search(root, id)) != null) break;
-			return found ?? throw new ArgumentException("no view shown: " + idName);
+			// Like a person, it waits a moment for a screen or dialog still on its way.
+			for (int wait = 0; wait < 20; wait++)
+			{
+				foreach (var root in Roots())
+				{
+					var found = Search(root, id);
+					if (found != null) return found;
+				}
+				Thread.Sleep(100);
+			}
+			throw new ArgumentException("no view shown: " + idName);
 		}
 
 		static View Search(View v, int id)
