@@ -98,6 +98,8 @@ namespace Android.Views
 				if (cache.TryGetValue(resource, out var x)) return x;
 				var name = ResourceNames.LayoutName(resource) ?? throw new Android.Content.Res.Resources.NotFoundException("Resource ID #0x" + resource.ToString("x"));
 				var path = Path.Combine(AppContext.BaseDirectory, "Resources", "layout", name + ".xml");
+				// The build copies one of two files whose names differ only in case; that copy holds both's views.
+				if (!File.Exists(path)) path = Directory.GetFiles(Path.GetDirectoryName(path)).FirstOrDefault(f => string.Equals(Path.GetFileName(f), name + ".xml", StringComparison.OrdinalIgnoreCase)) ?? path;
 				if (!File.Exists(path)) throw new InflateException("Binary XML file: layout " + name + " not found (" + path + ")");
 				return cache[resource] = XDocument.Load(path).Root;
 			}
