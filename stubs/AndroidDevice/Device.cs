@@ -46,10 +46,11 @@ namespace AndroidDevice
 					// The text is typed, then the keyboard's action key (the field's imeOptions) is pressed.
 					AndroidHost.Run(() => { field.HostReplace(rest.Length > 2 ? rest[2] : ""); field.HostEditorAction(); }); break;
 				case "item":
-					var list = (AdapterView)Find(Arg(1));
+					var list = (ViewGroup)Find(Arg(1));
 					int n = int.Parse(Arg(2));
 					if (n < 0 || n >= list.ChildCount) throw new ArgumentException(Arg(1) + " has no row " + n);
-					AndroidHost.Run(() => list.HostSelectItem(n)); break;
+					// A pager's row is its page, tapped.
+					AndroidHost.Run(() => { if (list is AdapterView av) av.HostSelectItem(n); else list.GetChildAt(n).PerformClick(); }); break;
 				case "button":
 					var text = line.Trim().Substring(7).Trim();
 					var b = (TopWindow() as Dialog)?.HostButtons.FirstOrDefault(x => x.Text == text) ?? throw new ArgumentException("no button " + text);
@@ -147,8 +148,10 @@ namespace AndroidDevice
 			var text = v is TextView tv ? tv.Text : null;
 			// An image shows the name of its drawable, as a person sees the picture.
 			if (v is ImageView iv && iv.ImageResource != 0) text = "@" + ResourceNames.DrawableName(iv.ImageResource);
-			// A web page shows the address it was asked to load.
-			if (v is Android.Webkit.WebView wv) text = wv.Url;
+			// A picture from a file shows its size.
+			if (v is ImageView bv && bv.ImageBitmap != null) text = "bitmap " + bv.ImageBitmap.Width + "x" + bv.ImageBitmap.Height;
+			// A web page shows the address it was asked to load and the page's title.
+			if (v is Android.Webkit.WebView wv) text = wv.Url + " | " + wv.Title;
 			bool shown = name != null || !string.IsNullOrEmpty(text);
 			if (shown)
 			{
@@ -164,8 +167,9 @@ namespace AndroidDevice
 			if (v is ViewGroup g)
 				for (int i = 0; i < g.ChildCount; i++)
 				{
-					if (v is AdapterView) sb.Append(new string(' ', depth * 2 + 2)).AppendLine("#" + i);
-					Print(sb, g.GetChildAt(i), depth + (shown ? 1 : 0) + (v is AdapterView ? 1 : 0));
+					bool rows = v is AdapterView || v is AndroidX.ViewPager.Widget.ViewPager;
+					if (rows) sb.Append(new string(' ', depth * 2 + 2)).AppendLine("#" + i);
+					Print(sb, g.GetChildAt(i), depth + (shown ? 1 : 0) + (rows ? 1 : 0));
 				}
 		}
 

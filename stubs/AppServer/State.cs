@@ -27,6 +27,9 @@ public class Usuario
 	public string Mensagem = "";
 	public int AgenteId, SupervisorId;
 	public List<UsuarioContaTesourariaWorkforce> ContasHabilitadas = new();
+	// When the password was last changed and for how many days it lasts from then.
+	public DateTime SenhaAlterada;
+	public int DiasSenha;
 }
 
 public class Cliente

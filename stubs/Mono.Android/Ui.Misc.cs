@@ -158,13 +158,29 @@ namespace Android.Webkit
 		public WebSettings Settings { get; } = new WebSettings();
 		public WebViewClient WebViewClient { get; private set; }
 		public void SetWebViewClient(WebViewClient client) { WebViewClient = client; }
+		/// <summary>The title of the page loaded, or the error it got instead (the page is read, not drawn).</summary>
+		public string Title { get; private set; }
 		public void LoadUrl(string url)
 		{
 			if (url == Url) return;
 			history.Add(url);
+			Title = Read(url);
 		}
 		public bool CanGoBack() => history.Count > 1;
-		public void GoBack() { if (CanGoBack()) history.RemoveAt(history.Count - 1); }
+		public void GoBack() { if (CanGoBack()) { history.RemoveAt(history.Count - 1); Title = Read(Url); } }
+
+		static string Read(string url)
+		{
+			try
+			{
+				using var http = new System.Net.Http.HttpClient { Timeout = TimeSpan.FromSeconds(10) };
+				using var r = http.GetAsync(url).GetAwaiter().GetResult();
+				if (!r.IsSuccessStatusCode) return "HTTP " + (int)r.StatusCode;
+				var m = System.Text.RegularExpressions.Regex.Match(r.Content.ReadAsStringAsync().GetAwaiter().GetResult(), "<title>([^<]*)</title>", System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+				return m.Groups[1].Value.Trim();
+			}
+			catch (Exception e) { return e.Message; }
+		}
 	}
 
 	public partial class WebSettings : Java.Lang.Object

@@ -240,7 +240,7 @@ namespace App.Tests
 			{
 				var s = Entrar("33333");
 				s = Do("item mainact_gridviewmenu " + DeviceFixture.Row(s, "@ajuda"));
-				Assert.Contains("webview WebView \"" + fx.ServerUrl + "/pub/ajudav.html\"", s);
+				Assert.Contains("webview WebView \"" + fx.ServerUrl + "/pub/ajudav.html | Ajuda\"", s);
 			}
 			finally { Voltar(); }
 		}
@@ -252,7 +252,21 @@ namespace App.Tests
 			{
 				var s = Entrar("33333");
 				s = Do("item mainact_gridviewmenu " + DeviceFixture.Row(s, "@regras"));
-				Assert.Contains("webview WebView \"" + fx.ServerUrl + "/pub/regras.html\"", s);
+				Assert.Contains("webview WebView \"" + fx.ServerUrl + "/pub/regras.html | Regras\"", s);
+			}
+			finally { Voltar(); }
+		}
+
+		[Fact]
+		public void DestaquesShowTheServersPicturesAndOpenTheirPages()
+		{
+			try
+			{
+				var s = Entrar("33333");
+				Assert.Contains("mainact_vwpdestaques ViewPager\n    #0\n      - ImageView \"bitmap 1x1\"\n    #1\n      - ImageView \"bitmap 1x1\"", s);
+				Assert.Contains("iv ImageView \"bitmap 1x1\"", Do("item mainact_vwpdestaques 0"));
+				Do("tap iv");
+				Assert.Contains("wv WebView \"" + fx.ServerUrl + "/pub/regras.html | Regras\"", Do("item mainact_vwpdestaques 1"));
 			}
 			finally { Voltar(); }
 		}
@@ -267,7 +281,7 @@ namespace App.Tests
 				Assert.Contains("-- dialog: Logon | Confira as #novidades da semana", s);
 				s = Do("button OK");
 				Assert.StartsWith("== NovidadesAgenteAct", s);
-				Assert.Contains("webview WebView \"" + fx.ServerUrl + "/pub/novidadesagente.html\"", s);
+				Assert.Contains("webview WebView \"" + fx.ServerUrl + "/pub/novidadesagente.html | Novidades do Agente\"", s);
 			}
 			finally { Voltar(); }
 		}
@@ -503,13 +517,25 @@ namespace App.Tests
 		}
 
 		[Fact]
+		public void JobsOpensTheRequestsPageOfTheServer()
+		{
+			try
+			{
+				PainelSupervisor();
+				var s = Tile("Jobs");
+				Assert.Contains("webView1 WebView \"" + fx.ServerUrl + "/jobs/solicitacoes?tl=22222&ts=" + Senha + "&tu=1 | Solicitações\"", s);
+			}
+			finally { Voltar(); }
+		}
+
+		[Fact]
 		public void NovidadesOpensTheSupervisorsNewsPage()
 		{
 			try
 			{
 				PainelSupervisor();
 				var s = Tile("Novidades");
-				Assert.Contains("webview WebView \"" + fx.ServerUrl + "/pub/novidadessupervisor.html\"", s);
+				Assert.Contains("webview WebView \"" + fx.ServerUrl + "/pub/novidadessupervisor.html | Novidades do Supervisor\"", s);
 			}
 			finally { Voltar(); }
 		}
