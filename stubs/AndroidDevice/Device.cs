@@ -1,5 +1,6 @@
 // Stand-in for the Android device: boots the app's MainLauncher activity on the Mono.Android stand-in, then
-// takes typed commands (a tap, typed text, a scanned code, a GPS fix, a push message) and shows the screen.
+// takes typed commands (a tap, typed text, a date, a scanned code, a GPS fix, a push or real-time message) and
+// shows the screen.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -39,7 +40,10 @@ namespace AndroidDevice
 			switch (p[0])
 			{
 				case "screen": break;
-				case "tap": AndroidHost.Run(() => Find(Arg(1)).PerformClick()); break;
+				case "tap":
+					// "tap <id> <n>": the n-th (from 0) shown view of that id, where the id repeats on one screen.
+					var v = Find(Arg(1), p.Length > 2 ? int.Parse(p[2]) : 0);
+					AndroidHost.Run(() => v.PerformClick()); break;
 				case "type":
 					var rest = line.Trim().Split(' ', 3);
 					var field = (TextView)Find(Arg(1));
@@ -56,9 +60,21 @@ namespace AndroidDevice
 					AndroidHost.Run(b.Press); break;
 				case "back": AndroidHost.Back(); break;
 				case "scan": AndroidHost.Scan(Arg(1)); AndroidHost.Run(null); break;
-				case "gps": AndroidHost.SetLocation(double.Parse(Arg(1)), double.Parse(Arg(2))); AndroidHost.Run(null); break;
+				case "date":
+					// The date of the open date picker is set (kept in its bounds), then the button right after it, its OK, is pressed.
+					var day = DateTime.ParseExact(Arg(1), "d/M/yyyy", CultureInfo.InvariantCulture);
+					var picker = (DatePicker)Shown(x => x is DatePicker).FirstOrDefault() ?? throw new ArgumentException("no date picker shown");
+					var box = (ViewGroup)picker.Parent;
+					int at = 0;
+					while (box.GetChildAt(at) != picker) at++;
+					AndroidHost.Run(() => { picker.UpdateDate(day.Year, day.Month - 1, day.Day); (box.GetChildAt(at + 1) as Button)?.PerformClick(); }); break;
+				// GPS coordinates are typed with a point, whatever the phone's language; a comma is refused, not read as thousands.
+				case "gps":
+					double Grau(string t) => double.Parse(t, NumberStyles.Float, CultureInfo.InvariantCulture);
+					AndroidHost.SetLocation(Grau(Arg(1)), Grau(Arg(2))); AndroidHost.Run(null); break;
 				case "printed": return Printed();
 				case "push": AndroidHost.Run(() => Pushwoosh.PushNotificationsManager.Deliver(line.Trim().Substring(5))); break;
+				case "publish": Publish(Arg(1), Arg(2)); break;
 				default: throw new ArgumentException("unknown command: " + p[0]);
 			}
 			return Screen();
@@ -66,36 +82,45 @@ namespace AndroidDevice
 
 		object TopWindow() => AndroidHost.Windows.LastOrDefault();
 
-		/// <summary>The view with that id name: in the top window when one is open, else in the top activity.</summary>
-		View Find(string idName)
+		/// <summary>The n-th (from 0) view with that id name: in the top window when one is open, else in the top activity.</summary>
+		View Find(string idName, int n = 0)
 		{
 			// "@name": the shown image of that drawable, for an icon that has no id.
 			int id = idName.StartsWith('@') ? -ResourceNames.Value("Drawable", idName[1..]) : ResourceNames.Value("Id", idName);
 			// Like a person, it waits a moment for a screen or dialog still on its way.
 			for (int wait = 0; wait < 20; wait++)
 			{
-				foreach (var root in Roots())
-				{
-					var found = Search(root, id);
-					if (found != null) return found;
-				}
+				var found = Shown(v => v.Id == id || (id < 0 && v is ImageView iv && iv.ImageResource == -id)).Skip(n).FirstOrDefault();
+				if (found != null) return found;
 				Thread.Sleep(100);
 			}
-			throw new ArgumentException("no view shown: " + idName);
+			throw new ArgumentException("no view shown: " + idName + (n > 0 ? " " + n : ""));
 		}
 
-		static View Search(View v, int id)
+		/// <summary>The shown views that match, in screen order: in the top window when one is open, else in the top activity.</summary>
+		IEnumerable<View> Shown(Func<View, bool> match) => Roots().SelectMany(root => Search(root, match));
+
+		static IEnumerable<View> Search(View v, Func<View, bool> match)
 		{
 			// A person reaches only what is shown.
-			if (v == null || v.Visibility != ViewStates.Visible) return null;
-			if (v.Id == id || (id < 0 && v is ImageView iv && iv.ImageResource == -id)) return v;
+			if (v == null || v.Visibility != ViewStates.Visible) yield break;
+			if (match(v)) yield return v;
 			if (v is ViewGroup g)
 				for (int i = 0; i < g.ChildCount; i++)
-				{
-					var r = Search(g.GetChildAt(i), id);
-					if (r != null) return r;
-				}
-			return null;
+					foreach (var r in Search(g.GetChildAt(i), match)) yield return r;
+		}
+
+		/// <summary>Publishes the text on the channel through PubNub, as the back-end does with the keys it gave the app at logon,
+		/// and waits until the channel's subscribers in this process have it.</summary>
+		static void Publish(string channel, string text)
+		{
+			var auth = com.obvovio.droid.agent.Contexto.Ctx?.AuthResp;
+			var pn = new PubnubApi.Pubnub(new PubnubApi.PNConfiguration { PublishKey = auth?.RealtimePublishKey, SubscribeKey = auth?.RealtimeSubscribeKey });
+			using var sent = new ManualResetEventSlim();
+			pn.Publish().Channel(channel).Message(text).Async(new PubnubApi.PNPublishResultExt((r, s) => sent.Set()));
+			sent.Wait();
+			pn.Destroy();
+			AndroidHost.Run(null);
 		}
 
 		IEnumerable<View> Roots()
@@ -149,6 +174,8 @@ namespace AndroidDevice
 			if (v is ImageView iv && iv.ImageResource != 0) text = "@" + ResourceNames.DrawableName(iv.ImageResource);
 			// A web page shows the address it was asked to load.
 			if (v is Android.Webkit.WebView wv) text = wv.Url;
+			// A date picker shows its date.
+			if (v is DatePicker dp) text = dp.DateTime.ToString("dd/MM/yyyy");
 			bool shown = name != null || !string.IsNullOrEmpty(text);
 			if (shown)
 			{

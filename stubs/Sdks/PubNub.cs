@@ -149,7 +149,6 @@ namespace PubnubApi
 			lock (live) targets = live.Where(p => p.config.SubscribeKey == config.SubscribeKey).ToArray();
 			Task.Run(() =>
 			{
-				callback?.OnResponse(new PNPublishResult(), new PNStatus { Error = false });
 				foreach (var p in targets)
 				{
 					bool sub;
@@ -158,6 +157,8 @@ namespace PubnubApi
 					var m = new PNMessageResult<object> { Message = message, Channel = channel };
 					foreach (var l in p.Listeners()) l.Message(p, m);
 				}
+				// Answered once the subscribers have it, so a publisher (the device's `publish`) can wait for that.
+				callback?.OnResponse(new PNPublishResult(), new PNStatus { Error = false });
 			});
 		}
 	}

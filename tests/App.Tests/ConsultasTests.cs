@@ -54,24 +54,29 @@ namespace App.Tests
 			}
 		}
 
-		/// <summary>A results screen of the four-digit draws: picks yesterday's draw of the name in its picker and shows it.</summary>
-		string ResultadoDoSorteio(string icone, string seletor, string mostrar, string sorteio)
+		/// <summary>A results screen of the four-digit draws: picks yesterday's draw of the name in its picker and shows it; given the
+		/// period's button, the period is first set to the day before yesterday alone, and that day's draw is picked.</summary>
+		string ResultadoDoSorteio(string icone, string seletor, string mostrar, string sorteio, string periodo = null)
 		{
 			var s = Abrir(icone, "Consultar Resultados");
+			var dia = DateTime.Today.AddDays(periodo == null ? -1 : -2);
+			if (periodo != null)
+				foreach (var passo in new[] { "tap " + periodo, "tap btinicial", "date " + dia.ToString("dd/MM/yyyy"), "tap btfinal", "date " + dia.ToString("dd/MM/yyyy"), "tap btconfirmar" })
+					Do(passo);
 			s = Do("tap " + seletor);
-			Do("item lvpicker " + Linha(s, sorteio + " " + DateTime.Today.AddDays(-1).ToString("dd/MM/yy")));
+			Do("item lvpicker " + Linha(s, sorteio + " " + dia.ToString("dd/MM/yy")));
 			Do("tap btok");
 			return Do("tap " + mostrar);
 		}
 
 		[Fact]
-		public void ZooResultsShowYesterdaysDrawWithItsPrizes()
+		public void ZooResultsShowTheDrawOfThePeriodChosenWithItsPrizes()
 		{
 			try
 			{
-				var s = ResultadoDoSorteio("resbutj", "conresult_bt_extracao", "conresult_bt_apurar", "Zoo PT");
+				var s = ResultadoDoSorteio("resbutj", "conresult_bt_extracao", "conresult_bt_apurar", "Zoo PT", "conresult_bt_periodo");
 				Assert.StartsWith("== ConsultaResultadosZooAct", s);
-				Assert.Contains("conresultitem_tv_extracao TextView \"" + Ontem + " 14:20\\n01º-9455-14\\n02º-9593-24\\n03º-6499-25\\n04º-0812-03", s);
+				Assert.Contains("conresultitem_tv_extracao TextView \"" + DateTime.Today.AddDays(-2).ToString("dd/MM") + " 14:20\\n01º-6955-14\\n02º-0968-17\\n03º-9264-16\\n04º-2028-07", s);
 			}
 			finally { Voltar(); }
 		}
@@ -251,7 +256,7 @@ namespace App.Tests
 		}
 
 		[Fact]
-		public void PushMessageIsShownAndAnAlertOfItsDataToo()
+		public void PushAndRealTimeMessagesAreShownAndAnAlertOfTheirDataToo()
 		{
 			try
 			{
@@ -261,6 +266,11 @@ namespace App.Tests
 				Do("button OK");
 				s = Do("push {\"header\":\"Banca\",\"title\":\"x\",\"u\":\"{\\\"Tipo\\\":\\\"ALERT\\\",\\\"Msg\\\":\\\"Extração cancelada\\\"}\"}");
 				Assert.Contains("-- dialog: Banca | Extração cancelada\n   buttons: [OK]", s);
+				Do("button OK");
+				// On the real-time channel of another user (55555) nothing shows; on this user's own (33333), the alert.
+				Assert.DoesNotContain("Para outro agente", Do("publish USID:102 |ALERT|Para outro agente"));
+				s = Do("publish USID:101 |ALERT|Resultado atrasado");
+				Assert.Contains("-- dialog: PLAY bet | Resultado atrasado\n   buttons: [OK]", s);
 			}
 			finally { Voltar(); }
 		}

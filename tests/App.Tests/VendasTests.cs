@@ -66,9 +66,10 @@ namespace App.Tests
 		[Fact]
 		public void Bingo()
 		{
-			var slip = Vender("bingo", "tap flb1", "tap ivfinalizar", "button IMPRIMIR");
-			Assert.Contains("BI - Bingo", slip);
-			Assert.Contains("Jogo: 1 cartela(s)\nValor: 2,00", slip);
+			// Five cards and one more on the second draw, the day after tomorrow.
+			var slip = Vender("bingo", "tap flb2 1", "tap flb1 1", "tap ivfinalizar", "button IMPRIMIR");
+			Assert.Contains("BI - Bingo " + DateTime.Today.AddDays(2).ToString("dd/MM/yyyy") + " 19:30", slip);
+			Assert.Contains("Jogo: 6 cartela(s)\nValor: 12,00", slip);
 		}
 
 		[Fact]
@@ -135,8 +136,9 @@ namespace App.Tests
 		[Fact]
 		public void Rifa()
 		{
-			var slip = Vender("rifa_milhar", "tap imRifa", "item gdnumeros 176", "tap ivfinalizar", "button IMPRIMIR");
-			Assert.Contains("Jogo: 0177\nValor: 10,00\nPrêmio máximo: 15.000,00", slip);
+			// The second raffle, of hundreds at 5,00 a number: the numbers 042 and 100.
+			var slip = Vender("rifa_milhar", "tap imRifa 1", "item gdnumeros 41", "item gdnumeros 99", "tap ivfinalizar", "button IMPRIMIR");
+			Assert.Contains("Jogo: 042 | 100\nValor: 10,00", slip);
 		}
 
 		[Fact]
@@ -173,19 +175,23 @@ namespace App.Tests
 		[Fact]
 		public void Zoo()
 		{
-			// Milhar 1234 on the 1st prize for 2,00: modality, positions, number, value, then the draw.
+			// Milhar 1234 on the 1st prize for 2,00 (modality, positions, number, value), then Centena 567 for 3,00, whose row is then
+			// opened and its play removed; then the draw.
 			var slip = Vender("resbutj", "item gv_icones 0", "tap buttonEZCAdpseco", "tap btproximo", "tap bt1", "tap bt2", "tap bt3", "tap bt4", "tap btck", "tap btproximo",
-				"tap bt2", "tap bt0", "tap bt0", "tap btfinalizar", "item gv_extracoes =Amanhã 14:20", "tap iv_finalizar", "button IMPRIMIR");
+				"tap bt2", "tap bt0", "tap bt0", "tap btnovamodalidade", "item gv_icones 3", "tap buttonEZCAdpseco", "tap btproximo", "tap bt5", "tap bt6", "tap bt7", "tap btck",
+				"tap btproximo", "tap bt3", "tap bt0", "tap bt0", "tap btfinalizar", "tap ll_detalheitem 1", "tap ivapagar", "button Sim", "back",
+				"item gv_extracoes =Amanhã 14:20", "tap iv_finalizar", "button IMPRIMIR");
 			Assert.Matches("JB - Zoo PT .*\n.*\nLocalizador: \\d+\nJogo: M 1234 1 2,00\nValor: 2,00", slip);
 		}
 
 		[Fact]
 		public void Esportiva()
 		{
-			// The home win of the first event at 2,10, for 5,00: the prize is 5,00 x 2,10 less the 10% commission.
-			var slip = Vender("futebol", "tap tvodd1", "tap ivfinalizar", "type etvaloraposta 5", "tap ivfinalizar");
+			// The home win of the first event at 2,10 and, from the second event's "+" markets, over 2.5 goals at 1,90 (the odd after the
+			// markets', the 1X2 odds' and the line's areas), for 5,00: the prize is 5,00 x 2,10 x 1,90 less the 10% commission.
+			var slip = Vender("futebol", "tap tvodd1", "tap tvmais 1", "tap llroot 7", "tap ivfinalizar", "type etvaloraposta 5", "tap ivfinalizar");
 			Assert.Contains("\nAE\n", slip);
-			Assert.Contains("Valor: 5,00\nPrêmio máximo: 9,45", slip);
+			Assert.Contains("Jogo: 1 2.10 | MAIS 1.90\nValor: 5,00\nPrêmio máximo: 17,96", slip);
 		}
 
 		[Fact]
