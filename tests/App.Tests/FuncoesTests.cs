@@ -141,13 +141,12 @@ namespace App.Tests
 			finally { Voltar(); }
 		}
 
-		/// <summary>Client deposit or withdrawal: the client by phone, then the amount.</summary>
+		/// <summary>Client deposit or withdrawal: the client by phone, then the amount (its field's action key goes on).</summary>
 		void ClienteEValor(string telefone, string valor)
 		{
 			Do("type ettelefone " + telefone);
 			Do("tap btsim");
 			Do("type etvalor " + valor);
-			Do("tap btsim");
 		}
 
 		[Fact]
@@ -182,7 +181,6 @@ namespace App.Tests
 				var s = Do("button CONFIRMAR");
 				Assert.Contains("llcoletartoken LinearLayout\n", s);
 				Do("type ettoken " + Sms("token do saque"));
-				Do("tap btsim");
 				Do("button CONFIRMAR");
 				var p = Do("printed");
 				Assert.Contains("SAQUE", p);
