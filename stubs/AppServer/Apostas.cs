@@ -14,8 +14,10 @@ public partial class State
 	public decimal Disponivel(AgenciaWorkForceII a) => a.VlLimite + a.VlLimiteExtra - Saldo(a.ContaTesourariaId);
 
 	// One bet per draw in extracoes (one with no draw when empty). numeros are the choices the bet is settled on,
-	// selecao the text of the choice; fill completes the bet's info (raffle, pool, odds...).
-	public List<TDet> Emitir<TDet>(EmitirApostaReqBase q, Call c, List<long> extracoes, List<string> numeros, string selecao, Action<ApostaInfo> fill = null) where TDet : new()
+	// selecao the text of the choice; fill completes the bet's info (raffle, pool, odds...). The app sends the values of
+	// one game on one draw, which each draw's bet takes jogos times (its prize stays that of a game); jogos 0 (Bingo):
+	// they are the lot's total, split over its draws.
+	public List<TDet> Emitir<TDet>(EmitirApostaReqBase q, Call c, List<long> extracoes, List<string> numeros, string selecao, decimal jogos, Action<ApostaInfo> fill = null) where TDet : new()
 	{
 		var u = c.U;
 		var ag = Agencia(q.AgenciaId);
@@ -24,8 +26,9 @@ public partial class State
 		var exts = (extracoes == null || extracoes.Count == 0) ? new List<ExtracaoDado> { null } : extracoes.Select(ExtracaoDe).ToList();
 		foreach (var e in exts.Where(x => x != null))
 			if (Atualizar(e).St != Extracao.ENStatus.Aberta) throw new ApiErro(400, "Extração " + e.No + " fechada");
-		if (ag.VlLimite > 0 && q.VlApostaLiquida > Disponivel(ag)) throw new ApiErro(400, "Limite da agência insuficiente. Disponível " + V(Disponivel(ag)));
 		var n = exts.Count;
+		decimal P(decimal v) => jogos == 0 ? v / n : v * jogos;
+		if (ag.VlLimite > 0 && P(q.VlApostaLiquida) * n > Disponivel(ag)) throw new ApiErro(400, "Limite da agência insuficiente. Disponível " + V(Disponivel(ag)));
 		var r = new List<TDet>();
 		foreach (var e in exts)
 		{
@@ -35,8 +38,8 @@ public partial class State
 				ApostaId = id, SequenciaId = id, Localizador = 1000000000000 + id * 37, Referencia = q.Referencia ?? "", ClienteId = q.ClienteId,
 				AgenciaId = ag.AgenciaId, AgenciaNome = ag.Nome, AgenteId = q.AgenteId, AgenteNome = Agente(q.AgenteId)?.Nome ?? u.Nome, Emissao = DateTime.Now,
 				Status = Aposta.ENStatus.Aberta, QtJogo = q.QtJogo, TipoApostaId = q.TipoApostaId, TipoApostaNome = q.TipoApostaId.ToString(),
-				VlApostaBruta = q.VlApostaBruta / n, VlApostaLiquida = q.VlApostaLiquida / n, VlComissaoColocacao = q.VlComissaoColocacao / n, VlRecebido = q.VlRecebido / n,
-				VlPremioMaximo = q.VlPremioMaximo / n, VlPremioCotado = q.VlPremioCotado / n, TxPremioCotado = q.TxPremioCotado, TxPremioOriginal = q.TxPremioCotado,
+				VlApostaBruta = P(q.VlApostaBruta), VlApostaLiquida = P(q.VlApostaLiquida), VlComissaoColocacao = P(q.VlComissaoColocacao), VlRecebido = P(q.VlRecebido),
+				VlPremioMaximo = q.VlPremioMaximo / (jogos == 0 ? n : 1), VlPremioCotado = q.VlPremioCotado / (jogos == 0 ? n : 1), TxPremioCotado = q.TxPremioCotado, TxPremioOriginal = q.TxPremioCotado,
 				FinalizadoraId = q.FinalizadoraId, Observacao = q.Observacao ?? "", Nsu = q.Nsu2 ?? "", Selecao = selecao, UsuarioIdCriacao = u.UsuarioId,
 				DestinoSlip = q.DestinoSlip, QtImpressao = 1, Logs = new(), Odds = new(), Zoo = new(), EventosBolao = new(), CartelasBingo = new(), LancamentosTesouraria = new(),
 				ExtracaoId = e?.EI ?? 0, ExtracaoNome = e?.No ?? "", ExtracaoData = e?.D ?? default, PracaExtracaoId = e?.P ?? 0, Corridas = Get(q, "Corridas") as string ?? ""
@@ -62,10 +65,10 @@ public partial class State
 	}
 
 	// The answer of the products that emit a batch: LoteCriacaoId, SaldoLimite and one detail per bet.
-	public TResp Lote<TResp, TDet>(EmitirApostaReqBase q, Call c, List<long> extracoes, List<string> numeros, string selecao) where TResp : new() where TDet : new()
+	public TResp Lote<TResp, TDet>(EmitirApostaReqBase q, Call c, List<long> extracoes, List<string> numeros, string selecao, decimal jogos, Action<ApostaInfo> fill = null) where TResp : new() where TDet : new()
 	{
 		var r = new TResp();
-		var dets = Emitir<TDet>(q, c, extracoes, numeros, selecao);
+		var dets = Emitir<TDet>(q, c, extracoes, numeros, selecao, jogos, fill);
 		Set(r, "LoteCriacaoId", NextId());
 		Set(r, "Detalhes", dets);
 		Set(r, "SaldoLimite", Disponivel(Agencia(q.AgenciaId)));
@@ -76,7 +79,7 @@ public partial class State
 	// The answer of the products that emit one bet (sports, pools, raffles).
 	public TResp Uma<TResp>(EmitirApostaReqBase q, Call c, List<string> numeros, string selecao, Action<ApostaInfo> fill) where TResp : new()
 	{
-		var r = Emitir<TResp>(q, c, null, numeros, selecao, fill)[0];
+		var r = Emitir<TResp>(q, c, null, numeros, selecao, 1, fill)[0];
 		Set(r, "SaldoLimite", Disponivel(Agencia(q.AgenciaId)));
 		Set(r, "MensagemServidor", "");
 		return r;
@@ -98,7 +101,7 @@ public partial class State
 			Api.Post<TReq, TResp>("api/v1/root/aposta/emitir/" + p, (q, c) =>
 			{
 				var d = Dezenas(Get(q, "Selecoes") as List<List<int>>);
-				return c.S.Lote<TResp, TDet>(q, c, Get(q, "Extracoes") as List<long>, d, Texto(d));
+				return c.S.Lote<TResp, TDet>(q, c, Get(q, "Extracoes") as List<long>, d, Texto(d), d.Count);
 			});
 		Loteria<EmitirSeninhaReq, EmitirSeninhaResp, EmitirSeninhaRespDetalhe>("seninha");
 		Loteria<EmitirQuininhaReq, EmitirQuininhaResp, EmitirQuininhaRespDetalhe>("Quininha");
@@ -114,7 +117,9 @@ public partial class State
 			Api.Post<TReq, TResp>("api/v1/root/aposta/emitir/" + p, (q, c) =>
 			{
 				var d = ((Get(q, "Selecoes") as List<int>) ?? new()).Select(x => fmt == "G" ? "G" + x.ToString("00") : x.ToString(fmt)).ToList();
-				return c.S.Lote<TResp, TDet>(q, c, Get(q, "Extracoes") as List<long>, d, Texto(d) + (Get(q, "Corridas") is string co && co != "" ? " (" + co + ")" : ""));
+				// A game per number and prize position (Corridas).
+				return c.S.Lote<TResp, TDet>(q, c, Get(q, "Extracoes") as List<long>, d, Texto(d) + (Get(q, "Corridas") is string co && co != "" ? " (" + co + ")" : ""),
+					d.Count * Math.Max(1, (Get(q, "Corridas") as string ?? "").Split(',', StringSplitOptions.RemoveEmptyEntries).Length));
 			});
 		Numeros<EmitirRifaMilharReq, EmitirRifaMilharResp, EmitirRifaMilharRespDetalhe>("RifaMilhar", "0000");
 		Numeros<EmitirRifaCentenaReq, EmitirRifaCentenaResp, EmitirRifaCentenaRespDetalhe>("RifaCentena", "000");
@@ -125,21 +130,26 @@ public partial class State
 		Api.Post<EmitirTimeCertoReq, EmitirTimeCertoResp>("api/v1/root/aposta/emitir/TimeCerto", (q, c) =>
 		{
 			var d = (q.Selecoes ?? new()).Select(x => x.Dezena).ToList();
-			return c.S.Lote<EmitirTimeCertoResp, EmitirTimeCertoRespDetalhe>(q, c, q.Extracoes, d, string.Join(" | ", q.Selecoes.Select(x => x.Dezena + " " + x.Nome)));
+			return c.S.Lote<EmitirTimeCertoResp, EmitirTimeCertoRespDetalhe>(q, c, q.Extracoes, d, string.Join(" | ", q.Selecoes.Select(x => x.Dezena + " " + x.Nome)), d.Count);
 		});
 		Api.Post<EmitirZooReq, EmitirZooResp>("api/v1/root/aposta/emitir/Zoo", (q, c) =>
 		{
 			var d = (q.Detalhes ?? new()).SelectMany(x => (x.Selecao ?? "").Split('-', ' ', ',', '/')).Where(x => x != "").ToList();
 			var sel = string.Join(" | ", q.Detalhes.Select(x => x.ModalidadeZooId + " " + x.Selecao + " " + x.Corridas + " " + V(x.Valor)));
-			var r = c.S.Lote<EmitirZooResp, EmitirZooRespDetalhe>(q, c, q.Extracoes, d, sel);
-			foreach (var det in r.Detalhes)
-				c.S.ApostaDe(det.ApostaId).Info.Zoo = q.Detalhes.Select((x, k) => new ApostaZooInfo { Sequencia = k + 1, ModalidadeZooId = x.ModalidadeZooId, Corridas = x.Corridas, Complemento = x.Complemento, Selecao = x.Selecao, Valor = x.Valor, Rateado = x.Rateado, ValorTotal = x.ValorTotal, QtSelecao = x.QtSelecao }).ToList();
-			r.Slip = c.S.ApostaDe(r.Detalhes[0].ApostaId).Slip;
+			// The value sent is that of the plays on one draw; the most they pay comes from the agent's Zoo table.
+			var tab = c.S.Padrao(c.S.Agencia(q.AgenciaId).PadraoAgenteId).TabelaZoo;
+			var r = c.S.Lote<EmitirZooResp, EmitirZooRespDetalhe>(q, c, q.Extracoes, d, sel, 1, i =>
+			{
+				i.Zoo = q.Detalhes.Select((x, k) => new ApostaZooInfo { Sequencia = k + 1, ModalidadeZooId = x.ModalidadeZooId, Corridas = x.Corridas, Complemento = x.Complemento, Selecao = x.Selecao, Valor = x.Valor, Rateado = x.Rateado, ValorTotal = x.ValorTotal, QtSelecao = x.QtSelecao, ValorNumero = x.ValorNumero, QtFracao = x.QtFracao, ValorFracao = x.ValorFracao }).ToList();
+				i.VlPremioMaximo = i.Zoo.Sum(z => PremioZoo(tab, z, null));
+			});
+			// The lot's one slip holds every draw's bet.
+			r.Slip = Slip(q.ModeloImpressora, r.Detalhes.SelectMany(x => L(c.S.ApostaDe(x.ApostaId).Slip.Script, "")));
 			return r;
 		});
 		Api.Post<EmitirBingoReq, EmitirBingoResp>("api/v1/root/aposta/emitir/Bingo", (q, c) =>
 		{
-			var r = c.S.Lote<EmitirBingoResp, EmitirBingoRespDetalhe>(q, c, q.Rodadas.Select(x => x.ExtracaoId).ToList(), new(), q.Rodadas.Sum(x => x.QtCartelas) + " cartela(s)");
+			var r = c.S.Lote<EmitirBingoResp, EmitirBingoRespDetalhe>(q, c, q.Rodadas.Select(x => x.ExtracaoId).ToList(), new(), q.Rodadas.Sum(x => x.QtCartelas) + " cartela(s)", 0);
 			for (int k = 0; k < r.Detalhes.Count; k++)
 			{
 				var (d, ro) = (r.Detalhes[k], q.Rodadas[k]);
@@ -191,9 +201,11 @@ public partial class State
 			var usados = c.S.Apostas.Where(a => a.Info.RifaId == rf.Ri && a.Info.Status != Aposta.ENStatus.Cancelada).SelectMany(a => a.Numeros).ToHashSet();
 			var vendidos = q.Selecao.Where(usados.Contains).ToList();
 			if (vendidos.Count > 0) return new EmitirRifaResp { SelecaoAjustada = vendidos, MensagemServidor = "Números já vendidos: " + Texto(vendidos), Numeros = new(), RetornoProcessamento = new() };
-			var r = c.S.Uma<EmitirRifaResp>(q, c, q.Selecao, Texto(q.Selecao), i => (i.RifaId, i.RifaTitulo, i.RifaDataSorteio, i.VlPremioMaximo) = (rf.Ri, rf.Tit, rf.Sor, rf.Prs?.FirstOrDefault()?.Vl ?? i.VlPremioMaximo));
+			// Rifa do Milhão sends only how many shares (QtJogo): free numbers are picked for them.
+			var sel = q.Selecao.Count > 0 ? q.Selecao : Endpoints.Livres(c.S, rf.Ri, q.QtJogo);
+			var r = c.S.Uma<EmitirRifaResp>(q, c, sel, Texto(sel), i => (i.RifaId, i.RifaTitulo, i.RifaDataSorteio, i.VlPremioMaximo) = (rf.Ri, rf.Tit, rf.Sor, rf.Prs?.FirstOrDefault()?.Vl ?? i.VlPremioMaximo));
 			r.SelecaoAjustada = new();
-			r.Numeros = q.Selecao.Select(s => new KeyValuePair<string, decimal>(s, rf.VlB)).ToList();
+			r.Numeros = sel.Select(s => new KeyValuePair<string, decimal>(s, rf.VlB)).ToList();
 			return r;
 		});
 

@@ -182,6 +182,11 @@ public partial class State
 		return l;
 	}
 
+	// What an accounting itself accounts for, the amount its collection (Apanha) takes: its final balance less the one it
+	// opened with (the previous accounting's, collected apart), not counting the collections of earlier ones it holds.
+	public static decimal ValorApanha(PrestacaoContas p) =>
+		p.VlSaldoFinal - (p.PrestacaoContasIdAnterior == 0 ? 0 : p.VlSaldoInicial) - (p.Detalhes ?? new()).Where(d => d.EventoTesourariaId == Eventos["Apanha"]).Sum(d => d.Valor);
+
 	// ---- slips: plain lines, the printer prints them as they come ----
 	public static Slip Slip(ENModelo modelo, params IEnumerable<string>[] partes) => new() { ModeloImpressora = modelo, Script = string.Join("\n", partes.SelectMany(p => p)) };
 	public static IEnumerable<string> L(params string[] linhas) => linhas;
@@ -221,15 +226,44 @@ public partial class State
 			?? D.BolaoDezenas.FirstOrDefault(x => x.Bi == i.BolaoDezenaId && i.BolaoDezenaId != 0)?.Resultado?.Split(' ').ToList();
 		if (res == null || r.Numeros.Count == 0) return r;
 		// A choice of numbers wins when all of them were drawn; a four-digit draw is won by the numbers that end its
-		// first prize ("G05": the group of its last two digits); a raffle by its drawn number.
-		var dz = res[0].Length == 4 ? int.Parse(res[0][2..]) : 0;
-		bool ganhou = r.Numeros.Any(n => res[0].Length == 4
-			? (n.StartsWith('G') ? int.Parse(n[1..]) == ((dz == 0 ? 100 : dz) - 1) / 4 + 1 : res[0].EndsWith(n))
+		// first prize ("G05": the group of its last two digits); a raffle by its drawn number; a Zoo bet by its plays
+		// that hit (PremioZoo), which pay it.
+		var tab = i.Zoo?.Count > 0 ? Padrao(Agencia(i.AgenciaId).PadraoAgenteId).TabelaZoo : null;
+		foreach (var z in tab == null ? new() : i.Zoo)
+			z.Resultado = (z.VlPremio = PremioZoo(tab, z, res)) > 0 ? ModalidadeZoo.ENResultado.Vencedora : ModalidadeZoo.ENResultado.Perdedora;
+		bool ganhou = tab != null ? i.Zoo.Any(z => z.VlPremio > 0) : r.Numeros.Any(n => res[0].Length == 4
+			? (n.StartsWith('G') ? int.Parse(n[1..]) == Grupo(res[0]) : res[0].EndsWith(n))
 			: n.Split(' ').All(res.Contains));
 		i.Status = ganhou ? Aposta.ENStatus.Premiada : Aposta.ENStatus.Apurada;
-		i.VlPremio = ganhou ? i.VlPremioMaximo : 0;
+		i.VlPremio = !ganhou ? 0 : tab != null ? i.Zoo.Sum(z => z.VlPremio) : i.VlPremioMaximo;
 		i.VlPendente = i.VlPremio - i.VlPago;
 		return r;
+	}
+
+	static int Grupo(string premio) { var dz = int.Parse(premio[^2..]); return ((dz == 0 ? 100 : dz) - 1) / 4 + 1; }
+
+	// A Zoo play pays, for each of its numbers (GetSelecaoLista) on each prize position it covers (GetCorridasLista) that
+	// the result hits, its modality's factor in the agent's Zoo table times the value on that fraction; with no result,
+	// what it pays at most. A number hits a prize it ends, a group one whose last two digits are of it; the numbers of a
+	// combination ("05,12") must all hit prizes of the position.
+	public static decimal PremioZoo(TabelaZoo tab, ApostaZooInfo z, List<string> res)
+	{
+		var m = z.ModalidadeZooId;
+		return ModalidadeZoo.GetSelecaoLista(m, z.Selecao, z.Complemento ?? "").SelectMany(s => ModalidadeZoo.GetCorridasLista(m, z.Corridas ?? "").Select(p => (s, p)))
+			.Where(f => res == null || f.s.TrimEnd('+', 'M').Split(',', '-').All(n => f.p.Where(char.IsDigit).Select(d => res.ElementAtOrDefault(d == '0' ? 9 : d - '1'))
+				.Any(pr => pr != null && (ModalidadeZoo.EGrupo(m) ? int.TryParse(n, out var g) && Grupo(pr) == g : pr.EndsWith(n)))))
+			.Sum(f => Fator(tab, m, f.s.TrimEnd('+', 'M'), f.p) * z.ValorFracao);
+	}
+
+	// The factor of the modality's band (Faixa + modality): by position where it pays by position (Milhar POP), its best
+	// where it pays by hits (Loto); a combined modality with no factor of its own pays as Milhar, Centena, Dezena or Unidade
+	// by the digits of the number.
+	static decimal Fator(TabelaZoo tab, ModalidadeZoo.ENModalidadeZoo m, string n, string p)
+	{
+		static decimal Ft(object faixa, string nome) => faixa?.GetType().GetProperty(nome)?.GetValue(faixa) as decimal? ?? 0;
+		var faixa = Get(tab, "Faixa" + m);
+		return new[] { Ft(faixa, "FtPremio" + p), Ft(faixa, "FtPremio"), Ft(faixa, "FtPremio5"),
+			n.Length is > 0 and < 5 && n.All(char.IsDigit) ? Ft(Get(tab, "Faixa" + new[] { "U", "DZ", "C", "M" }[n.Length - 1]), "FtPremio") : 0 }.FirstOrDefault(x => x > 0);
 	}
 
 	// ---- query filter: the Where of a QueryReq, e.g. "Data >= '2024/01/01' and Data < '2024/01/08' And Tipo In ( 1 , 2 )".

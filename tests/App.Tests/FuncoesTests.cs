@@ -8,8 +8,9 @@ namespace App.Tests
 {
 	/// <summary>
 	/// The agent's and the supervisor's jobs other than selling, each followed on the device as a person does it: log on,
-	/// open the job from its menu, do it, and read the screen and the printer. The bets to pay and to cancel are the two
-	/// the back-end's data file starts with (Lotinha, localizers 1000000000901 prized, 1000000000902 open).
+	/// open the job from its menu, do it, and read the screen and the printer. The bets to pay and to cancel are ones the
+	/// back-end's data file starts with (Zoo 1000000000903 prized, Lotinha 1000000000902 open; Lotinha 1000000000901,
+	/// prized, no test pays).
 	/// </summary>
 	[Collection("device")]
 	public class FuncoesTests
@@ -126,17 +127,18 @@ namespace App.Tests
 				Produto();
 				var s = Menu("Pagamento de Prêmio");
 				Assert.StartsWith("== PagamentoPremioAct", s);
-				s = Do("type etloc 1000000000901");
+				// Its Milhar 9455 (1,00) hit the 1st prize and pays the table's factor, 4.000; its Grupo 05 missed.
+				s = Do("type etloc 1000000000903");
 				Assert.Contains("Status.......: Premiada", s);
-				Assert.Contains("tvvlpremio TextView \"A Pagar: R$ 900,00\"", s);
+				Assert.Contains("tvvlpremio TextView \"A Pagar: R$ 4.000,00\"", s);
 				Do("tap btpagar");
 				s = Do("button Sim");
-				Assert.Contains("Pagamento Registrado Com Sucesso\nLoc:1000000000901\nValor: R$ 900,00", s);
+				Assert.Contains("Pagamento Registrado Com Sucesso\nLoc:1000000000903\nValor: R$ 4.000,00", s);
 				Do("button Fechar");
 				Menu("Últimas Transações");
 				s = Do("tap btvisualizar");
-				Assert.Contains("Pagamento prêmio 1000000000901", s);
-				Assert.Contains("-900,00 DB", s);
+				Assert.Contains("Pagamento prêmio 1000000000903", s);
+				Assert.Contains("-4.000,00 DB", s);
 			}
 			finally { Voltar(); }
 		}
@@ -420,14 +422,18 @@ namespace App.Tests
 		}
 
 		[Fact]
-		public void ApanhaCollectsThePendingAccountingAndZeroesTheBalance()
+		public void ApanhaCollectsThePendingAccountingsAndZeroesTheBalance()
 		{
 			try
 			{
+				// Two accountings, a supply between them; collected together, each takes its own amount.
 				Agencia("Agência Norte");
 				PrestarContas();
+				Suprimento(10);
+				PrestarContas();
 				var s = Tile("Apanha");
-				s = Do("item LVLista " + (Regex.Matches(s.Substring(s.IndexOf("LVLista", StringComparison.Ordinal)), @"#(\d+)").Count - 1));
+				var pendentes = Regex.Matches(s.Substring(s.IndexOf("LVLista", StringComparison.Ordinal)), @"#(\d+)").Count;
+				for (int i = 0; i < pendentes; i++) Do("item LVLista " + i);
 				s = Do("tap BConfirmar");
 				Assert.Contains("-- dialog: Apanha | Apanha:", s);
 				Assert.Contains("APANHA", Do("printed"));
@@ -448,6 +454,8 @@ namespace App.Tests
 				Assert.Contains("tvconta1 TextView \"Agencia: Agência Cent S Cta..:", s);
 				Assert.Contains("tvconta1 TextView \"Agencia: Agência Nort S Cta..:", s);
 				Assert.Contains("tvfootergeral2 TextView \"  Qtd.Agt: 2", s);
+				// Agência Centro's first row shows at least the 900,00 its prized Lotinha bet waits to be paid.
+				Assert.True(Valor(s, "tvconta3") >= 900, Texto(s, "tvconta3"));
 			}
 			finally { Voltar(); }
 		}

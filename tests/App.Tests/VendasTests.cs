@@ -46,7 +46,7 @@ namespace App.Tests
 					var m = Regex.Match(p, "^(item \\S+) =(.+)$");
 					s = Do(m.Success ? m.Groups[1].Value + " " + DeviceFixture.Row(s, m.Groups[2].Value) : p);
 				}
-				Assert.Contains("toast: Imprimindo...", s);
+				Assert.True(Impresso().Length > antes.Length, s);
 			}
 			finally
 			{
@@ -79,7 +79,8 @@ namespace App.Tests
 			Assert.Contains("Jogo: 01 02 03 04 05\nValor: 2,00", slip);
 		}
 
-		// The number games on the shared screen: pick the first numbers, the first draw, type the value, OK.
+		// The number games on the shared screen: pick the first numbers, the first two draws, type the value, OK. Each
+		// draw's slip carries the value typed.
 		[Theory]
 		[InlineData("keno", 20, 1, "KE - Keno")]
 		[InlineData("lotinha", 15, 1, "LT - Lotinha")]
@@ -90,37 +91,39 @@ namespace App.Tests
 		[InlineData("supermania", 6, 0, "SM - Super Mania")]
 		public void Loterias(string icone, int dezenas, int primeira, string produto)
 		{
-			var slip = Vender(icone, Passos(Itens("gvdezenas", Enumerable.Range(0, dezenas).ToArray()), "item gvextracoes 0", "tap ivfinalizar", "type etvalor 2", "tap btok"));
+			var slip = Vender(icone, Passos(Itens("gvdezenas", Enumerable.Range(0, dezenas).ToArray()), Itens("gvextracoes", 0, 1), "tap ivfinalizar", "type etvalor 2", "tap btok"));
 			Assert.Contains(produto, slip);
-			Assert.Contains("Jogo: " + string.Join(" ", Enumerable.Range(primeira, dezenas).Select(d => d.ToString("00"))) + "\nValor: 2,00", slip);
+			Assert.Equal(2, Regex.Matches(slip, "Jogo: " + string.Join(" ", Enumerable.Range(primeira, dezenas).Select(d => d.ToString("00"))) + "\nValor: 2,00").Count);
 		}
 
 		[Fact]
 		public void RifaMilhar()
 		{
-			// Row 0 of the grid is the "+" that adds a number by hand.
-			var slip = Vender("rifa_milhar_active", "item gvrifamilharmilhares 1236", "tap ivfinalizar", "tap ivfinalizar");
-			Assert.Matches("RM - Zoo .*\n.*\nLocalizador: \\d+\nJogo: 1235 \\(1\\)\nValor: 1,00", slip);
+			// Row 0 of the grid is the "+" that adds a number by hand. On the 1st prize and the 1st to 5th, on two draws, at 1,00:
+			// each draw's bet is two games.
+			var slip = Vender("rifa_milhar_active", "item gvrifamilharmilhares 1236", "tap btrifamilharcorrida1a5", "item gvrifamilharextracoes 1", "tap ivfinalizar",
+				"type tvvaloraposta 1", "tap ivfinalizar");
+			Assert.Equal(2, Regex.Matches(slip, "RM - Zoo .*\n.*\nLocalizador: \\d+\nJogo: 1235 \\(1,1a5\\)\nValor: 2,00").Count);
 		}
 
 		[Fact]
 		public void RifaCentena()
 		{
-			var slip = Vender("rifa_centena_active", "item gvcentenas 124", "tap ivfinalizar", "tap ivfinalizar");
+			var slip = Vender("rifa_centena_active", "item gvcentenas 124", "tap ivfinalizar", "type etvaloraposta 1");
 			Assert.Matches("RC - Zoo .*\n.*\nLocalizador: \\d+\nJogo: 123 \\(1\\)", slip);
 		}
 
 		[Fact]
 		public void RifaDezena()
 		{
-			var slip = Vender("rifa_dezena_active", "item gvdezenas 12", "tap ivfinalizar", "tap ivfinalizar");
+			var slip = Vender("rifa_dezena_active", "item gvdezenas 12", "tap ivfinalizar", "type etvaloraposta2 1", "tap ivfinalizar");
 			Assert.Matches("RD - Zoo .*\n.*\nLocalizador: \\d+\nJogo: 12 \\(1\\)", slip);
 		}
 
 		[Fact]
 		public void RifaGrupo()
 		{
-			var slip = Vender("rifa_grupo_active", "item gvdezenas 4", "tap ivfinalizar", "tap ivfinalizar");
+			var slip = Vender("rifa_grupo_active", "item gvdezenas 4", "tap ivfinalizar", "type tvvaloraposta 1", "tap ivfinalizar");
 			Assert.Matches("RG - Zoo .*\n.*\nLocalizador: \\d+\nJogo: G05 \\(1\\)", slip);
 		}
 
@@ -142,10 +145,10 @@ namespace App.Tests
 		[Fact]
 		public void TimeCerto()
 		{
-			// The value field's action key emits the bet.
-			var slip = Vender("time", "item gvclubes 0", "tap ivfinalizar", "type etvaloraposta 2");
+			// Two games picked at random; the value field's action key emits the bet, of both games.
+			var slip = Vender("time", "item gvsurpresinhas 1", "tap ivfinalizar", "type etvaloraposta 2");
 			Assert.Contains("TC - Time Certo", slip);
-			Assert.Contains("Jogo: 01 Leões\nValor: 2,00", slip);
+			Assert.Matches("Jogo: \\d\\d [^|\n]+ \\| \\d\\d [^|\n]+\nValor: 4,00", slip);
 		}
 
 		[Fact]
@@ -173,10 +176,22 @@ namespace App.Tests
 		[Fact]
 		public void Zoo()
 		{
-			// Milhar 1234 on the 1st prize for 2,00: modality, positions, number, value, then the draw.
+			// Milhar 1234 on the 1st prize for 2,00: modality, positions, number, value, then two draws. The one slip holds
+			// both draws' bets, each paying at most the table's Milhar factor (4.000) times 2,00.
 			var slip = Vender("resbutj", "item gv_icones 0", "tap buttonEZCAdpseco", "tap btproximo", "tap bt1", "tap bt2", "tap bt3", "tap bt4", "tap btck", "tap btproximo",
-				"tap bt2", "tap bt0", "tap bt0", "tap btfinalizar", "item gv_extracoes =Amanhã 14:20", "tap iv_finalizar", "button IMPRIMIR");
-			Assert.Matches("JB - Zoo PT .*\n.*\nLocalizador: \\d+\nJogo: M 1234 1 2,00\nValor: 2,00", slip);
+				"tap bt2", "tap bt0", "tap bt0", "tap btfinalizar", "item gv_extracoes =Amanhã 14:20", "item gv_extracoes =Amanhã 21:20", "tap iv_finalizar", "button IMPRIMIR");
+			Assert.Matches("JB - Zoo PT .*\n.*\nLocalizador: \\d+\nJogo: M 1234 1 2,00\nValor: 2,00\nPrêmio máximo: 8.000,00", slip);
+			Assert.Matches("JB - Zoo Noite .*\n.*\nLocalizador: \\d+\nJogo: M 1234 1 2,00\nValor: 2,00\nPrêmio máximo: 8.000,00", slip);
+		}
+
+		[Fact]
+		public void NacionalCap()
+		{
+			// Two titles of the week's campaign at 10,00: the slip numbers each, with its twenty tens.
+			var slip = Vender("nacional_cap", "tap img", "type etvalor 2", "tap btok");
+			Assert.Contains("Nacional Cap da Semana", slip);
+			Assert.Equal(2, Regex.Matches(slip, "Título \\d+:( \\d\\d){20}\n").Count);
+			Assert.Contains("Quantidade: 2\nValor: 20,00", slip);
 		}
 
 		[Fact]
@@ -191,7 +206,7 @@ namespace App.Tests
 		[Fact]
 		public void ReimpressaoDoUltimoBilhete()
 		{
-			var slip = Vender("rifa_grupo_active", "item gvdezenas 6", "tap ivfinalizar", "tap ivfinalizar");
+			var slip = Vender("rifa_grupo_active", "item gvdezenas 6", "tap ivfinalizar", "type tvvaloraposta 1", "tap ivfinalizar");
 			var localizador = Regex.Match(slip, @"Localizador: \d+").Value;
 			var antes = Impresso();
 			Menu("Reimpressão");
