@@ -145,6 +145,14 @@ namespace App.Tests
 		}
 
 		[Fact]
+		public void RifaDoMilhao()
+		{
+			// The third raffle, of shares at 20,00 with no number chosen: ten and one more; the numbers are the server's.
+			var slip = Vender("rifa_milhar", "tap imRifa 2", "tap fl10", "tap flmais", "tap ivfinalizar", "button IMPRIMIR");
+			Assert.Matches("Localizador: \\d+\nJogo: \\d{6}( \\| \\d{6}){10}\nValor: 220,00", slip);
+		}
+
+		[Fact]
 		public void TimeCerto()
 		{
 			// Two games picked at random; the value field's action key emits the bet, of both games.
