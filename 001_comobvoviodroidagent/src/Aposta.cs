@@ -116,7 +116,8 @@ namespace com.obvovio.droid.agent
 
 		/// <summary>
 		/// Asks for the locator of an earlier bet (or takes the client reference typed on the
-		/// screen) and loads it into the screen's ticket, which must have a Recuperar method.
+		/// screen) and loads it through the Recuperar of its product: the Bolão de Dezena sheet's,
+		/// the Bolão screen's, or the screen's ticket's.
 		/// </summary>
 		public static void RecuperarAposta(GActivity act, TipoAposta.ENTipo tipo, string referencia = "")
 		{
@@ -130,15 +131,34 @@ namespace com.obvovio.droid.agent
 					var resp = await Contexto.Ctx.RestClient.Post<RecuperarApostaReq, RecuperarApostaResp>("api/v1/root/aposta/recuperar", req, true);
 					act.HideProgressDialog();
 					if (resp == null || resp.Detalhes == null || resp.Detalhes.Count == 0) throw new Exception("Aposta Não Localizada");
-					var ticket = act.GetType().GetField("Aposta")?.GetValue(act);
-					var rec = ticket?.GetType().GetMethod("Recuperar", new[] { typeof(RecuperarApostaReq), typeof(RecuperarApostaRespDetalhe) });
-					if (rec == null) throw new Exception("Recuperação não disponível nesta tela.");
-					rec.Invoke(ticket, new object[] { req, resp.Detalhes[0] });
+					var d = resp.Detalhes[0];
+					switch (tipo)
+					{
+						case TipoAposta.ENTipo.BD: BolaoDezena.Recuperar(req, d); break;
+						case TipoAposta.ENTipo.BO: ((EmitirBolaoAct)act).Recuperar(req, d); break;
+						case TipoAposta.ENTipo.BN: ((EmitirBolaoDraleroAct)act).Aposta.Recuperar(req, d); break;
+						case TipoAposta.ENTipo.JB: ((EmitirZooAct)act).Aposta.Recuperar(req, d); break;
+						case TipoAposta.ENTipo.AE: ((EmitirRalroZaAct)act).Aposta.Recuperar(req, d); break;
+						case TipoAposta.ENTipo.S5: ((EmitirSuper5Act)act).Aposta.Recuperar(req, d); break;
+						case TipoAposta.ENTipo.SR: ((EmitirSuperRifaAct)act).Aposta.Recuperar(req, d); break;
+						case TipoAposta.ENTipo.RC: ((EmitirRifaCentenaAct)act).Aposta.Recuperar(req, d); break;
+						case TipoAposta.ENTipo.RD: ((EmitirRifaDezenaAct)act).Aposta.Recuperar(req, d); break;
+						case TipoAposta.ENTipo.RG: ((EmitirRifaGrupoAct)act).Aposta.Recuperar(req, d); break;
+						case TipoAposta.ENTipo.RM: ((EmitirRifaMilharAct)act).Aposta.Recuperar(req, d); break;
+						case TipoAposta.ENTipo.KE: ((EmitirKenoAct)act).Aposta.Recuperar(req, d); break;
+						case TipoAposta.ENTipo.LT: ((EmitirLotinhaAct)act).Aposta.Recuperar(req, d); break;
+						case TipoAposta.ENTipo.LD: ((EmitirLotinhaZenvivikAct)act).Aposta.Recuperar(req, d); break;
+						case TipoAposta.ENTipo.QS: ((EmitirQuinaSorteAct)act).Aposta.Recuperar(req, d); break;
+						case TipoAposta.ENTipo.SS: ((EmitirSenaSorteAct)act).Aposta.Recuperar(req, d); break;
+						case TipoAposta.ENTipo.S6: ((EmitirSuper6Act)act).Aposta.Recuperar(req, d); break;
+						case TipoAposta.ENTipo.SM: ((EmitirSuperManiaAct)act).Aposta.Recuperar(req, d); break;
+						default: throw new Exception("Recuperação não disponível nesta tela.");
+					}
 				}
 				catch (Exception ex)
 				{
 					act.HideProgressDialog();
-					GDialog.ShowErrorx(act, ex.InnerException ?? ex, "", "Recuperar Aposta", false);
+					GDialog.ShowErrorx(act, ex, "", "Recuperar Aposta", false);
 				}
 			}, act, "Localizador da Aposta (vazio: cliente " + (referencia ?? "") + ")", 0, -1, -1);
 		}

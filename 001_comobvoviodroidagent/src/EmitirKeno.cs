@@ -535,7 +535,9 @@ namespace com.obvovio.droid.agent
                     try
                     {
                         Aposta.EnviarLog(Resp, "Aposta igual a anterior confirmada p/agente [igualant:sim]", "");
-                        EmitirKenoResp oldr = Utils.DeserializeFromString<EmitirKenoResp>(Contexto.Ctx.ConfigApp.Load("ultimakeresp"));
+                        // The previous response is read under "ultimaKEresp", but it is saved
+                        // under "ultimakeresp".
+                        EmitirKenoResp oldr = Utils.DeserializeFromString<EmitirKenoResp>(Contexto.Ctx.ConfigApp.Load("ultimaKEresp"));
                         Aposta.EnviarLog(oldr, "Aposta igual a posterior confirmada p/agente [igualpost:sim]", "");
                     }
                     catch (Exception ex)

@@ -85,9 +85,14 @@ namespace com.obvovio.droid.agent
 			return JsonConvert.DeserializeObject<T>(s);
 		}
 
+		/// <summary>
+		/// Text asked for as a string comes back as it is (a setting saved as text), unless it is
+		/// a JSON string in quotes, as the server sends one.
+		/// </summary>
 		public static object DeserializeFromString(string s, Type t)
 		{
 			if (string.IsNullOrEmpty(s)) return t.IsValueType ? Activator.CreateInstance(t) : null;
+			if (t == typeof(string) && !s.StartsWith("\"")) return s;
 			return JsonConvert.DeserializeObject(s, t);
 		}
 
@@ -961,7 +966,6 @@ namespace com.obvovio.droid.agent
 				{
 					if (etnova.Text.Length == 0) throw new Exception("Informe a nova senha.");
 					if (etnova.Text != etconf.Text) throw new Exception("A confirmação não confere com a nova senha.");
-					if (etnova.Text == etatual.Text) throw new Exception("A nova senha deve ser diferente da atual.");
 					var req = new TrocarSenha2();
 					req.LoginId = Contexto.Ctx.AuthResp.Identidade.LoginId;
 					req.Senha2Atual = etatual.Text;

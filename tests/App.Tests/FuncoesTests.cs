@@ -164,6 +164,14 @@ namespace App.Tests
 				var p = Do("printed");
 				Assert.Contains("DEPÓSITO", p);
 				Assert.Contains("Fábio Cliente\nValor: 30,00\nSaldo: 30,00", p);
+				// The same deposit again is caught and offers the reprint of the last one.
+				Menu("Depósito Site AE");
+				ClienteEValor("11999990002", "30");
+				Do("button CONFIRMAR");
+				Assert.Contains("Depósito Igual ao Anterior", ConfirmarSenha());
+				Do("button Reimprimir");
+				Do("tap btok");
+				Assert.Matches("REIMPRESSAO.*\n(.*\n)*Fábio Cliente\nValor: 30,00", Do("printed").Split("DEPÓSITO").Last());
 				Menu("Últimas Transações");
 				Assert.Contains("Depósito cliente Fábio Cliente", Do("tap btvisualizar"));
 			}
@@ -187,6 +195,10 @@ namespace App.Tests
 				var p = Do("printed");
 				Assert.Contains("SAQUE", p);
 				Assert.Contains("Eva Cliente\nValor: 20,00", p);
+				Menu("Reimpressão");
+				ConfirmarSenha();
+				Do("tap btok");
+				Assert.Matches("REIMPRESSAO.*\n(.*\n)*Eva Cliente\nValor: 20,00", Do("printed").Split("SAQUE").Last());
 				Menu("Últimas Transações");
 				Assert.Contains("Saque cliente Eva Cliente", Do("tap btvisualizar"));
 			}
@@ -515,14 +527,18 @@ namespace App.Tests
 		}
 
 		[Fact]
-		public void ApostasFindsNoBetMadeByTheSupervisor()
+		public void ApostasListsTheBetsSoldInTheSupervisorsAgenciesByTheAgentChosen()
 		{
 			try
 			{
 				PainelSupervisor();
 				Tile("Apostas");
-				var s = Do("tap btcons");
-				Assert.Contains("Nenhuma Aposta Localizada", s);
+				// The data file's bet of today, sold by Ana Agente in Agência Centro.
+				Assert.Contains(" LT 1000000000902 ", Do("tap btcons"));
+				var s = Do("tap btagente");
+				Do("item gv " + DeviceFixture.Row(s, "Beto Agente"));
+				s = Do("tap btcons");
+				Assert.DoesNotContain("1000000000902", s);
 			}
 			finally { Voltar(); }
 		}

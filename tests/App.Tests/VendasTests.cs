@@ -48,16 +48,32 @@ namespace App.Tests
 				}
 				Assert.Contains("toast: Imprimindo...", s);
 			}
-			finally
-			{
-				// Back to the main screen, closing what is open with its last button.
-				for (int i = 0; i < 6 && (!s.StartsWith("== MainActivity") || s.Contains("\n-- ")); i++)
-				{
-					var b = Regex.Matches(s, @"buttons: .*\[([^\]]+)\]").LastOrDefault();
-					s = Do(b == null ? "back" : "button " + b.Groups[1].Value);
-				}
-			}
+			finally { Voltar(s); }
 			return Impresso().Substring(antes.Length);
+		}
+
+		/// <summary>Back to the main screen, closing what is open with its last button.</summary>
+		void Voltar(string s)
+		{
+			for (int i = 0; i < 6 && (!s.StartsWith("== MainActivity") || s.Contains("\n-- ")); i++)
+			{
+				var b = Regex.Matches(s, @"buttons: .*\[([^\]]+)\]").LastOrDefault();
+				s = Do(b == null ? "back" : "button " + b.Groups[1].Value);
+			}
+		}
+
+		/// <summary>From the main screen, opens the product (and the steps after it) and recovers the bet of the slip's locator; the screen it gives.</summary>
+		string Recuperar(string icone, string slip, params string[] passos)
+		{
+			var s = Do("item mainact_gridviewmenu " + DeviceFixture.Row(fx.Device.Screen(), "@" + icone));
+			try
+			{
+				foreach (var p in passos) Do(p);
+				Do("tap ivrecuperar");
+				Do("type etvalor " + Regex.Match(slip, @"Localizador: (\d+)").Groups[1].Value);
+				return s = Do("tap btok");
+			}
+			finally { Voltar(s); }
 		}
 
 		static string[] Itens(string lista, params int[] posicoes) => posicoes.Select(p => "item " + lista + " " + p).ToArray();
@@ -153,6 +169,9 @@ namespace App.Tests
 		{
 			var slip = Vender("bolao_campeao", "tap banner", "tap ivcasamais", "tap iv_finalizarW", "tap iv_finalizar", "button IMPRIMIR");
 			Assert.Contains("Jogo: 1x0 | 0x0 | 0x0\nValor: 10,00", slip);
+			var s = Recuperar("bolao_campeao", slip);
+			Assert.Contains("tvcasa TextView \"Leões\"", s);
+			Assert.Contains("tvresultadocasa TextView \"1\"", s);
 		}
 
 		[Fact]
@@ -160,6 +179,7 @@ namespace App.Tests
 		{
 			var slip = Vender("bolao_dezena", Passos("tap iv", Itens("gvdezenas", 1, 3, 5, 7, 9, 11, 13, 15, 17, 19), "tap ivfinalizar", "button IMPRIMIR"));
 			Assert.Contains("Jogo: 01 | 03 | 05 | 07 | 09 | 11 | 13 | 15 | 17 | 19\nValor: 10,00\nPrêmio máximo: 5.000,00", slip);
+			Assert.Contains("tvselecao TextView \"Dezenas Selecionadas: 10\"", Recuperar("bolao_dezena", slip, "tap iv"));
 		}
 
 		[Fact]

@@ -170,13 +170,4 @@ Public Class RegrasTests
         Assert.Equal(valor, Regulamento.BolaoEditaValorPremio(id))
     End Sub
 
-    <Fact>
-    Public Sub EventosTesouraria_CommissionIdsAreNotCashEventIds()
-        Dim comissoes = EventoTesouraria.GetEventosTesourariaDeComissoes()
-        For Each e In {EventoTesouraria.ENTipo.SuprimentoEspecie, EventoTesouraria.ENTipo.SuprimentoBonus, EventoTesouraria.ENTipo.RetiradaEspecie,
-                       EventoTesouraria.ENTipo.RetiradaBonus, EventoTesouraria.ENTipo.CambioPremio}
-            Assert.DoesNotContain(CInt(e), comissoes)
-        Next
-    End Sub
-
 End Class

@@ -860,6 +860,12 @@ namespace com.obvovio.droid.agent
 			// aapt resource value: 0x7F08003F
 			public const int btabandonar = 2131230783;
 			
+			// aapt resource value: 0x7F0802C4
+			public const int btagencia = 2131231428;
+			
+			// aapt resource value: 0x7F0802C5
+			public const int btagente = 2131231429;
+			
 			// aapt resource value: 0x7F080040
 			public const int btanterior = 2131230784;
 			
@@ -1052,11 +1058,17 @@ namespace com.obvovio.droid.agent
 			// aapt resource value: 0x7F08007B
 			public const int btsim = 2131230843;
 			
+			// aapt resource value: 0x7F0802C6
+			public const int btstatus = 2131231430;
+			
 			// aapt resource value: 0x7F08007C
 			public const int btsurprinha = 2131230844;
 			
 			// aapt resource value: 0x7F08007D
 			public const int bttela = 2131230845;
+			
+			// aapt resource value: 0x7F0802C7
+			public const int bttipo = 2131231431;
 			
 			// aapt resource value: 0x7F08007E
 			public const int bttorn = 2131230846;
