@@ -16,7 +16,7 @@ public partial class State
 	// One bet per draw in extracoes (one with no draw when empty). numeros are the choices the bet is settled on,
 	// selecao the text of the choice; fill completes the bet's info (raffle, pool, odds...). The app sends the values of
 	// one game on one draw, which each draw's bet takes jogos times (its prize stays that of a game); jogos 0 (Bingo):
-	// they are the lot's total, split over its draws.
+	// they are the lot's total, split over its draws (fill gives each its share).
 	public List<TDet> Emitir<TDet>(EmitirApostaReqBase q, Call c, List<long> extracoes, List<string> numeros, string selecao, decimal jogos, Action<ApostaInfo> fill = null) where TDet : new()
 	{
 		var u = c.U;
@@ -48,7 +48,7 @@ public partial class State
 			var reg = new Registro { Info = i, Req = q, Numeros = numeros ?? new() };
 			reg.Slip = Slip(q.ModeloImpressora,
 				L(ag.Nome, "Agente: " + i.AgenteNome, q.TipoApostaId + (e == null ? "" : " - " + e.No + " " + e.D.ToString("dd/MM/yyyy HH:mm")),
-				  "Emissão: " + i.Emissao.ToString("dd/MM/yyyy HH:mm:ss"), "Localizador: " + i.Localizador, "Jogo: " + selecao,
+				  "Emissão: " + i.Emissao.ToString("dd/MM/yyyy HH:mm:ss"), "Localizador: " + i.Localizador, "Jogo: " + i.Selecao,
 				  "Valor: " + V(i.VlApostaBruta), "Prêmio máximo: " + V(i.VlPremioMaximo)),
 				L(i.Referencia == "" ? "" : "Cliente: " + i.Referencia, pad?.MensagemSlip ?? ""));
 			Apostas.Add(reg);
@@ -56,7 +56,7 @@ public partial class State
 			var d = new TDet();
 			foreach (var (k, v) in new (string, object)[] { ("ApostaId", id), ("Emissao", i.Emissao), ("Localizador", i.Localizador), ("UrlConsulta", c.Host + "/consulta/" + i.Localizador),
 				("Slip", reg.Slip), ("ExtracaoId", i.ExtracaoId), ("ExtracaoData", i.ExtracaoData), ("ExtracaoNome", i.ExtracaoNome), ("ExtracaoLabelHora", e?.Lh ?? ""),
-				("Selecao", selecao), ("DestinoSlip", q.DestinoSlip), ("UsuarioIdCriacao", u.UsuarioId), ("Mensagem", ""), ("RetornoProcessamento", new RetornoProcessamento()),
+				("Selecao", i.Selecao), ("DestinoSlip", q.DestinoSlip), ("UsuarioIdCriacao", u.UsuarioId), ("Mensagem", ""), ("RetornoProcessamento", new RetornoProcessamento()),
 				("DetalheCliente", q.ClienteId == 0 ? null : DetalheCliente(q.ClienteId)) })
 				Set(d, k, v);
 			r.Add(d);
@@ -149,7 +149,14 @@ public partial class State
 		});
 		Api.Post<EmitirBingoReq, EmitirBingoResp>("api/v1/root/aposta/emitir/Bingo", (q, c) =>
 		{
-			var r = c.S.Lote<EmitirBingoResp, EmitirBingoRespDetalhe>(q, c, q.Rodadas.Select(x => x.ExtracaoId).ToList(), new(), q.Rodadas.Sum(x => x.QtCartelas) + " cartela(s)", 0);
+			// The lot's total is split by each draw's own cards.
+			var r = c.S.Lote<EmitirBingoResp, EmitirBingoRespDetalhe>(q, c, q.Rodadas.Select(x => x.ExtracaoId).ToList(), new(), "", 0, i =>
+			{
+				var ro = q.Rodadas.First(x => x.ExtracaoId == i.ExtracaoId);
+				var parte = ro.VlAposta / q.VlApostaBruta;
+				(i.Selecao, i.VlApostaBruta, i.VlApostaLiquida, i.VlComissaoColocacao, i.VlRecebido, i.VlPremioMaximo) =
+					(ro.QtCartelas + " cartela(s)", ro.VlAposta, q.VlApostaLiquida * parte, q.VlComissaoColocacao * parte, q.VlRecebido * parte, ro.VlPremioMaximo);
+			});
 			for (int k = 0; k < r.Detalhes.Count; k++)
 			{
 				var (d, ro) = (r.Detalhes[k], q.Rodadas[k]);

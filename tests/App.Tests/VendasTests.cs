@@ -82,10 +82,10 @@ namespace App.Tests
 		[Fact]
 		public void Bingo()
 		{
-			// Five cards and one more on the second draw, the day after tomorrow.
-			var slip = Vender("bingo", "tap flb2 1", "tap flb1 1", "tap ivfinalizar", "button IMPRIMIR");
-			Assert.Contains("BI - Bingo " + DateTime.Today.AddDays(2).ToString("dd/MM/yyyy") + " 19:30", slip);
-			Assert.Contains("Jogo: 6 cartela(s)\nValor: 12,00", slip);
+			// Five cards on tomorrow's draw and one on the next day's: each draw's slip has its own cards.
+			var slip = Vender("bingo", "tap flb2 0", "tap flb1 1", "tap ivfinalizar", "button IMPRIMIR");
+			Assert.Matches("BI - Bingo " + DateTime.Today.AddDays(1).ToString("dd/MM/yyyy") + " 19:30\n.*\n.*\nJogo: 5 cartela\\(s\\)\nValor: 10,00", slip);
+			Assert.Matches("BI - Bingo " + DateTime.Today.AddDays(2).ToString("dd/MM/yyyy") + " 19:30\n.*\n.*\nJogo: 1 cartela\\(s\\)\nValor: 2,00", slip);
 		}
 
 		[Fact]
