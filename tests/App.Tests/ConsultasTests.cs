@@ -43,17 +43,6 @@ namespace App.Tests
 			return consulta == null ? s : Menu(consulta);
 		}
 
-		/// <summary>Back to the main screen, closing what is open (a question with its last button).</summary>
-		void Voltar()
-		{
-			var s = fx.Device.Screen();
-			for (int i = 0; i < 8 && !s.StartsWith("== LogonAct") && (!s.StartsWith("== MainActivity") || s.Contains("\n-- ")); i++)
-			{
-				var b = s.Contains("\n-- ") ? Regex.Matches(s.Substring(s.LastIndexOf("\n-- ", StringComparison.Ordinal)), @"buttons: .*\[([^\]]+)\]").LastOrDefault() : null;
-				s = Do(b == null ? "back" : "button " + b.Groups[1].Value);
-			}
-		}
-
 		/// <summary>A results screen of the four-digit draws: picks yesterday's draw of the name in its picker and shows it; given the
 		/// period's button, the period is first set to the day before yesterday alone, and that day's draw is picked.</summary>
 		string ResultadoDoSorteio(string icone, string seletor, string mostrar, string sorteio, string periodo = null)
@@ -78,7 +67,7 @@ namespace App.Tests
 				Assert.StartsWith("== ConsultaResultadosZooAct", s);
 				Assert.Contains("conresultitem_tv_extracao TextView \"" + DateTime.Today.AddDays(-2).ToString("dd/MM") + " 14:20\\n01º-6955-14\\n02º-0968-17\\n03º-9264-16\\n04º-2028-07", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -90,7 +79,7 @@ namespace App.Tests
 				Assert.StartsWith("== ConsultaResultadosRifaMilharAct", s);
 				Assert.Contains("tvextracao TextView \"" + Ontem + " 21:20\\n01º 5054\\n02º 9179\\n03º 2961", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -102,7 +91,7 @@ namespace App.Tests
 				Assert.StartsWith("== ConsultaResultadosRifaCentenaAct", s);
 				Assert.Contains("tv_extracao TextView \"" + Ontem + " 21:20\\n01º 054\\n02º 179\\n03º 961", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -114,7 +103,7 @@ namespace App.Tests
 				Assert.StartsWith("== ConsultaResultadosRifaDezenaAct", s);
 				Assert.Contains("tvextracao TextView \"" + Ontem + " 21:20\\n01º 54\\n02º 79\\n03º 61", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -126,7 +115,7 @@ namespace App.Tests
 				Assert.StartsWith("== ConsultaResultadosRifaGrupoAct", s);
 				Assert.Contains("tvextracao TextView \"" + Ontem + " 21:20\\n01º 14\\n02º 20\\n03º 16", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -140,7 +129,7 @@ namespace App.Tests
 				Assert.Contains("tvtitulo TextView \"Rifa da TV\"", s);
 				Assert.Contains("tvresultado TextView \"417\"", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -154,7 +143,7 @@ namespace App.Tests
 				Assert.Contains("tvtitulo TextView \"*** Bolão de Dezena Anterior\"", s);
 				Assert.Contains("tvresultado TextView \"03 11 19 27 35 42\"", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -169,7 +158,7 @@ namespace App.Tests
 				Assert.Contains("Leões x Águias\"", s);
 				Assert.Contains("\"1º lugar: 700,00\"", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		/// <summary>Football and every tournament, in a screen of the sports bets.</summary>
@@ -194,7 +183,7 @@ namespace App.Tests
 				Assert.Contains("tvitemtorneio TextView \"*** Torneio Campeonato Estadual - Brasil\"", s);
 				Assert.Contains("tvevento TextView \"" + Ontem + " Leões              2 x 1   \"", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -210,7 +199,7 @@ namespace App.Tests
 					+ DateTime.Today.AddDays(1).ToString("dd/MM") + " Leões\"\n      tvevento2 TextView \"16:00 Águias\"\n"
 					+ "      tvecotacao TextView \"          2,10        3,20        3,40        \"", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -223,7 +212,7 @@ namespace App.Tests
 				Assert.Contains("\"Milhar: 4.000,000\"", s);
 				Assert.Contains("\"Grupo: 18,000\"", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -239,7 +228,7 @@ namespace App.Tests
 				Assert.Contains("\"Produto......: LT\"", s);
 				Assert.Contains("\"Agente.......: Ana Agente\"", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -252,7 +241,7 @@ namespace App.Tests
 				Assert.Contains("\"CONTA: Agência Centro\"", s);
 				Assert.Matches("\"SALDO FINAL: +-?[\\d.]+,\\d\\d", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -272,7 +261,7 @@ namespace App.Tests
 				s = Do("publish USID:101 |ALERT|Resultado atrasado");
 				Assert.Contains("-- dialog: PLAY bet | Resultado atrasado\n   buttons: [OK]", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 	}
 }

@@ -67,6 +67,18 @@ namespace App.Tests
 			return Device.Do("type logonlayedsenha " + senha);
 		}
 
+		/// <summary>Back to the main screen, closing what is open (a question with its last button), as a person leaving does.</summary>
+		public void Voltar()
+		{
+			var s = Device.Screen();
+			for (int i = 0; i < 12 && !s.StartsWith("== LogonAct") && (!s.StartsWith("== MainActivity") || s.Contains("\n-- ")); i++)
+			{
+				var b = s.Contains("\n-- ") ? Regex.Matches(s.Substring(s.LastIndexOf("\n-- ", StringComparison.Ordinal)), @"buttons: .*\[([^\]]+)\]").LastOrDefault() : null;
+				try { s = Device.Do(b == null ? "back" : "button " + b.Groups[1].Value); }
+				catch (ArgumentException) { s = Device.Do("back"); }
+			}
+		}
+
 		/// <summary>The next line the server writes that holds the text (the stand-in writes the SMS it would send there).</summary>
 		public string ServerLine(string text)
 		{

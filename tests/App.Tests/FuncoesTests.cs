@@ -44,18 +44,6 @@ namespace App.Tests
 			return Do("tap btok");
 		}
 
-		/// <summary>Back to the main screen, closing what is open (a question with its last button), as a person leaving does.</summary>
-		void Voltar()
-		{
-			var s = fx.Device.Screen();
-			for (int i = 0; i < 12 && !s.StartsWith("== LogonAct") && (!s.StartsWith("== MainActivity") || s.Contains("\n-- ")); i++)
-			{
-				var b = s.Contains("\n-- ") ? Regex.Matches(s.Substring(s.LastIndexOf("\n-- ", StringComparison.Ordinal)), @"buttons: .*\[([^\]]+)\]").LastOrDefault() : null;
-				try { s = Do(b == null ? "back" : "button " + b.Groups[1].Value); }
-				catch (ArgumentException) { s = Do("back"); }
-			}
-		}
-
 		/// <summary>The value a view shows, e.g. "R$ 150,00" of tv_saldoagencia.</summary>
 		static string Texto(string screen, string id) => Regex.Match(screen, id + @" \w+ ""([^""]*)""").Groups[1].Value;
 
@@ -92,7 +80,7 @@ namespace App.Tests
 				Assert.Contains("1 - 02 03 04 05 07 08 09 12 13 14 16 18 19 20 22", s);
 				Assert.DoesNotContain("*** S6", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -116,7 +104,7 @@ namespace App.Tests
 				s = Do("tap btok");
 				Assert.Contains("Status.......: Cancelada", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -140,7 +128,7 @@ namespace App.Tests
 				Assert.Contains("Pagamento prêmio 1000000000903", s);
 				Assert.Contains("-4.000,00 DB", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		/// <summary>Client deposit or withdrawal: the client by phone, then the amount (its field's action key goes on).</summary>
@@ -176,7 +164,7 @@ namespace App.Tests
 				Menu("Últimas Transações");
 				Assert.Contains("Depósito cliente Fábio Cliente", Do("tap btvisualizar"));
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -202,7 +190,7 @@ namespace App.Tests
 				Menu("Últimas Transações");
 				Assert.Contains("Saque cliente Eva Cliente", Do("tap btvisualizar"));
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -224,7 +212,7 @@ namespace App.Tests
 				Menu("Depósito Site AE");
 				Assert.Contains("tvcliente TextView \"GABRIEL CLIENTE NOVO\"", Do("type ettelefone 11988887777"));
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -242,7 +230,7 @@ namespace App.Tests
 				Assert.StartsWith("== CriarPrestacaoContasAct: Rasc PC", s);
 				Assert.Equal(saldo, Texto(s, "tvsldfinval"));
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -254,7 +242,7 @@ namespace App.Tests
 				s = Do("item mainact_gridviewmenu " + DeviceFixture.Row(s, "@ajuda"));
 				Assert.Contains("webview WebView \"" + fx.ServerUrl + "/pub/ajudav.html | Ajuda\"", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -266,7 +254,7 @@ namespace App.Tests
 				s = Do("item mainact_gridviewmenu " + DeviceFixture.Row(s, "@regras"));
 				Assert.Contains("webview WebView \"" + fx.ServerUrl + "/pub/regras.html | Regras\"", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -280,7 +268,7 @@ namespace App.Tests
 				Do("tap iv");
 				Assert.Contains("wv WebView \"" + fx.ServerUrl + "/pub/regras.html | Regras\"", Do("item mainact_vwpdestaques 1"));
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -295,7 +283,7 @@ namespace App.Tests
 				Assert.StartsWith("== NovidadesAgenteAct", s);
 				Assert.Contains("webview WebView \"" + fx.ServerUrl + "/pub/novidadesagente.html | Novidades do Agente\"", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		// ---------------- supervisor 22222 ----------------
@@ -330,7 +318,7 @@ namespace App.Tests
 				Assert.Contains("selagenciaitem_tvagencia TextView \"Agência Centro\"", s);
 				Assert.Contains("selagenciaitem_tvagencia TextView \"Agência Norte\"", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		/// <summary>A supply to the agency, as the dialog takes it; the panel's balance after it.</summary>
@@ -355,7 +343,7 @@ namespace App.Tests
 				Assert.Contains("SUPRIMENTO", p);
 				Assert.Contains("Agência Norte\nCarlos Supervisor\nValor: 25,00", p);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -372,7 +360,7 @@ namespace App.Tests
 				Assert.Equal(antes - 40, Valor(s, "tv_saldoagencia"));
 				Assert.Contains("RETIRADA", Do("printed"));
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -397,7 +385,7 @@ namespace App.Tests
 				s = Tile("Acordos");
 				Assert.Contains("\"Freq Debitos: MENSAL-10\"", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -414,7 +402,7 @@ namespace App.Tests
 				Assert.Contains("Limite Alterado Com Sucesso", s);
 				Assert.Contains("tv_limiteagencia TextView \"R$ 4.000,00 + 600,00\"", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		/// <summary>Closes the agency's accounting; the panel again after it.</summary>
@@ -442,7 +430,7 @@ namespace App.Tests
 				Assert.Contains("PRESTAÇÃO DE CONTAS", p);
 				Assert.Contains("Saldo final: " + Brl(saldo), p);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -464,7 +452,7 @@ namespace App.Tests
 				s = Do("button OK");
 				Assert.Equal("R$ 0,00", Texto(s, "tv_saldoagencia"));
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -481,7 +469,7 @@ namespace App.Tests
 				// Agência Centro's first row shows at least the 900,00 its prized Lotinha bet waits to be paid.
 				Assert.True(Valor(s, "tvconta3") >= 900, Texto(s, "tvconta3"));
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -501,7 +489,7 @@ namespace App.Tests
 				Assert.Contains("BORDERÔ", p);
 				Assert.Contains("Carlos Supervisor", p);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -517,7 +505,7 @@ namespace App.Tests
 				Assert.Equal(antes - 50, Valor(s, "tv_saldosupervisor"));
 				Assert.Contains("Carlos Supervisor\nCaixa Central\nValor: 50,00", Do("printed"));
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -531,7 +519,7 @@ namespace App.Tests
 				Assert.Contains("\"Carlos Supervisor\"", s);
 				Assert.Matches("\"Agência Norte Créd [\\d.,]+ Déb [\\d.,]+ Saldo -?[\\d.,]+\"", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -543,7 +531,7 @@ namespace App.Tests
 				var s = Tile("Jobs");
 				Assert.Contains("webView1 WebView \"" + fx.ServerUrl + "/jobs/solicitacoes?tl=22222&ts=" + Senha + "&tu=1 | Solicitações\"", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -555,7 +543,7 @@ namespace App.Tests
 				var s = Tile("Novidades");
 				Assert.Contains("webview WebView \"" + fx.ServerUrl + "/pub/novidadessupervisor.html | Novidades do Supervisor\"", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -572,7 +560,7 @@ namespace App.Tests
 				s = Do("tap btcons");
 				Assert.DoesNotContain("1000000000902", s);
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
@@ -592,7 +580,7 @@ namespace App.Tests
 				Assert.Contains("Transferência Criada Com Sucesso", s);
 				Assert.Equal(antes + 20, Valor(s, "tv_saldosupervisor"));
 			}
-			finally { Voltar(); }
+			finally { fx.Voltar(); }
 		}
 	}
 }

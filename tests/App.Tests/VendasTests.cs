@@ -48,32 +48,22 @@ namespace App.Tests
 				}
 				Assert.True(Impresso().Length > antes.Length, s);
 			}
-			finally { Voltar(s); }
+			finally { fx.Voltar(); }
 			return Impresso().Substring(antes.Length);
-		}
-
-		/// <summary>Back to the main screen, closing what is open with its last button.</summary>
-		void Voltar(string s)
-		{
-			for (int i = 0; i < 6 && (!s.StartsWith("== MainActivity") || s.Contains("\n-- ")); i++)
-			{
-				var b = Regex.Matches(s, @"buttons: .*\[([^\]]+)\]").LastOrDefault();
-				s = Do(b == null ? "back" : "button " + b.Groups[1].Value);
-			}
 		}
 
 		/// <summary>From the main screen, opens the product (and the steps after it) and recovers the bet of the slip's locator; the screen it gives.</summary>
 		string Recuperar(string icone, string slip, params string[] passos)
 		{
-			var s = Do("item mainact_gridviewmenu " + DeviceFixture.Row(fx.Device.Screen(), "@" + icone));
+			Do("item mainact_gridviewmenu " + DeviceFixture.Row(fx.Device.Screen(), "@" + icone));
 			try
 			{
 				foreach (var p in passos) Do(p);
 				Do("tap ivrecuperar");
 				Do("type etvalor " + Regex.Match(slip, @"Localizador: (\d+)").Groups[1].Value);
-				return s = Do("tap btok");
+				return Do("tap btok");
 			}
-			finally { Voltar(s); }
+			finally { fx.Voltar(); }
 		}
 
 		static string[] Itens(string lista, params int[] posicoes) => posicoes.Select(p => "item " + lista + " " + p).ToArray();
