@@ -25,6 +25,8 @@ namespace App.Tests
 		string Entrar(string login)
 		{
 			var s = fx.Logon(login, Senha);
+			// A tile's visibility that throws empties the main grid with a "03-" toast.
+			Assert.DoesNotContain("toast: 03-", s);
 			if (s.Contains("[SIM]")) Do("button SIM");
 			else Menu("Impressoras");
 			s = Do("item lv 0");
@@ -290,8 +292,10 @@ namespace App.Tests
 
 		string PainelSupervisor()
 		{
-			Entrar("22222");
-			var s = Menu("Opções do Supervisor");
+			var s = Entrar("22222");
+			// He sells nothing: the main grid holds just Regras and Ajuda.
+			Assert.Equal(new[] { "@regras", "@ajuda" }, Regex.Matches(s.Split("mainact_gridviewmenu")[1].Split("mainact_vwpdestaques")[0], @"iv ImageView ""(@\w+)""").Select(m => m.Groups[1].Value));
+			s = Menu("Opções do Supervisor");
 			Assert.StartsWith("== PainelSupervisorAct", s);
 			return s;
 		}
