@@ -241,6 +241,8 @@ namespace com.obvovio.droid.agent
 
                         GDialog.ShowOptions(act, "Criar Acordo c/ Agência", "Enviar", "OK", async () =>
                         {
+                             try
+                             {
                                // The last-document type is cleared before sending. If the post or
                                // printer check fails, a reprint will not pick up an older
                                // agreement.
@@ -267,6 +269,12 @@ namespace com.obvovio.droid.agent
                                await ImprimirAcordoAgencia(pr.AcordoAgenciaId, pr.Slip, false);
 
                                gd.Dismiss();
+                             }
+                             catch(Exception err)
+                             {
+                                 act.HideProgressDialog();
+                                 GDialog.ShowErrorx(err);
+                             }
                         }, "", null, "", null);
                    } 
                    catch(Exception ex)
