@@ -85,14 +85,15 @@ namespace com.obvovio.droid.agent
 
 		public void ValidarSelecao()
 		{
-			// With no dialog ever opened there is no working selection, so this always throws,
-			// even when qtmin is 0; the single picker's qtmax of 1 never reaches this point
-			// either.
-			if (teadp == null && qtmin != -1)
+			// Validates the committed selection, whether or not a dialog was ever opened.
+			ValidarLista(Selecionados);
+		}
+
+		private void ValidarLista(List<AgenciaBaseWorkForceII> sel)
+		{
+			if (qtmin != -1 && sel.Count < qtmin)
 				throw new Exception("Selecione ao menos " + qtmin + (qtmin == 1 ? " Agência." : " Agências."));
-			if (qtmin != -1 && teadp.Selecionados.Count < qtmin)
-				throw new Exception("Selecione ao menos " + qtmin + (qtmin == 1 ? " Agência." : " Agências."));
-			if (qtmax != -1 && teadp.Selecionados.Count > qtmax)
+			if (qtmax != -1 && sel.Count > qtmax)
 				throw new Exception("Selecione no máximo " + qtmax + (qtmax == 1 ? " Agência." : " Agências."));
 		}
 
@@ -118,7 +119,7 @@ namespace com.obvovio.droid.agent
 			{
 				try
 				{
-					ValidarSelecao();
+					ValidarLista(teadp.Selecionados);
 				}
 				catch (Exception e2)
 				{
