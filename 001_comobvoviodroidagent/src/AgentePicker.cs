@@ -51,11 +51,13 @@ namespace com.obvovio.droid.agent
         }
         public void ValidarSelecao()
         {
-            // Before the first Show there is no dialog adapter, so validation throws whenever
-            // qtmin is not -1, even when qtmin is 0.
-            if (teadp == null && qtmin != -1) throw new Exception("Selecione ao menos "+qtmin+ (qtmin==1?" agente.":" agentes."));
-            if (qtmin != -1 && teadp.Selecionados.Count < qtmin) throw new Exception("Selecione ao menos " + qtmin + (qtmin == 1 ? " agente." : " agentes."));
-            if (qtmax != -1 && teadp.Selecionados.Count > qtmax) throw new Exception("Selecione no máximo " + qtmax + (qtmax == 1 ? " agente." : " agentes."));
+            // Validates the confirmed choice, which exists even before the first Show.
+            ValidarLista(Selecionados);
+        }
+        private void ValidarLista(List<AgenteWorkForceII> sel)
+        {
+            if (qtmin != -1 && sel.Count < qtmin) throw new Exception("Selecione ao menos " + qtmin + (qtmin == 1 ? " agente." : " agentes."));
+            if (qtmax != -1 && sel.Count > qtmax) throw new Exception("Selecione no máximo " + qtmax + (qtmax == 1 ? " agente." : " agentes."));
         }
         private void Show()
         {
@@ -71,7 +73,7 @@ namespace com.obvovio.droid.agent
             v.FindViewById<Button>(Resource.Id.bt).Click+=(s,e)=>{
                 try
                 {
-                    ValidarSelecao();
+                    ValidarLista(teadp.Selecionados);
                 } catch (Exception ex){
                     GToast.Show(ex.Message);return;
                 }
