@@ -54,11 +54,11 @@ namespace com.obvovio.droid.agent
                 v.Click += delegate { if (ivfinalizarW.Visibility == ViewStates.Visible) ivfinalizarW.PerformClick(); };
                 ll_cliente.Click += delegate { Utils.InformarCliente(x => { tv_cliente.Text = x; }, act, tv_cliente.Text); };
                 // evtadp is assigned further down. These handlers only run after Show returns, so
-                // by then they see the assigned adapter.
-                FrameLayoutPlacarTodos00.Click += delegate { evtadp.SetPlacarTodos(0, 0); };
-                FrameLayoutPlacarTodos10.Click += delegate { evtadp.SetPlacarTodos(1, 0); };
-                FrameLayoutPlacarTodos01.Click += delegate { evtadp.SetPlacarTodos(0, 1); };
-                FrameLayoutPlacarTodos11.Click += delegate { evtadp.SetPlacarTodos(1, 1); };
+                // by then they see the adapter, if one was assigned.
+                FrameLayoutPlacarTodos00.Click += delegate { evtadp?.SetPlacarTodos(0, 0); };
+                FrameLayoutPlacarTodos10.Click += delegate { evtadp?.SetPlacarTodos(1, 0); };
+                FrameLayoutPlacarTodos01.Click += delegate { evtadp?.SetPlacarTodos(0, 1); };
+                FrameLayoutPlacarTodos11.Click += delegate { evtadp?.SetPlacarTodos(1, 1); };
                 iv_apostas_rascunho.Click += delegate
                                 {
                                     GDialog.ShowOptions("Imprimir rascunho de bolão", "Bolão " + bol.No, "OK", () => { SolicitarImpressaoRascunho(EmitirBolaoAct.Currentx, bol.Bi); }, "NÃO", () => { });
@@ -68,7 +68,7 @@ namespace com.obvovio.droid.agent
                                                           await ShowDetalhes(bol, act);
                                                       }                ;
                 // The back button clears every score to 0 x 0 rather than closing the dialog.
-                iv_voltar.Click += delegate { evtadp.SetPlacarTodos(0, 0); };
+                iv_voltar.Click += delegate { evtadp?.SetPlacarTodos(0, 0); };
                 ivfinalizarW.Click += delegate
                                       {
                                           try
@@ -311,8 +311,8 @@ namespace com.obvovio.droid.agent
             }
         }
         /// <summary>
-        /// Blocks a second summary dialog from opening on repeated taps. It is cleared only by the
-        /// dialog's DismissEvent.
+        /// Blocks a second summary dialog from opening on repeated taps. It is cleared by the
+        /// dialog's DismissEvent, or when opening the dialog fails.
         /// </summary>
         private static bool InformarValorOcupado = false;
         public static void SolicitarConfirmacaox(EmitirBolaoAct act, BelroVan.Pcl.Dto.BolaoWorkForce rif, EmitirBolaoEventosAdp evtadp, TextView tvcliente, BelroVan.Pcl.Dto.Aposta.ENOrigem orig)
@@ -404,6 +404,7 @@ namespace com.obvovio.droid.agent
             }
             catch (Exception ex)
             {
+                InformarValorOcupado = false;
                 GDialog.ShowErrorx(act, ex, "Erro:" + ret, "", false);
             }
         }
