@@ -111,7 +111,7 @@ namespace com.obvovio.droid.agent
                     {
                         GDialog.ShowOptions(this, "Confirmar Cancelamento", "Cancelamento de Aposta", "Sim", async () =>
                         {
-                            if (!Utils.isOnline()) { throw new Exception("Internet Disponível?"); }
+                            if (!Utils.isOnline()) { GDialog.ShowErrorx(this, new Exception("Internet Disponível?"), "Cancelamento Não Executado"); return; }
                             await Cancelar();
                          }, "Não", () =>
                          {
