@@ -227,7 +227,7 @@ namespace com.obvovio.droid.agent
 
         public override void OnBackPressed()
         {
-            if (llheader.Visibility == Android.Views.ViewStates.Visible)
+            if (llheader == null || llheader.Visibility == Android.Views.ViewStates.Visible)
                 base.OnBackPressed();
             else
                 ShowHeader(true);
