@@ -72,10 +72,10 @@ namespace com.obvovio.droid.agent
                 if (holder.tvtorneio.Visibility == ViewStates.Visible){
                     string mt = "** DIVERSOS";
                     // Tournament names are looked up only under the modality with MI 1. If none
-                    // exists, m is null and the outer catch toasts. An unknown tournament shows
+                    // exists, no tournament is found. An unknown tournament shows
                     // "** DIVERSOS".
                     ModalidadeEvento m = mm.FirstOrDefault(x => x.MI == 1);
-                    TorneioEvento t = m.CobPM.Torns.FirstOrDefault(x => x.TI == e.TorneioId);
+                    TorneioEvento t = m == null ? null : m.CobPM.Torns.FirstOrDefault(x => x.TI == e.TorneioId);
                     if(t != null)
                     {
                         mt = "Torneio " + t.No + " - "+t.CNo;
