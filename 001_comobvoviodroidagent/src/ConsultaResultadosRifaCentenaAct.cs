@@ -77,9 +77,9 @@ namespace com.obvovio.droid.agent {
 
     private async Task LoadResultados(bool forcado) {
       // The cache is static, so it outlives this activity. Without forcing, a reload only happens
-      // after more than one hour or when nothing was loaded yet. The period stored with it is not
-      // compared, so a new screen keeps showing the earlier range until it expires.
-      if (forcado || DateTime.Now.Subtract(LastLoad).TotalHours >1 || LastResultados == null) {
+      // after more than one hour, when nothing was loaded yet or when the picker's period differs
+      // from the cached one.
+      if (forcado || DateTime.Now.Subtract(LastLoad).TotalHours >1 || LastResultados == null || LastInicial != perpk.DataInicial || LastFinal != perpk.DataFinal) {
         try {
           var q = Utils.CriarQueryReq(perpk.GetBetween("Data", true), "", "");
           q.AddWhere(Contexto.Ctx.PracaExtracaoIdIn("PracaExtracaoId"));
@@ -101,8 +101,9 @@ namespace com.obvovio.droid.agent {
           HideProgressDialog();
           LoadExtracoes();
 
-        } catch (System.Exception) {
+        } catch (System.Exception ex) {
           HideProgressDialog();
+          GDialog.ShowErrorx(ex);
         }
       } else {
         LoadExtracoes();
