@@ -67,8 +67,8 @@ namespace com.obvovio.droid.agent
                 };
                 
                 loc = "a05";
-                // A non-forced load, so a cache under an hour old is reused even if it was filled
-                // for a different period than the picker now shows.
+                // A non-forced load, so a cache under an hour old is reused only if it was filled
+                // for the period the picker now shows.
                 await this.LoadResultados(false);
 
 				loc = "a99";
@@ -82,12 +82,14 @@ namespace com.obvovio.droid.agent
 		}
 
         /// <summary>
-        /// Reloads from the server when forced, when the last load is more than an hour old, or
-        /// when nothing is cached yet. Otherwise the picker is just refilled from the cache.
+        /// Reloads from the server when forced, when the last load is more than an hour old, when
+        /// the period differs from the cached one, or when nothing is cached yet. Otherwise the
+        /// picker is just refilled from the cache.
         /// </summary>
         private async Task LoadResultados(bool forcado)
         {
-            if (forcado || (DateTime.Now.Subtract(LastLoad).TotalHours > 1 || LastResultados == null))
+            if (forcado || (DateTime.Now.Subtract(LastLoad).TotalHours > 1 || LastResultados == null
+                || LastInicial != perpk.DataInicial || LastFinal != perpk.DataFinal))
             {
                 try
                 {
@@ -116,9 +118,10 @@ namespace com.obvovio.droid.agent
                     this.HideProgressDialog();
                     LoadExtracoes();
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
                     this.HideProgressDialog();
+                    GDialog.ShowErrorx(ex);
                 }
             }
             else
