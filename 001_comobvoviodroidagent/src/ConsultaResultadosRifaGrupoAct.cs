@@ -123,12 +123,13 @@ namespace com.obvovio.droid.agent
             }
         }
         /// <summary>
-        /// Fetches when forced, when the cache is more than one hour old, or when nothing is cached
-        /// yet. Otherwise it only refills the picker from the cache.
+        /// Fetches when forced, when the cache is more than one hour old, when nothing is cached
+        /// yet or when the period differs from the cached one. Otherwise it only refills the picker
+        /// from the cache.
         /// </summary>
         private async Task LoadResultados(bool forcado)
         {
-            if (forcado || DateTime.Now.Subtract(LastLoad).TotalHours > 1 || LastResultados == null)
+            if (forcado || DateTime.Now.Subtract(LastLoad).TotalHours > 1 || LastResultados == null || LastInicial != perpk.DataInicial || LastFinal != perpk.DataFinal)
             {
 
                 try
@@ -167,9 +168,10 @@ namespace com.obvovio.droid.agent
                     LoadExtracoes();
 
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
                     HideProgressDialog();
+                    GDialog.ShowErrorx(ex);
                 }
             }
             else
@@ -217,7 +219,7 @@ namespace com.obvovio.droid.agent
                
             // Keeps each cached result whose ExtracaoId matches a selected drawing, preserving the
             // cache order.
-            foreach (var rs in LastResultados)
+            foreach (var rs in LastResultados ?? new List<ExtracaoResultadoInfo>())
             {
                 if (extpkx.Selecionadas.FirstOrDefault(x => x.ExtracaoId == rs.ExtracaoId) != null)
                 {
