@@ -27,8 +27,8 @@ namespace com.obvovio.droid.agent
         static DateTime LastLoad = new DateTime(2000, 1, 1);
         static DateTime LastInicial = new DateTime(2000, 1, 1);
         /// <summary>
-        /// LastInicial and LastFinal record the period of the cached load; they are only written,
-        /// never compared, so a cached load is reused even if the period changed.
+        /// LastInicial and LastFinal record the period of the cached load; a cached load is reused
+        /// only while the picker's period still matches them.
         /// </summary>
         static DateTime LastFinal = new DateTime(2000, 1, 1);
 
@@ -88,12 +88,13 @@ namespace com.obvovio.droid.agent
         }
 
         /// <summary>
-        /// Reloads when forced, when the cache is older than one hour or when nothing is cached
-        /// yet; otherwise it rebuilds the picker from the cache.
+        /// Reloads when forced, when the cache is older than one hour, when nothing is cached
+        /// yet or when the period differs from the cached one; otherwise it rebuilds the picker
+        /// from the cache.
         /// </summary>
         async System.Threading.Tasks.Task LoadResultados(bool forcado)
         {
-            if (forcado || (DateTime.Now.Subtract(LastLoad).TotalHours > 1) || LastResultados == null)
+            if (forcado || (DateTime.Now.Subtract(LastLoad).TotalHours > 1) || LastResultados == null || LastInicial != perpk.DataInicial || LastFinal != perpk.DataFinal)
             {
                 try
                 {
@@ -118,9 +119,9 @@ namespace com.obvovio.droid.agent
                 }
                 catch (Exception ex)
                 {
-                    // A failed load leaves the previous cache and picker untouched and shows no
-                    // message.
+                    // A failed load leaves the previous cache and picker untouched.
                     HideProgressDialog();
+                    GDialog.ShowErrorx(ex);
                 }
             }
             else
