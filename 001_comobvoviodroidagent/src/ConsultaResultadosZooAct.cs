@@ -29,8 +29,8 @@ namespace com.obvovio.droid.agent
         /// </summary>
         private static DateTime LastLoad = new DateTime(2000, 1, 1);
         /// <summary>
-        /// LastInicial and LastFinal record the period that produced LastResultados; nothing shown
-        /// in this file reads them back.
+        /// LastInicial and LastFinal record the period that produced LastResultados; LoadResultados
+        /// compares them with the picker's period before reusing the cache.
         /// </summary>
         private static DateTime LastInicial = new DateTime(2000, 1, 1);
         private static DateTime LastFinal= new DateTime(2000, 1, 1);
@@ -78,9 +78,10 @@ namespace com.obvovio.droid.agent
         }
 
         private async Task LoadResultados(bool forcado) {
-            // Reload when forced, when the cache is over an hour old, or when nothing was ever
-            // loaded; otherwise only the picker is refilled from the cache.
-            if (forcado || DateTime.Now.Subtract(LastLoad).TotalHours > 1 || LastResultados == null) {
+            // Reload when forced, when the cache is over an hour old, when nothing was ever
+            // loaded, or when the cached period differs from the picker's; otherwise only the
+            // picker is refilled from the cache.
+            if (forcado || DateTime.Now.Subtract(LastLoad).TotalHours > 1 || LastResultados == null || LastInicial != perpk.DataInicial || LastFinal != perpk.DataFinal) {
                 try {
                     QueryReq qr = Utils.CriarQueryReq(perpk.GetBetween("Data"), "");
                     qr.AddWhere(Contexto.Ctx.PracaExtracaoIdIn("PracaExtracaoId"));
@@ -105,6 +106,7 @@ namespace com.obvovio.droid.agent
                     LoadExtracoes();
                 } catch (Exception ex) {
                     HideProgressDialog();
+                    GDialog.ShowErrorx(ex);
                 }
             }else{
                 LoadExtracoes();
@@ -129,10 +131,9 @@ namespace com.obvovio.droid.agent
         }
         private async Task Executar(bool tela) {
             List<ExtracaoResultadoInfo> rr = new List<ExtracaoResultadoInfo>();
-            // LastResultados is null until a load succeeds, and this loop runs outside the try, so
-            // pressing a button before that throws here. A draw is kept when its ExtracaoId is
-            // among the selected picker items.
-            foreach (ExtracaoResultadoInfo r in LastResultados) {
+            // LastResultados is null until a load succeeds, so an empty list is used in its place
+            // until then. A draw is kept when its ExtracaoId is among the selected picker items.
+            foreach (ExtracaoResultadoInfo r in LastResultados ?? new List<ExtracaoResultadoInfo>()) {
                 if (extpk.Selecionadas.FirstOrDefault(x =>x.ExtracaoId == r.ExtracaoId) != null) {
                     rr.Add(r);
                 }
