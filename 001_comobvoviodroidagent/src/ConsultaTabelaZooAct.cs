@@ -36,7 +36,7 @@ namespace com.obvovio.droid.agent
                 // The list button redraws the stored table and hides the header; nothing is
                 // fetched again.
                 bt_listar.Click += async (s,e) => {ExecutarTela(ls);};
-                bt_imprimir.Click += async (s,e) => { await ExecutarImpressora(ls);};
+                bt_imprimir.Click += async (s,e) => { try { await ExecutarImpressora(ls); } catch (Exception ex) { GDialog.ShowErrorx(ex); } };
 
                 // The table is shown straight away, so the screen opens with the header hidden and
                 // Back first brings the header back.
