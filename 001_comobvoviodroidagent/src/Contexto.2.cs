@@ -532,6 +532,7 @@ namespace com.obvovio.droid.agent
                                     x => x.PadraoAgenteId == authrespatual.ConfigsAgente.Agencia.PadraoAgenteId);
                         if (PadraoAgenteLogado == null)
                         {
+                            LogOutx();
                             throw new Exception("Pad Agt " + authrespatual.ConfigsAgente.Agencia.PadraoAgenteId.ToString() + " Não Existe");
                         }
                         // Local agent settings are kept per user id and default to a new instance
