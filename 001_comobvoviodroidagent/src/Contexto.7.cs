@@ -207,9 +207,10 @@ namespace com.obvovio.droid.agent
                         // example, a mask of "000" turns 7 into "007", and the range 5..7 yields
                         // "005", "006" and "007".
                         var mascara = Utils.GetRifaMAscara(rifa.Fx);
-                        foreach (var f in qr.Faixas)
-                            for (int i = f.I; i <= f.F; i++)
-                                nums.Add(i.ToString(mascara));
+                        if (qr != null && qr.Faixas != null)
+                            foreach (var f in qr.Faixas)
+                                for (int i = f.I; i <= f.F; i++)
+                                    nums.Add(i.ToString(mascara));
                         // Entries are removed before Add, because Dictionary.Add throws on an
                         // existing key.
                         if (RetRifaNumero.ContainsKey(rifa.Ri))
