@@ -210,6 +210,7 @@ namespace com.obvovio.droid.agent{
                         h++; UpdateAlive(sa);
                         continue;
                     }
+                    if (string.IsNullOrEmpty(sa)) continue;
                     var andamento = sa.Split(","); //evento, sigla, andamento
 
                     var idx = Eventos.FirstOrDefault(x => x.EI == Convert.ToInt64(andamento[0]));
@@ -281,7 +282,7 @@ namespace com.obvovio.droid.agent{
                 var idx = Eventos.FirstOrDefault(x => x.EI == id);
                 if (idx != null)
                 {
-                    foreach (var od in idx.OsAV)
+                    if (idx.OsAV != null) foreach (var od in idx.OsAV)
                     {
                         if (mercs[0] == "0")
                         {
