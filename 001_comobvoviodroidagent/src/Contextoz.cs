@@ -10,6 +10,8 @@ namespace com.obvovio.droid.agent
 {
     public partial class Contexto
     {
+        bool falhaImportarEventos;
+
         void ClearCacheEventosz()
         {
             // Drops non-live events that have already started or are no longer open; live events
@@ -189,6 +191,8 @@ namespace com.obvovio.droid.agent
                 ImportarEventosFromListw(chegaramorigs.Eventos);
                 passo = "037";
                 RefreshEventosz();
+                if (falhaImportarEventos)
+                    return;
                 passo = "038";
                 if (chegaramorigs.NextOffSet == -1)
                 {
@@ -238,6 +242,7 @@ namespace com.obvovio.droid.agent
         {
             string passo = "";
             bool ret = false;
+            falhaImportarEventos = false;
             try
             {
                 passo = "Ajuste Cot";
@@ -348,6 +353,7 @@ namespace com.obvovio.droid.agent
                             if (torc == null || evtl.TI != torc.TI)
                             {
                                 ods = "";
+                                torc = null;
                                 if (modc.CobPM != null && modc.CobPM.Torns != null)
                                     torc = modc.CobPM.Torns.FirstOrDefault(x => x.TI == evtl.TI);
                                 // Ordem is the tournament's three-digit position in its coverage
@@ -412,6 +418,7 @@ namespace com.obvovio.droid.agent
             }
             catch (Exception ex)
             {
+                falhaImportarEventos = true;
                 GToast.Show("Erro Imp Evt List " + passo + " " + ex.Message, true, Android.Widget.ToastLength.Short);
             }
             return ret;
