@@ -13,9 +13,9 @@ namespace com.obvovio.droid.agent
     {
 		public DecimalInputFilter(int digitsBeforeZero, int digitsAfterZero)
 		{
-			// The pattern takes counts minus one because it is checked against the text as it was
-			// before the edit. For example, (5,2) gives {0,4} and {0,1}.
-			mPattern = Pattern.Compile("[0-9]{0," + (digitsBeforeZero - 1) + "}+((\\.[0-9]{0," + (digitsAfterZero - 1) + "})?)||(\\.)?");
+			// The pattern takes the counts as given because it is checked against the text as it will
+			// be after the edit. For example, (5,2) gives {0,5} and {0,2}.
+			mPattern = Pattern.Compile("[0-9]{0," + digitsBeforeZero + "}+((\\.[0-9]{0," + digitsAfterZero + "})?)||(\\.)?");
 		}
 
 		public ICharSequence FilterFormatted(ICharSequence source, int start, int end, ISpanned dest, int dstart, int dend)
@@ -23,8 +23,10 @@ namespace com.obvovio.droid.agent
 			try
 			{
 
+				string destText = dest.ToString();
+				string newText = destText.Substring(0, dstart) + source.ToString().Substring(start, end - start) + destText.Substring(dend);
 				Matcher matcher =
-				mPattern.Matcher(dest);
+				mPattern.Matcher(new Java.Lang.String(newText));
 				// Returning an empty string rejects the typed characters; returning null accepts
 				// them unchanged. Any exception also rejects.
 				if (!matcher.Matches())
