@@ -90,10 +90,10 @@ namespace com.obvovio.droid.agent
 
 			}
 
-			var selecionada = EmitirBolaoDraleroAct.Currentx.Aposta.Preferidas.Contains(disp);
+			var selecionada = EmitirBolaoDraleroAct.Currentx.Aposta != null && EmitirBolaoDraleroAct.Currentx.Aposta.Preferidas.Contains(disp);
 			vh.tvdezena.Text = (selecionada ? "[": "") + disp.ToString("00") + (selecionada ? "]" : "");
 
-			var qtd = EmitirBolaoDraleroAct.Currentx.Aposta.QuantidadeDezena(disp);
+			var qtd = EmitirBolaoDraleroAct.Currentx.Aposta != null ? EmitirBolaoDraleroAct.Currentx.Aposta.QuantidadeDezena(disp) : 0;
 			// The multiplier label only shows for numbers picked more than once.
 			vh.tvfator.Visibility = Utils.ViewStateTrueVisibleFalseGone(qtd>1);
 
