@@ -66,11 +66,11 @@ namespace com.obvovio.droid.agent
 
 				vh.llroot = cview.FindViewById<LinearLayout>(Resource.Id.llroot);
 
-				// The handler captures item from the GetView that created the view; a recycled
-				// view keeps the count it was first given, not the one its tag now holds.
+				// The handler reads the count from the view holder, so a recycled
+				// view applies the count its tag now holds.
 				vh.llroot.Click += (s, e) =>
 				{
-					EmitirBolaoDraleroAct.Currentx.Aposta.SetSurpresinhas(item);
+					EmitirBolaoDraleroAct.Currentx.Aposta.SetSurpresinhas(vh.disp);
 				};
 
 				vh.vborder = cview.FindViewById<View>(Resource.Id.vborder);
