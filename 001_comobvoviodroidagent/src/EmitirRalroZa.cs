@@ -568,7 +568,7 @@ namespace com.obvovio.droid.agent
                 }
                 Req.Odds = new List<EmitirApostaOdd>();
                 Req.Localizacao = Utils.CriarLocalizacao();
-                Req.ClienteId = 0;
+                Req.ClienteId = (int)this.ClienteId;
                 Req.AgenciaId = Contexto.Ctx.AuthResp.ConfigsAgente.Agencia.AgenciaId;
                 Req.AgenteId = Contexto.Ctx.AuthResp.Identidade.UsuarioId;
                 Req.QtJogo = this.QtJogo;
