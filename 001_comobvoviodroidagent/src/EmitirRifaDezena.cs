@@ -232,8 +232,12 @@ namespace com.obvovio.droid.agent
                 int num = 0;
                 if (Contexto.Ctx.isGrupoRifaAgencia)
                 {
-                    // The agency group needs distinct numbers that are free everywhere. If fewer
-                    // free numbers exist than qtd, this loop never ends.
+                    // The agency group needs distinct numbers that are free everywhere. If no free
+                    // number remains, no further numbers are drawn.
+                    if (!Enumerable.Range(1, 99).Any(n => !ContemDezena(n) && Extracoes.All(e => !Contexto.Ctx.GetRifaJBNumerosIndisponiveis(ENTipo.RD, e.EI).Contains(n))))
+                    {
+                        break;
+                    }
                     do
                     {
                         num = Contexto.Ctx.Rnd.Next(1, 100);
