@@ -108,7 +108,7 @@ namespace com.obvovio.droid.agent
             holder.tvdezena.Text = item.ToString("00");
             // q is how many times this number is in the bet; the multiplier label shows only when
             // it is above 1, such as "2x".
-            q = EmitirRifaDezenaAct.Currentx.Aposta.QuantidadeDezena(item);
+            q = EmitirRifaDezenaAct.Currentx.Aposta != null ? EmitirRifaDezenaAct.Currentx.Aposta.QuantidadeDezena(item) : 0;
 
             holder.tvfator.Visibility = Utils.ViewStateTrueVisibleFalseGone(q > 1);
             if (EmitirRifaDezenaAct.Currentx.Aposta != null && q > 0)
