@@ -179,11 +179,13 @@ namespace com.obvovio.droid.agent
                 int sorteado = 0;
                 if (Contexto.Ctx.isGrupoRifaAgencia)
                 {
+                    if (!Enumerable.Range(1, 25).Any(n => !ContemGrupo(n) && Extracoes.All(ed => !Contexto.Ctx.GetRifaJBNumerosIndisponiveis(ENTipo.RG, ed.EI).Contains(n))))
+                        break;
                     do
                     {
                         // Groups are drawn in the range 1 to 25. In agency mode the draw repeats
-                        // until it gets a new group that is available in all draws. This never
-                        // ends if too few remain.
+                        // until it gets a new group that is available in all draws. Picking stops
+                        // once none remain.
                         sorteado = Contexto.Ctx.Rnd.Next(1, 26);
                     }
                     while (ContemGrupo(sorteado) || !NumeroDisponivelEmTodasAsExtracoes(sorteado));
