@@ -244,9 +244,9 @@ namespace com.obvovio.droid.agent
 
         /// <summary>
         /// Fills qtd random numbers from 1 to 9999. Zero is never drawn. For agency raffle groups
-        /// each pick is redrawn until it is new and available in every selected draw; that loop
-        /// does not end if no such number is left. Other groups may get duplicates or blocked
-        /// numbers. Beyond 50, extra picks are dropped.
+        /// each pick is redrawn until it is new and available in every selected draw; picking stops
+        /// once no such number is left. Other groups may get duplicates or blocked numbers. Beyond
+        /// 50, extra picks are dropped.
         /// </summary>
         public void SetSurpresinhas(int qtd)
         {
@@ -256,6 +256,8 @@ namespace com.obvovio.droid.agent
                 int d = 0;
                 if (Contexto.Ctx.isGrupoRifaAgencia)
                 {
+                    if (!Enumerable.Range(1, 9999).Any(n => !ContemMilhar(n) && Extracoes.All(ex => !Contexto.Ctx.GetRifaJBNumerosIndisponiveis(ENTipo.RM, ex.EI).Contains(n))))
+                        break;
                     do
                     {
                         d = Contexto.Ctx.Rnd.Next(1, 10000);
@@ -502,7 +504,7 @@ namespace com.obvovio.droid.agent
         {
             try
             {
-                if (cfgconf.GetCustoServicos() > decimal.Zero)
+                if (cfgconf.GetCustoServicos() > decimal.Zero || VlRepasse != 0)
                 {
                     // The service cost becomes the pass-through amount. Calcular then runs again
                     // so that the net stake and prize sent below include it.
