@@ -69,7 +69,8 @@ namespace com.obvovio.droid.agent
 				// recycled view shows a different draw.
 				vh.llroot.Click += delegate
 				{
-					EmitirRifaMilharAct.Currentx.Aposta.SelecionarExtracao(GetViewHolder(cview).disp);
+					if (EmitirRifaMilharAct.Currentx.Aposta != null)
+						EmitirRifaMilharAct.Currentx.Aposta.SelecionarExtracao(GetViewHolder(cview).disp);
 				};
 
 				vh.vborder = cview.FindViewById<View>(Resource.Id.vhline);
