@@ -412,7 +412,7 @@ namespace com.obvovio.droid.agent
 			{
 				// Service cost is folded into the repasse and recalculated before the request is
 				// built.
-				if (cfgconf.GetCustoServicos() > 0)
+				if (cfgconf.GetCustoServicos() > 0 || VlRepasse != 0)
 				{
 					VlRepasse = cfgconf.GetCustoServicos();
 					Calcular();
