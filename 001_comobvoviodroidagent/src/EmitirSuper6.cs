@@ -488,7 +488,7 @@ namespace com.obvovio.droid.agent
                 // Service cost from the confirmation dialog becomes VlRepasse and must be applied
                 // before the request is filled, because VlApostaLiquida and the quoted prize are
                 // derived from it in Calcular.
-                if (cfgconf.GetCustoServicos() > 0)
+                if (cfgconf.GetCustoServicos() > 0 || VlRepasse != 0)
                 {
                     VlRepasse = cfgconf.GetCustoServicos();
                     Calcular();
@@ -655,6 +655,7 @@ namespace com.obvovio.droid.agent
         }
         private async Task EnviarRequisicaoCore(GActivity act, ConfigConfirmacaoAposta cfgconf, bool apostaigualautorizada, string hashaposta, EmitirSeninhaReq Req, bool retry)
         {
+            bool enviada = false;
             try
             {
 
@@ -671,6 +672,7 @@ namespace com.obvovio.droid.agent
                 }
 
                 var Resp = await Contexto.Ctx.RestClient.Post<EmitirSeninhaReq, EmitirSeninhaResp>("api/v1/root/aposta/emitir/seninha", Req, true);
+                enviada = true;
                 // Ocupado is released as soon as the server answers, before the slip is printed,
                 // so a printing failure never blocks issuing the next bet.
                 Aposta.Ocupado = false;
@@ -735,6 +737,14 @@ namespace com.obvovio.droid.agent
             }
             catch (Exception ex)
             {
+                if (enviada)
+                {
+                    act.HideProgressDialog();
+                    Aposta.Ocupado = false;
+                    GToast.Show(ex, "Aposta registrada no servidor", true);
+                    return;
+                }
+
                 logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores."+ex.Message+" "+ex.StackTrace.ToString());
 
                 act.HideProgressDialog();
