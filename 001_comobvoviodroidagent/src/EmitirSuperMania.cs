@@ -581,7 +581,7 @@ namespace com.obvovio.droid.agent
                 // never reaches the duplicate prompt.
                 Validar(Req);
                 string hashaposta = Req.GetMD5DuplicidadeHash();
-                if (Contexto.Ctx.ConfigApp.Load("hashultimald", "", true) == hashaposta)
+                if (Contexto.Ctx.ConfigApp.Load("hashultimasm", "", true) == hashaposta)
                 {
                     if (apostaigualautorizada)
                     {
