@@ -551,7 +551,7 @@ namespace com.obvovio.droid.agent
 				holder.tvmilhar.Text = item.ToString("00000");
 				// qtd is how many times this number is in the bet; the "Nx" badge shows only from
 				// 2 up.
-				var qtd = EmitirSuperRifaAct.Currentx.Aposta.QuantidadeMilhar(item);
+				var qtd = EmitirSuperRifaAct.Currentx.Aposta == null ? 0 : EmitirSuperRifaAct.Currentx.Aposta.QuantidadeMilhar(item);
 				holder.tvfator.Visibility = Utils.ViewStateTrueVisibleFalseGone(qtd > 1);
 				holder.tvmilhar.TextSize = 14;
 
