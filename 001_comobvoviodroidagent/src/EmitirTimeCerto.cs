@@ -134,7 +134,7 @@ namespace com.obvovio.droid.agent
 
 		/// <summary>
 		/// Clears and rebuilds the whole bet list with qtd random single-club bets. With qtd 0 the
-		/// list stays empty.
+		/// list holds one empty bet.
 		/// </summary>
 		public void SetSurpresinhas(int qtd)
 		{
@@ -143,6 +143,10 @@ namespace com.obvovio.droid.agent
 			{
 				TimeCertoAct.Aposta.Dezenasx.Add(new List<ClubeTimeCerto>());
 				TimeCertoAct.Aposta.GerarAleatorio();
+			}
+			if (TimeCertoAct.Aposta.Dezenasx.Count == 0)
+			{
+				TimeCertoAct.Aposta.Dezenasx.Add(new List<ClubeTimeCerto>());
 			}
 			if (TimeCertoAct != null)
 			{
