@@ -235,6 +235,7 @@ namespace com.obvovio.droid.agent
         public void CriarAposta()
         {
             this.Aposta = new EmitirZoo();
+            this.adpdetalhes?.NotifyDataSetChanged();
 
             this.AddDetalhe();
         }
