@@ -788,6 +788,11 @@ namespace com.obvovio.droid.agent
             // A pending check opens a new group before this digit is placed.
             if (lf == true)
             {
+                if (Selecoes.Count == detalhe.FaixaZoo.SelecaoMaximox)
+                {
+                    GToast.Show("Quantidade de apostas alcançado- finalize esta linha");
+                    return;
+                }
                 Selecoes.Add(new List<string>());
                 Selecoes.Last().Add("");
 
