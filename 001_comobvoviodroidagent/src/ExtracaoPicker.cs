@@ -29,13 +29,14 @@ namespace com.obvovio.droid.agent
 		public List<ExtracaoInfo> Selecionadas = new List<ExtracaoInfo>();
 		Button b;
 		bool multip;
+		bool todasdef;
 		int qtmin, qtmax;
 		int resid;
 		ExtracaoPickerAdp eadp;
 
 		/// <summary>
-		/// A qtmax of -1 means no upper limit. Itensx is still empty at line 49, so todasdef adds
-		/// nothing to Selecionadas here.
+		/// A qtmax of -1 means no upper limit. Itensx is still empty here, so todasdef selects the
+		/// items when SetItens brings them.
 		/// </summary>
 		public static ExtracaoPicker CreateExtracaoPickerMultiple(GActivity actx, Button b, bool todasdef, int qtmin = 0, int qtmax = -1, int resid = Resource.Drawable.drawer_calendario)
 		{
@@ -44,6 +45,7 @@ namespace com.obvovio.droid.agent
 			r.actx = actx;
 			r.b = b;
 			r.multip = true;
+			r.todasdef = todasdef;
 			r.qtmin = qtmin;
 			r.qtmax = qtmax;
 			r.Itensx = new List<ExtracaoInfo>();
@@ -59,12 +61,13 @@ namespace com.obvovio.droid.agent
 		}
 
 		/// <summary>
-		/// Replaces the item list without touching Selecionadas, so the label can read "Todas" only
-		/// when the counts match.
+		/// Replaces the item list. Selecionadas is left alone unless todasdef was set, in which case
+		/// every item is selected. The label reads "Todas" only when the counts match.
 		/// </summary>
 		public void SetItens(List<ExtracaoInfo> itens)
 		{
 			this.Itensx = itens;
+			if (todasdef) { Selecionadas.Clear(); Selecionadas.AddRange(itens); }
 			SetLabel();
 		}
 
@@ -89,14 +92,17 @@ namespace com.obvovio.droid.agent
 		}
 
 		/// <summary>
-		/// Checks the in-dialog selection held by the adapter, not the confirmed list. Before the
-		/// dialog has been opened, eadp is null and this throws unless qtmin is -1.
+		/// Checks the confirmed list, whether or not the dialog was ever opened.
 		/// </summary>
 		public void ValidarSelecao()
 		{
-			if (eadp==null && qtmin != -1) throw new Exception("Selecione ao menos " + qtmin.ToString() + (qtmin == 1 ? " extração." : " extrações."));
-			if (qtmin != -1 && eadp.Selecionadas.Count < qtmin) throw new Exception("Selecione ao menos " + qtmin.ToString() + (qtmin == 1 ? " extração." : " extrações"));
-			if (qtmax != -1 && eadp.Selecionadas.Count > qtmax) throw new Exception("Selecione no máximo " + qtmax.ToString() + (qtmax == 1 ? " extração." : " extrações"));
+			ValidarLista(Selecionadas);
+		}
+
+		private void ValidarLista(List<ExtracaoInfo> sel)
+		{
+			if (qtmin != -1 && sel.Count < qtmin) throw new Exception("Selecione ao menos " + qtmin.ToString() + (qtmin == 1 ? " extração." : " extrações"));
+			if (qtmax != -1 && sel.Count > qtmax) throw new Exception("Selecione no máximo " + qtmax.ToString() + (qtmax == 1 ? " extração." : " extrações"));
 		}
 
 		public event PickerClosedEventHandler PickerClosed;
@@ -123,7 +129,7 @@ namespace com.obvovio.droid.agent
 			{
 				try
 				{
-					ValidarSelecao();
+					ValidarLista(eadp.Selecionadas);
 				}
 				catch (Exception ex)
 				{
