@@ -116,6 +116,26 @@ namespace com.obvovio.droid.agent
             base.OnPause();
         }
 
+        protected override void OnDestroy()
+        {
+            if (Contexto.Ctx != null)
+            {
+                Contexto.Ctx.WaitChanged -= OnCtxWaitChanged;
+                Contexto.Ctx.ModoOperacaoChanged -= OnCtxModoOperacaoChanged;
+            }
+            base.OnDestroy();
+        }
+
+        private void OnCtxWaitChanged(object s, bool v)
+        {
+            xabpbwait.Visibility = Utils.ViewStateTrueVisibleFalseGone(v);
+        }
+
+        private void OnCtxModoOperacaoChanged(object s, EventArgs v)
+        {
+            xabivtreinamento.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.ModoOperacao == ENModoOperacao.Treinamento);
+        }
+
 
         public override void OnBackPressed()
         {
@@ -188,18 +208,14 @@ namespace com.obvovio.droid.agent
             ActionBar.SetDisplayShowCustomEnabled(true);
 
             ActionBar.SetCustomView(xabllroot, new ActionBar.LayoutParams(ViewGroup.LayoutParams.MatchParent, ViewGroup.LayoutParams.MatchParent, GravityFlags.Left | GravityFlags.CenterVertical));
-            // These handlers are added again on every call and are never removed, so Ctx keeps
-            // this screen referenced after it finishes.
+            // These handlers replace any added by an earlier call and are removed when the
+            // screen is destroyed.
             if (Contexto.Ctx != null)
             {
-                Contexto.Ctx.WaitChanged += delegate (object s, bool v)
-                {
-                    xabpbwait.Visibility = Utils.ViewStateTrueVisibleFalseGone(v);
-                };
-                Contexto.Ctx.ModoOperacaoChanged += delegate (object s, EventArgs v)
-                {
-                    xabivtreinamento.Visibility = Utils.ViewStateTrueVisibleFalseGone(Contexto.Ctx.ModoOperacao == ENModoOperacao.Treinamento);
-                };
+                Contexto.Ctx.WaitChanged -= OnCtxWaitChanged;
+                Contexto.Ctx.ModoOperacaoChanged -= OnCtxModoOperacaoChanged;
+                Contexto.Ctx.WaitChanged += OnCtxWaitChanged;
+                Contexto.Ctx.ModoOperacaoChanged += OnCtxModoOperacaoChanged;
             }
 
             xabivback.Click += (s, e) =>
