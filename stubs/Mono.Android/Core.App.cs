@@ -38,6 +38,7 @@ namespace Android.App
 		public Intent Intent { get; internal set; }
 		public string Title { get; set; }
 		public bool IsFinishing { get; internal set; }
+		public bool IsDestroyed { get; private set; }
 		/// <summary>True while this is the resumed activity in front.</summary>
 		public bool HasWindowFocus => Resumed && AndroidHost.TopActivity == this;
 		public ActionBar ActionBar => actionBar ??= new ActionBar();
@@ -62,7 +63,7 @@ namespace Android.App
 		internal void HostStart() { OnStart(); }
 		internal void HostResume() { Resumed = true; OnResume(); }
 		internal void HostPause() { Resumed = false; OnPause(); }
-		internal void HostDestroy() { OnDestroy(); }
+		internal void HostDestroy() { OnDestroy(); IsDestroyed = true; }
 		internal void HostResult(int requestCode, Result resultCode, Intent data) { OnActivityResult(requestCode, resultCode, data); }
 
 		public virtual void SetContentView(int layoutResID) => SetContentView(LayoutInflater.From(this).Inflate(layoutResID, null));
