@@ -22,9 +22,12 @@ namespace com.obvovio.droid.agent
         {
             Act = act;
             Itens = itens;
-            // The subscription to the login/logout event is never removed, so the event keeps the
-            // adapter alive.
-            Contexto.Ctx.LogOnOutFinishedx+=(s, e) => { this.NotifyDataSetChanged(); };
+            // The login/logout event holds the adapter only weakly; the subscription removes itself
+            // once the adapter is gone or its activity is destroyed.
+            var wr = new WeakReference<GridMainActMainMenuAdp>(this);
+            Contexto.LogOnOutFinishedxEventHandler h = null;
+            h = (s, e) => { GridMainActMainMenuAdp adp; if (wr.TryGetTarget(out adp) && !adp.Act.IsDestroyed) adp.NotifyDataSetChanged(); else Contexto.Ctx.LogOnOutFinishedx -= h; };
+            Contexto.Ctx.LogOnOutFinishedx += h;
         }
         private List<GDispatcher> GetItensFilt()
         {
