@@ -65,7 +65,7 @@ namespace com.obvovio.droid.agent
         public override void OnBackPressed()
         {
             // If OnCreate failed before web_view was set, web_view is null here.
-            if (web_view.CanGoBack())
+            if (web_view != null && web_view.CanGoBack())
             {
                 web_view.GoBack();
             }
