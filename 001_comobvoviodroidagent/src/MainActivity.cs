@@ -94,8 +94,8 @@ namespace com.obvovio.droid.agent
 
                 PonTro = "Setando Bundle";
                 // The menus, notifications and logon run only on a fresh start. A restored
-                // instance leaves these adapters null, and OnResume and OnActivityResult use the
-                // highlights adapter without checking it.
+                // instance leaves these adapters null, and OnActivityResult uses the highlights
+                // adapter without checking it.
                 if (bundle == null)
                 {
                     PonTro = "Setando Menu main";
@@ -135,7 +135,7 @@ namespace com.obvovio.droid.agent
 			base.OnResume();
             if (Contexto.Ctx != null)
             {
-                this.viewPagerMainActDestaquesMenuAdp.NotifyDataSetChanged();
+                this.viewPagerMainActDestaquesMenuAdp?.NotifyDataSetChanged();
 
                 if (Contexto.Ctx.HasUsuario)
                 {
