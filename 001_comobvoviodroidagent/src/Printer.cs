@@ -114,10 +114,22 @@ namespace com.obvovio.droid.agent
             try
             {
                 List<String> ret = new List<String>();
-                // Bluetooth devices are listed first. If Bluetooth is missing or disabled, the
-                // exception stops the USB devices from being listed as well.
-                ret.AddRange(GPrinterBlueTooth.xGetDevices());
+                // Bluetooth devices are listed first. If Bluetooth is missing or disabled, its
+                // error is only raised when no USB device is found either.
+                Exception erroBt = null;
+                try
+                {
+                    ret.AddRange(GPrinterBlueTooth.xGetDevices());
+                }
+                catch (Exception ebt)
+                {
+                    erroBt = ebt;
+                }
                 ret.AddRange(GPrinterUsb.xGetDevices());
+                if (erroBt != null && ret.Count == 0)
+                {
+                    throw erroBt;
+                }
                 return ret;
             }
             catch (Exception e)
@@ -147,66 +159,66 @@ namespace com.obvovio.droid.agent
             }
 
             // The model comes from a saved choice, or failing that from the device name. Each
-            // model keeps one cached instance per process, so a later call with a different name
-            // but the same model returns the first instance, still bound to its original name.
+            // model keeps one cached instance per process, replaced when a later call names a
+            // different device of the same model.
             // Only GGenerico gets a new instance on every call.
             switch (LoadModelo(pnome))
             {
                 case ENModelo.IDesconhecida:
-                    if (PrinterIDesconhecida == null)
+                    if (PrinterIDesconhecida == null || PrinterIDesconhecida.pname != pnome)
                     {
                         // The Bluetooth constructors look up the paired device by name and throw
-                        // if it is not found. When that happens the field stays null, and the next
-                        // call tries again.
+                        // if it is not found. When that happens the field keeps its previous value,
+                        // and the next call tries again.
                         PrinterIDesconhecida = new GPrinterIDesconhecida(pnome);
                     }
                     return PrinterIDesconhecida;
                 case ENModelo.IDPP350:
-                    if (PrinterIDPP350 == null)
+                    if (PrinterIDPP350 == null || PrinterIDPP350.pname != pnome)
                     {
                         PrinterIDPP350 = new GPrinterIDPP350(pnome);
                     }
                     return PrinterIDPP350;
                 case ENModelo.IRPP300BU:
-                    if (PrinterIRPP300BU == null)
+                    if (PrinterIRPP300BU == null || PrinterIRPP300BU.pname != pnome)
                     {
                         PrinterIRPP300BU = new GPrinterIRPP300BU(pnome);
                     }
                     return PrinterIRPP300BU;
                 case ENModelo.IPOS8001DD:
-                    if (PrinterIPOS8001DD == null)
+                    if (PrinterIPOS8001DD == null || PrinterIPOS8001DD.pname != pnome)
                     {
                         PrinterIPOS8001DD = new GPrinterIPOS8001DD(pnome);
                     }
                     return PrinterIPOS8001DD;
                 case ENModelo.IPOS8001DD2:
-                    if (PrinterIPOS8001DD2 == null)
+                    if (PrinterIPOS8001DD2 == null || PrinterIPOS8001DD2.pname != pnome)
                     {
                         PrinterIPOS8001DD2 = new GPrinterIPOS8001DD2(pnome);
                     }
                     return PrinterIPOS8001DD2;
 
                 case ENModelo.IMTP3:
-                    if (PrinterIMTP3 == null)
+                    if (PrinterIMTP3 == null || PrinterIMTP3.pname != pnome)
                     {
                         PrinterIMTP3 = new GPrinterIMTP3(pnome);
                     }
                     return PrinterIMTP3;
 
                 case ENModelo.I58MMA:
-                    if (Printer58MMA == null)
+                    if (Printer58MMA == null || Printer58MMA.pname != pnome)
                     {
                         Printer58MMA = new GPrinterI58MMA(pnome);
                     }
                     return Printer58MMA;
                 case ENModelo.I58Gertec:
-                    if (Printer58Gertec == null)
+                    if (Printer58Gertec == null || Printer58Gertec.pname != pnome)
                     {
                         Printer58Gertec = new GPrinterI58Gertec(pnome);
                     }
                     return Printer58Gertec;
                 case ENModelo.I58LUXPAY:
-                    if (Printer58LuxPay == null)
+                    if (Printer58LuxPay == null || Printer58LuxPay.pname != pnome)
                     {
                         Printer58LuxPay = new GPrinterI58LUXPAY(pnome);
                     }
@@ -214,13 +226,13 @@ namespace com.obvovio.droid.agent
                 case ENModelo.IUsbGenerica:
                     return new GPrinterIUSBGenerica(pnome);
                 case ENModelo.IABCT:
-                    if (PrinterIABCT == null)
+                    if (PrinterIABCT == null || PrinterIABCT.pname != pnome)
                     {
                         PrinterIABCT = new GPrinterIABCT(pnome);
                     }
                     return PrinterIABCT;
                 case ENModelo.ISUNMI:
-                    if (PrinterSunmi == null)
+                    if (PrinterSunmi == null || PrinterSunmi.pname != pnome)
                     {
                         PrinterSunmi = new GPrinterIsunmi(pnome);
                     }
@@ -477,11 +489,19 @@ namespace com.obvovio.droid.agent
                 // Bytes go to endpoint 0 of interface 0 with a timeout of 0.
                 Android.Hardware.Usb.UsbInterface lnterface = device.GetInterface(0);
                 GToast.Show("6");
+                if (!deviceConnection.ClaimInterface(lnterface, true))
+                {
+                    throw new Exception("Interface USB indisponível");
+                }
                 Android.Hardware.Usb.UsbEndpoint endpoint = lnterface.GetEndpoint(0);
                 GToast.Show("7");
                 Android.Hardware.Usb.UsbDeviceConnection connection = usbManager.OpenDevice(device);
                 GToast.Show("8");
-                await deviceConnection.BulkTransferAsync(endpoint, bytesToPrint, bytesToPrint.Length, 0);
+                int enviados = await deviceConnection.BulkTransferAsync(endpoint, bytesToPrint, bytesToPrint.Length, 0);
+                if (enviados < 0)
+                {
+                    throw new Exception("Falha na transferência USB");
+                }
                 GToast.Show("9");
             }
             catch (Exception e)

@@ -126,6 +126,7 @@ namespace Android.Hardware.Usb
 	public partial class UsbDeviceConnection : Java.Lang.Object
 	{
 		public Task<int> BulkTransferAsync(UsbEndpoint endpoint, byte[] buffer, int length, int timeout) => Task.FromResult(-1);
+		public bool ClaimInterface(UsbInterface intf, bool force) => false;
 		public void Close() { }
 	}
 }
