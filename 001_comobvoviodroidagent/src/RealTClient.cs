@@ -323,8 +323,8 @@ namespace com.obvovio.droid.agent
 			}
 		}
 		/// <summary>
-		/// Re-subscribes all current channels plus the new one. Because Assinar appends f to every
-		/// listed channel, the existing channels also get this handler.
+		/// Re-subscribes all current channels plus the new one. The handler f is registered only
+		/// for the new channel.
 		/// </summary>
 		public void AssinarCanalAdicional(string canal, Action<GMsg> f)
 		{
@@ -338,7 +338,16 @@ namespace com.obvovio.droid.agent
 				list.Add(current.Key.ToUpper());
 			}
 			list.Add(canal.ToUpper());
-			this.Assinar(list.ToArray(), f);
+			try
+			{
+				this.Pn.Subscribe<string>().Channels(list.ToArray()).Execute();
+				this.Acoes.Add(canal.ToUpper(), new List<Action<GMsg>>());
+				this.Acoes[canal.ToUpper()].Add(f);
+			}
+			catch (Exception ex)
+			{
+				Utils.Nada(ex);
+			}
 		}
 		/// <summary>
 		/// The payload is "|tipo|conteudo". It is sent over POST and not stored unless store is
