@@ -368,9 +368,8 @@ namespace com.obvovio.droid.agent
                 using (HttpClient httpClient = CreateClient(addsessaotoken))
                 {
                     var arraybytes  = await httpClient.GetByteArrayAsync(GetFullPath(path));
-                        // OpenWrite does not truncate, so a longer existing file keeps its
-                        // trailing bytes.
-                        using (FileStream fileOutput = File.OpenWrite(localarq))
+                        // Create truncates any existing file before the bytes are written.
+                        using (FileStream fileOutput = File.Create(localarq))
                         {
                             fileOutput.Write(arraybytes, 0, arraybytes.Length);
                             fileOutput.Close();
