@@ -200,11 +200,7 @@ namespace com.obvovio.droid.agent
                 li = "a17";
                 // The subscription redraws the list and the age text whenever agencies are
                 // reloaded.
-                Contexto.Ctx.AgenciasChanged += async delegate (object s, int e)
-                {
-                    ShowAgentes();
-                    tvtstamp.Text = GetUpdateTStamp();
-                };
+                Contexto.Ctx.AgenciasChanged += OnAgenciasChanged;
 
                 li = "a18";
                 // The timer refreshes the age text periodically so it keeps aging without new
@@ -240,6 +236,18 @@ namespace com.obvovio.droid.agent
                     GToast.Show("erro Resume:" + ex2.Message, true);
                 }
             }
+        }
+
+        protected override void OnDestroy()
+        {
+            Contexto.Ctx.AgenciasChanged -= OnAgenciasChanged;
+            base.OnDestroy();
+        }
+
+        private void OnAgenciasChanged(object s, int e)
+        {
+            ShowAgentes();
+            tvtstamp.Text = GetUpdateTStamp();
         }
 
         /// <summary>
