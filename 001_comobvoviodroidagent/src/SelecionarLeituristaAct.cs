@@ -174,11 +174,7 @@ namespace com.obvovio.droid.agent
 
 				// After a server load, this rebuilds the list with the current filter and updates
 				// the age text.
-				Contexto.Ctx.SupervisoresChanged += async (s, e) =>
-				{
-					ShowLeituristas();
-					tvtstamp.Text = GetUpdateTStamp();
-				};
+				Contexto.Ctx.SupervisoresChanged += OnSupervisoresChanged;
 
 				cp = "a13";
 
@@ -215,6 +211,18 @@ namespace com.obvovio.droid.agent
 					GToast.Show("erro Resume:" + e.Message, true, ToastLength.Short);
 				}
 			}
+		}
+
+		protected override void OnDestroy()
+		{
+			Contexto.Ctx.SupervisoresChanged -= OnSupervisoresChanged;
+			base.OnDestroy();
+		}
+
+		void OnSupervisoresChanged(object s, int e)
+		{
+			ShowLeituristas();
+			tvtstamp.Text = GetUpdateTStamp();
 		}
 
 		void ShowLeituristas()
