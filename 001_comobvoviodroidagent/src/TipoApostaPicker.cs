@@ -85,24 +85,19 @@ namespace com.obvovio.droid.agent
          }
 
          /// <summary>
-         /// Before the dialog is first opened, teadp is null and the committed selection is checked
-         /// instead. A non-empty selection passes.
+         /// Checks the committed selection, whether or not the dialog was ever opened.
          /// </summary>
          public void ValidarSelecao()
          {
+            ValidarLista(this.Selecionados);
+         }
 
-            if(teadp == null && this.Selecionados.Count > 0)
-                return;
-
-            // Here teadp is null with an empty selection. Since qtmin is set to at least 0, this
-            // throws even when qtmin is 0.
-            if (teadp == null && qtmin != -1)
-                 throw new Exception("Selecione ao menos " + qtmin.ToString() + (qtmin == 1 ? " tipo." : " tipos."));
-
-            if(qtmin != -1 && teadp.Selecionados.Count < qtmin)
+         private void ValidarLista(List<TipoAposta.ENTipo> sel)
+         {
+            if(qtmin != -1 && sel.Count < qtmin)
                 throw new Exception("Selecione ao menos " + qtmin.ToString() + (qtmin == 1 ? " tipo." : " tipos"));
             
-            if(qtmax != -1 && teadp.Selecionados.Count > qtmax)
+            if(qtmax != -1 && sel.Count > qtmax)
                 throw new Exception("Selecione no máximo " + qtmax.ToString() + (qtmax == 1 ? " tipo." : " tipos"));
          }
 
@@ -127,7 +122,7 @@ namespace com.obvovio.droid.agent
 
                    try
                    {
-                        ValidarSelecao();
+                        ValidarLista(teadp.Selecionados);
                    }
                    catch(Exception ex)
                    {
@@ -199,7 +194,7 @@ namespace com.obvovio.droid.agent
                 return "";
 
             string s = "";
-            foreach (Extracao.ENTipo v in this.Selecionados)
+            foreach (TipoAposta.ENTipo v in this.Selecionados)
             {
                s += (s == "" ? "" : ",") + System.Convert.ToInt16(v).ToString();
             }
