@@ -70,6 +70,11 @@ namespace com.obvovio.droid.agent
             return view == obj;
         }
 
+        public override int GetItemPosition(Java.Lang.Object @object)
+        {
+            return PositionNone;
+        }
+
         /// <summary>
         /// Downloads highlight config and caches it; skipped without a resource URL or without an
         /// agent, leaving the current list.

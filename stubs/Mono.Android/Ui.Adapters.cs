@@ -290,12 +290,14 @@ namespace AndroidX.ViewPager.Widget
 		public virtual void DestroyItem(View container, int position, Java.Lang.Object obj) => throw new NotSupportedException("Required method destroyItem was not overridden");
 		public abstract bool IsViewFromObject(View view, Java.Lang.Object obj);
 		public virtual float GetPageWidth(int position) => 1f;
+		public const int PositionUnchanged = -1, PositionNone = -2;
+		public virtual int GetItemPosition(Java.Lang.Object obj) => PositionUnchanged;
 
 		internal readonly List<ViewPager> Observers = new List<ViewPager>();
 		public virtual void NotifyDataSetChanged() { foreach (var p in Observers.ToArray()) p.RequestPages(); }
 	}
 
-	/// <summary>Pages: when the adapter is set or changes, every page is instantiated at the next layout (the adapter adds its view to the pager).</summary>
+	/// <summary>Pages: when the adapter is set every page is instantiated at the next layout (the adapter adds its view to the pager); when it changes, the pages it calls <c>PositionNone</c> are made again.</summary>
 	public partial class ViewPager : ViewGroup
 	{
 		public ViewPager(Context context) : base(context) { }
@@ -331,9 +333,17 @@ namespace AndroidX.ViewPager.Widget
 		public void HostRefresh()
 		{
 			pending = false;
-			DestroyPages();
 			int n = adapter?.Count ?? 0;
-			for (int i = 0; i < n; i++) pages.Add(adapter.InstantiateItem(this, i));
+			// A page is kept while its position is unchanged, as the adapter answers; the others are made again.
+			for (int i = pages.Count - 1; i >= 0; i--)
+				if (i >= n || adapter.GetItemPosition(pages[i]) == PagerAdapter.PositionNone)
+				{
+					adapter.DestroyItem(this, i, pages[i]);
+					if (i >= n) pages.RemoveAt(i); else pages[i] = null;
+				}
+			for (int i = 0; i < n; i++)
+				if (i == pages.Count) pages.Add(adapter.InstantiateItem(this, i));
+				else if (pages[i] == null) pages[i] = adapter.InstantiateItem(this, i);
 			if (CurrentItem >= n) CurrentItem = Math.Max(0, n - 1);
 		}
 		public int CurrentItem { get; set; }
