@@ -230,6 +230,8 @@ namespace com.obvovio.droid.agent
                 // extraction. Otherwise they may repeat and their availability is not checked.
                 if (Contexto.Ctx.isGrupoRifaAgencia)
                 {
+                    if (!Enumerable.Range(1, 999).Any(n => !ContemCentena(n) && Extracoes.All(e => !Contexto.Ctx.GetRifaJBNumerosIndisponiveis(ENTipo.RC, e.EI).Contains(n))))
+                        break;
                     do
                     {
                         // Next(1, 1000) yields 1 to 999, so 000 is never drawn.
