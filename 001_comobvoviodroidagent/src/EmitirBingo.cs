@@ -259,7 +259,7 @@ namespace com.obvovio.droid.agent
                 // A service cost replaces VlRepasse and Calcular runs again before the request is
                 // built. Calcular does not read VlRepasse, so only the UI refresh and the
                 // CalculoChanged event come from this call.
-                if(cfgconf.GetCustoServicos() > 0)
+                if(cfgconf.GetCustoServicos() > 0 || VlRepasse != 0)
                 {
                     this.VlRepasse = cfgconf.GetCustoServicos();
                     this.Calcular();

@@ -380,7 +380,7 @@ namespace com.obvovio.droid.agent
             {
                 // The service cost is applied as the pass-through amount and the values are
                 // recalculated before they are copied into the request.
-                if (cfgconf.GetCustoServicos() > 0)
+                if (cfgconf.GetCustoServicos() > 0 || VlRepasse != 0)
                 {
                     VlRepasse = cfgconf.GetCustoServicos();
                     Calcular();

@@ -476,7 +476,7 @@ namespace com.obvovio.droid.agent
             {
                 // A service cost from the confirmation is stored as the pass-on amount and
                 // recalculated, so it lowers the net stake and the prize sent.
-                if (cfgconf.GetCustoServicos() > 0)
+                if (cfgconf.GetCustoServicos() > 0 || VlRepasse != 0)
                 {
                     VlRepasse = cfgconf.GetCustoServicos();
                     this.Calcular();

@@ -737,10 +737,10 @@ namespace com.obvovio.droid.agent
             try
             {
                 //Repasse 
-                if (cfgconf.GetCustoServicos() > 0)
+                if (cfgconf.GetCustoServicos() > 0 || VlRepasse != 0)
                 {
-                    // The service cost replaces VlRepasse only when it is positive, then values
-                    // are recalculated so the net value and prize sent include it.
+                    // The service cost replaces VlRepasse, also one left from an earlier send,
+                    // then values are recalculated so the net value and prize sent include it.
                     VlRepasse = cfgconf.GetCustoServicos();
                     this.Calcular();
                 }

@@ -429,7 +429,7 @@ namespace com.obvovio.droid.agent
                 // A service cost from the confirmation becomes the repasse. It is recalculated
                 // before the request is filled, so the net stake and prize sent already subtract
                 // it.
-                if (cfgconf.GetCustoServicos() > 0)
+                if (cfgconf.GetCustoServicos() > 0 || VlRepasse != 0)
                 {
                     VlRepasse = cfgconf.GetCustoServicos();
                     Calcular();

@@ -543,7 +543,7 @@ namespace com.obvovio.droid.agent
             {
                 // The service cost becomes the transfer amount and is taken off the net stake
                 // before the request is built.
-                if (cfgconf.GetCustoServicos() > 0)
+                if (cfgconf.GetCustoServicos() > 0 || VlRepasse != 0)
                 {
                     VlRepasse = cfgconf.GetCustoServicos();
                     Calcular();

@@ -482,7 +482,7 @@ namespace com.obvovio.droid.agent
             {
                 // The service cost becomes the pass-through, and it is recalculated before the
                 // request copies the values, so the net stake and prize already subtract it.
-                if (cfgconf.GetCustoServicos() > 0)
+                if (cfgconf.GetCustoServicos() > 0 || VlRepasse != 0)
                 {
                     this.VlRepasse = cfgconf.GetCustoServicos();
                     Calcular();

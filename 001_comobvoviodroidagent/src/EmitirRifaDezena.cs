@@ -514,7 +514,7 @@ namespace com.obvovio.droid.agent
             {
                 // The service cost is fed back into the calculation before the request is filled,
                 // so the net value and prize sent include it.
-                if (cfgconf.GetCustoServicos() > 0)
+                if (cfgconf.GetCustoServicos() > 0 || VlRepasse != 0)
                 {
                     VlRepasse = cfgconf.GetCustoServicos();
                     Calcular();

@@ -360,7 +360,7 @@ namespace com.obvovio.droid.agent
             {
                 // Service cost is applied before the request is built, so the recalculated net
                 // stake and prize go into it.
-                if (cfgconf.GetCustoServicos() > 0)
+                if (cfgconf.GetCustoServicos() > 0 || VlRepasse != 0)
                 {
                     VlRepasse = cfgconf.GetCustoServicos();
                     Calcular();

@@ -416,7 +416,7 @@ namespace com.obvovio.droid.agent
             {
                 // Service cost is folded into the figures before the request is built, since
                 // Calcular derives the net stake and prize from VlRepasse.
-                if (cfgconf.GetCustoServicos() > 0)
+                if (cfgconf.GetCustoServicos() > 0 || VlRepasse != 0)
                 {
                     VlRepasse = cfgconf.GetCustoServicos();
                     Calcular();

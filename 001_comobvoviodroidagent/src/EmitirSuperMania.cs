@@ -511,7 +511,7 @@ namespace com.obvovio.droid.agent
             {
                 // Service cost becomes VlRepasse before the request is filled, so the net amount
                 // and prize already deduct it.
-                if (cfgconf.GetCustoServicos() > decimal.Zero)
+                if (cfgconf.GetCustoServicos() > decimal.Zero || VlRepasse != 0)
                 {
                     VlRepasse = cfgconf.GetCustoServicos();
                     Calcular();

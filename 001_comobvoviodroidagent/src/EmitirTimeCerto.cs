@@ -347,7 +347,7 @@ namespace com.obvovio.droid.agent
 			{
 				// The service cost becomes the repasse and is taken out of the net stake.
 				// Everything is recalculated so the request carries the updated values.
-				if (cfgconf.GetCustoServicos() > 0)
+				if (cfgconf.GetCustoServicos() > 0 || VlRepasse != 0)
 				{
 					VlRepasse = cfgconf.GetCustoServicos();
 					Calcular();
