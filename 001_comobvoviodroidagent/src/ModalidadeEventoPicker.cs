@@ -101,7 +101,7 @@ namespace com.obvovio.droid.agent
             {
                 try
                 {
-                    ValidarSelecao();
+                    ValidarLista(teadp.Selecionados);
                 }
                 catch(Exception ex)
                 {
@@ -132,22 +132,22 @@ namespace com.obvovio.droid.agent
         }
 
         /// <summary>
-        /// Checks the selection held by the dialog adapter. Throws with a message meant for the
-        /// user, which Show displays as a toast.
+        /// Checks the confirmed selection. Throws with a message meant for the user, which Show
+        /// displays as a toast.
         /// </summary>
         public void ValidarSelecao()
         {
-            if (teadp == null && qtmin != -1)
-            {
-                throw new Exception("Selecione ao menos " + qtmin + (qtmin == 1 ? " modalidade.(n)" : " modalidades"));
-            }
+            ValidarLista(Selecionados);
+        }
 
-            if (qtmin != -1 && teadp.Selecionados.Count < qtmin)
+        private void ValidarLista(List<ModalidadeEvento> sel)
+        {
+            if (qtmin != -1 && sel.Count < qtmin)
             {
                 throw new Exception("Selecione ao menos " + qtmin + (qtmin == 1 ? " modalidade." : " modalidades"));
             }
 
-            if (qtmax != -1 && teadp.Selecionados.Count > qtmax)
+            if (qtmax != -1 && sel.Count > qtmax)
             {
                 throw new Exception("Selecione no máximo " + qtmax + (qtmax == 1 ? " modalidade." : " modalidades"));
             }

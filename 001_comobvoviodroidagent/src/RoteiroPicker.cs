@@ -75,22 +75,22 @@ namespace com.obvovio.droid.agent
         }
 
         /// <summary>
-        /// Reads the selection held by the dialog adapter. The exceptions carry messages for the
-        /// user, which Show displays as toasts.
+        /// Reads the confirmed selection. The exceptions carry messages for the user, which Show
+        /// displays as toasts.
         /// </summary>
         public void ValidarSelecao()
         {
-            if(teadp == null && qtmin != -1)
+            ValidarLista(Selecionados);
+        }
+
+        private void ValidarLista(List<RoteiroWorkForce> sel)
+        {
+            if (qtmin != -1 && sel.Count < qtmin)
             {
                 throw new Exception("Selecione ao menos " + qtmin + (qtmin == 1 ? " roteiro." : " roteiros"));
             }
 
-            if (qtmin != -1 && teadp.Selecionados.Count < qtmin)
-            {
-                throw new Exception("Selecione ao menos " + qtmin + (qtmin == 1 ? " roteiro." : " roteiros"));
-            }
-
-            if (qtmax != -1 && teadp.Selecionados.Count > qtmax)
+            if (qtmax != -1 && sel.Count > qtmax)
             {
                 throw new Exception("Selecione no máximo " + qtmax + (qtmax == 1 ? " roteiro." : " roteiros"));
             }
@@ -112,7 +112,7 @@ namespace com.obvovio.droid.agent
 
                 try
                 {
-                    ValidarSelecao();
+                    ValidarLista(teadp.Selecionados);
                 }
                 catch (Exception ex)
                 {

@@ -151,20 +151,15 @@ namespace com.obvovio.droid.agent {
 			
 		//Apertou o OK
 		public void ValidarSelecao() {
-			// Before any dialog is shown, a non-empty default selection passes without checking
-			// qtmin or qtmax.
-			if (saadp == null && Selecionados.Count > 0) {
-				return;
-			}
-			// Without an adapter and with no selection, the only case left is an error, even when
-			// qtmin is 0.
-			if (saadp == null && qtmin != -1) {
-				throw new Exception ("Selecione ao menos " + qtmin.ToString() + (qtmin == 1 ? " status." : " status"));
-			}
-			if (qtmin != -1 && saadp.Selecionados.Count < qtmin) {
+			// The confirmed statuses are counted as the dialog's labels.
+			ValidarLista (StatusE2StatusS (Selecionados));
+		}
+
+		private void ValidarLista(List<string> sel) {
+			if (qtmin != -1 && sel.Count < qtmin) {
 				throw new Exception ("Selecione ao menos " + qtmin.ToString() + (qtmin == 1 ? " status." : " status."));
 			}
-			if (qtmax != -1 && saadp.Selecionados.Count > qtmax) {
+			if (qtmax != -1 && sel.Count > qtmax) {
 				throw new Exception ("Selecione no máximo " + qtmax.ToString() + (qtmax == 1 ? " status." : " status."));
 			}
 		}
@@ -181,7 +176,7 @@ namespace com.obvovio.droid.agent {
 			lv.Adapter = saadp;
 			vwaux.FindViewById<Button> (Resource.Id.btok).Click += delegate {
 				try {
-					ValidarSelecao ();
+					ValidarLista (saadp.Selecionados);
 				} catch(Exception ex) {
 					GToast.Show (ex.Message, true);
 					return;

@@ -61,15 +61,14 @@ namespace com.obvovio.droid.agent {
 
         //Apertou o OK
         public void ValidarSelecao() {
-            // With no adapter this throws whenever qtmin is not -1, including the default 0, so
-            // validating before Show always fails.
-            if (teadp == null && qtmin != -1) {
-                throw new Exception("Selecione ao menos " + qtmin.ToString() + (qtmin == 1 ? " tipo." : " tipos."));
-            }
-            if (qtmin != -1 && teadp.Selecionados.Count < qtmin) {
+            ValidarLista(Selecionados);
+        }
+
+        private void ValidarLista(List<ENTipo> sel) {
+            if (qtmin != -1 && sel.Count < qtmin) {
                 throw new Exception("Selecione ao menos " + qtmin.ToString() + (qtmin == 1 ? " tipo." : " tipos"));
             }
-            if (qtmax != -1 && teadp.Selecionados.Count > qtmax) {
+            if (qtmax != -1 && sel.Count > qtmax) {
                 throw new Exception("Selecione no máximo " + qtmax.ToString() + (qtmax == 1 ? " tipo." : " tipos"));
             }
         }
@@ -86,7 +85,7 @@ namespace com.obvovio.droid.agent {
             lv.Adapter = teadp;
             vwaux.FindViewById<Button>(Resource.Id.btok).Click += delegate {
                 try {
-                    ValidarSelecao();
+                    ValidarLista(teadp.Selecionados);
                 }
                 catch (Exception ex) {
                     GToast.Show(ex.Message, true);

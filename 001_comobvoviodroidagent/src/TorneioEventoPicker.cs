@@ -81,7 +81,7 @@ namespace com.obvovio.droid.agent {
             lv.Adapter = teadp;
             vwaux.FindViewById<Button>(Resource.Id.btok).Click += delegate {
                 try {
-                    ValidarSelecao();
+                    ValidarLista(teadp.Selecionados);
                 }
                 catch (Exception ex) {
                     GToast.Show(ex.Message, true);
@@ -107,15 +107,14 @@ namespace com.obvovio.droid.agent {
 
         //Apertou o OK
         public void ValidarSelecao() {
-            // Before any dialog this throws even for qtmin 0, so external callers must not
-            // validate first.
-            if (teadp == null && qtmin != -1) {
+            ValidarLista(Selecionados);
+        }
+
+        private void ValidarLista(List<TorneioEvento> sel) {
+            if (qtmin != -1 && sel.Count < qtmin) {
                 throw new Exception("Selecione ao menos " + qtmin.ToString() + (qtmin == 1 ? " torneio." : " torneios"));
             }
-            if (qtmin != -1 && teadp.Selecionados.Count < qtmin) {
-                throw new Exception("Selecione ao menos " + qtmin.ToString() + (qtmin == 1 ? " torneio." : " torneios"));
-            }
-            if (qtmax != -1 && teadp.Selecionados.Count > qtmax) {
+            if (qtmax != -1 && sel.Count > qtmax) {
                 throw new Exception("Selecione no máximo " + qtmax.ToString() + (qtmax == 1 ? " torneio." : " torneios"));
             }
         }
