@@ -551,6 +551,7 @@ namespace com.obvovio.droid.agent
 
         public static async Task EnviarRequisicaoCore(GActivity act, ConfigConfirmacaoAposta cfgconf, BelroVan.Pcl.Dto.Aposta.ENOrigem orig, String refe, BelroVan.Pcl.Dto.BolaoWorkForce bol, List<BolaoEventoWorkForceAux> sels, bool apostaigualautorizada, string hashaposta, BelroVan.Pcl.Dto.EmitirBolaoReq Req, bool retry)
         {
+            bool enviada = false;
             try
             {
                 if (retry)
@@ -610,6 +611,7 @@ namespace com.obvovio.droid.agent
                     
                     return;
                 }
+                enviada = true;
                 // These three saves happen only after a reply with no server message. They make
                 // the duplicate check and the "authorised repeat" log in the next send refer to
                 // this bet.
@@ -626,6 +628,14 @@ namespace com.obvovio.droid.agent
             }
             catch (Exception ex)
             {
+                if (enviada)
+                {
+                    act.HideProgressDialog();
+                    Aposta.Ocupado = false;
+                    GToast.Show(ex, "Aposta registrada no servidor", true);
+                    return;
+                }
+
                 logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores." + ex.Message + " " + ex.StackTrace.ToString());
                 
                 act.HideProgressDialog();

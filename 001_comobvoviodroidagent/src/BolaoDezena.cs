@@ -407,11 +407,13 @@ namespace com.obvovio.droid.agent
 		{
 			Act.ShowProgressDialog("Enviando o Bolão de Dezena");
 
+			bool enviada = false;
 			try
 			{
 				var Resp = await Contexto.Ctx.RestClient.Post<EmitirBolaoDezenaReq, EmitirBolaoDezenaResp>(
 						  "api/v1/root/aposta/emitir/BolaoDezena", Req, true,
 						  null, RestClient.ENCompress.Default);
+				enviada = true;
 				Aposta.Ocupado = false;
 
 				// Logs exist only when an earlier attempt failed, so a first-try success uploads
@@ -458,6 +460,14 @@ namespace com.obvovio.droid.agent
 			}
 			catch (Exception ex)
 			{
+				if (enviada)
+				{
+					Act.HideProgressDialog();
+					Aposta.Ocupado = false;
+					GToast.Show(ex, "Aposta registrada no servidor", true);
+					return;
+				}
+
 				// The retry reuses the same Req, including Nsu2 and the hash, so every attempt
 				// carries the same identity.
 				logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores." + ex.Message + " " + ex.StackTrace);

@@ -399,6 +399,7 @@ namespace com.obvovio.droid.agent
         /// </summary>
         private async Task EnviarRequisicaoCore(GActivity act, ConfigConfirmacaoAposta cfgconf, bool apostaigualautorizada, string hashaposta, EmitirBingoReq Req, bool retry)
         {
+            bool enviada = false;
             try
             {
                 if (retry)
@@ -415,6 +416,7 @@ namespace com.obvovio.droid.agent
                 }
 
                 var Resp = await Contexto.Ctx.RestClient.Post<EmitirBingoReq, EmitirBingoResp>("api/v1/root/aposta/emitir/Bingo", Req);
+                enviada = true;
 
                 // Ocupado is cleared as soon as the server answers, before the slip is directed,
                 // so the busy state does not depend on whether printing or sharing succeeds.
@@ -472,6 +474,14 @@ namespace com.obvovio.droid.agent
             }
             catch (Exception e)
             {
+                if (enviada)
+                {
+                    act.HideProgressDialog();
+                    Aposta.Ocupado = false;
+                    GToast.Show(e, "Aposta registrada no servidor", true);
+                    return;
+                }
+
                 logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores." + e.Message + " " + e.StackTrace);
 
                 act.HideProgressDialog();

@@ -328,6 +328,7 @@ namespace com.obvovio.droid.agent
 
 		async Task EnviarRequisicaoCore(GActivity act, bool apostaigualautorizada, string hashaposta, EmitirBolaoDraleroReq Req, bool retry)
 		{
+			bool enviada = false;
 			try
 			{
 				if (retry)
@@ -335,6 +336,7 @@ namespace com.obvovio.droid.agent
 				if (logsenvio.Count > 0)
 					logsenvio.Add("Nova tentativa de envio da aposta para o servidor");
 				var Resp = await Contexto.Ctx.RestClient.Post<EmitirBolaoDraleroReq, EmitirBolaoDraleroResp>("api/v1/root/aposta/emitir/BolaoDralero", Req);
+				enviada = true;
 				Aposta.Ocupado = false;
 				if (logsenvio.Count > 0)
 				{
@@ -369,6 +371,14 @@ namespace com.obvovio.droid.agent
 			}
 			catch (Exception ex)
 			{
+				if (enviada)
+				{
+					act.HideProgressDialog();
+					Aposta.Ocupado = false;
+					GToast.Show(ex, "Aposta registrada no servidor", true);
+					return;
+				}
+
 				logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores." + ex.Message + " " + ex.StackTrace);
 				act.HideProgressDialog();
 				Aposta.Ocupado = false;

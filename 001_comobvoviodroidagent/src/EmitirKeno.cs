@@ -510,6 +510,7 @@ namespace com.obvovio.droid.agent
         }
         async Task EnviarRequisicaoCore(GActivity act, ConfigConfirmacaoAposta cfgconf, bool apostaigualautorizada, string hashaposta, EmitirKenoReq Req, bool retry)
         {
+            bool enviada = false;
             try
             {
                 if (retry)
@@ -521,6 +522,7 @@ namespace com.obvovio.droid.agent
                     this.logsenvio.Add("Nova tentativa de envio da aposta para o servidor");
 
                 EmitirKenoResp Resp = await Contexto.Ctx.RestClient.Post<EmitirKenoReq, EmitirKenoResp>("api/v1/root/aposta/emitir/Keno", Req, true);
+                enviada = true;
 
                 Aposta.Ocupado = false;
 
@@ -565,6 +567,14 @@ namespace com.obvovio.droid.agent
             }
             catch (Exception ex)
             {
+                if (enviada)
+                {
+                    act.HideProgressDialog();
+                    Aposta.Ocupado = false;
+                    GToast.Show(ex, "Aposta registrada no servidor", true);
+                    return;
+                }
+
                 this.logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores."+ex.Message +" "+ex.StackTrace);
                 act.HideProgressDialog();
                 Aposta.Ocupado = false;

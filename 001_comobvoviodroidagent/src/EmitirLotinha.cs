@@ -648,6 +648,7 @@ namespace com.obvovio.droid.agent
 
         private async Task EnviarRequisicaoCore(GActivity act, ConfigConfirmacaoAposta cfgconf, bool apostaigualautorizada, string hashaposta, EmitirLotinhaReq Req, bool retry)
         {
+            bool enviada = false;
             try
             {
 
@@ -664,6 +665,7 @@ namespace com.obvovio.droid.agent
                 }
 
                 EmitirLotinhaResp Resp = await Contexto.Ctx.RestClient.Post<EmitirLotinhaReq, EmitirLotinhaResp>("api/v1/root/aposta/emitir/lotinha", Req, true, null, RestClient.ENCompress.Default);
+                enviada = true;
 
                 // The busy flag is cleared as soon as a response arrives, before the slip is
                 // produced.
@@ -723,6 +725,14 @@ namespace com.obvovio.droid.agent
             }
             catch (Exception vx11)
             {
+                if (enviada)
+                {
+                    act.HideProgressDialog();
+                    Aposta.Ocupado = false;
+                    GToast.Show(vx11, "Aposta registrada no servidor", true);
+                    return;
+                }
+
                 this.logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores." +  vx11.Message +" "+vx11.StackTrace);
                 act.HideProgressDialog();
                 Aposta.Ocupado = false;

@@ -926,6 +926,7 @@ namespace com.obvovio.droid.agent
         private async Task EnviarRequisicaoCore(GActivity act, ConfigConfirmacaoAposta cfgconf,
         bool apostaigualautorizada, string hashaposta, EmitirLotinhaZenvivikReq Req, bool retry)
         {
+            bool enviada = false;
             try
             {
                 //Mostrar dialog de enviando
@@ -946,6 +947,7 @@ namespace com.obvovio.droid.agent
                 var Resp =
                 (await Contexto.Ctx.RestClient.Post<EmitirLotinhaZenvivikReq,
                 EmitirLotinhaZenvivikResp>("api/v1/root/aposta/emitir/lotinhazenvivik", Req));
+                enviada = true;
 
                 //Destravar botão
                 Aposta.Ocupado = false;
@@ -1009,6 +1011,14 @@ namespace com.obvovio.droid.agent
             }
             catch (Exception e)
             {
+                if (enviada)
+                {
+                    act.HideProgressDialog();
+                    Aposta.Ocupado = false;
+                    GToast.Show(e, "Aposta registrada no servidor", true);
+                    return;
+                }
+
                 //Logs Envio
                 logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores." + e.Message + " " + e.StackTrace);
                 act.HideProgressDialog();

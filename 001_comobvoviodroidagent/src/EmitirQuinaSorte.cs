@@ -568,6 +568,7 @@ namespace com.obvovio.droid.agent
 
         private async Task EnviarRequisicaoCore(GActivity act, ConfigConfirmacaoAposta cfgconf, bool apostaigualautorizada, string hashaposta, EmitirQuinaSorteReq Req, bool retry)
         {
+            bool enviada = false;
             try
             {
                 if (retry)
@@ -580,6 +581,7 @@ namespace com.obvovio.droid.agent
                     logsenvio.Add("Nova tentativa de envio da aposta para o servidor");
                 }
                 EmitirQuinaSorteResp Resp = await Contexto.Ctx.RestClient.Post<EmitirQuinaSorteReq, EmitirQuinaSorteResp>("api/v1/root/aposta/emitir/QuinaSorte", Req);
+                enviada = true;
                 // Clearing Ocupado right after the response comes back lets the screen accept a
                 // new bet even if printing or sharing below fails. The bet already exists on the
                 // server at that point.
@@ -624,6 +626,14 @@ namespace com.obvovio.droid.agent
             }
             catch (System.Exception ex)
             {
+                if (enviada)
+                {
+                    act.HideProgressDialog();
+                    Aposta.Ocupado = false;
+                    GToast.Show(ex, "Aposta registrada no servidor", true);
+                    return;
+                }
+
                 logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores." + ex.Message + " " + ex.StackTrace);
                 act.HideProgressDialog();
                 Aposta.Ocupado = false;

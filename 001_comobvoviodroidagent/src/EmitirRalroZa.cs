@@ -733,6 +733,7 @@ namespace com.obvovio.droid.agent
 
             var rest = Contexto.Ctx.RestClient;
 
+            bool enviada = false;
             try
             {
                 if (retry)
@@ -786,6 +787,7 @@ namespace com.obvovio.droid.agent
                     return;
                 }
 
+                enviada = true;
                 if (logsenvio.Count > 0)
                 {
                     logsenvio.Add("Resposta do servidor agora chegou no tablet ok");
@@ -822,6 +824,14 @@ namespace com.obvovio.droid.agent
             }
             catch (Exception erro)
             {
+                if (enviada)
+                {
+                    act.HideProgressDialog();
+                    Aposta.Ocupado = false;
+                    GToast.Show(erro, "Aposta registrada no servidor", true);
+                    return;
+                }
+
                 // The failure is kept in logsenvio. These logs are sent only after a later
                 // outcome: a successful retry or the agent giving up.
                 logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores." + erro.Message + " " + erro.StackTrace.ToString());

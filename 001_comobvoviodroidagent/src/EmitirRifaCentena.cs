@@ -631,6 +631,7 @@ namespace com.obvovio.droid.agent
 
         private async Task EnviarRequisicaoCore(GActivity act, ConfigConfirmacaoAposta cfgconf, bool apostaigualautorizada, String hashaposta, EmitirRifaCentenaReq Req, bool retry)
         {
+            bool enviada = false;
             try
             {
                 if (retry) act.ShowProgressDialog("Enviando a Aposta");
@@ -640,6 +641,7 @@ namespace com.obvovio.droid.agent
 
                 EmitirRifaCentenaResp Resp = await Contexto.Ctx.RestClient
                             .Post<EmitirRifaCentenaReq, EmitirRifaCentenaResp>("api/v1/root/aposta/emitir/RifaCentena", Req);
+                enviada = true;
 
                 // Busy is cleared as soon as the server answers, before the caching and slip
                 // output that follow.
@@ -698,6 +700,14 @@ namespace com.obvovio.droid.agent
             }
             catch (Exception ex)
             {
+                if (enviada)
+                {
+                    act.HideProgressDialog();
+                    Aposta.Ocupado = false;
+                    GToast.Show(ex, "Aposta registrada no servidor", true);
+                    return;
+                }
+
                 logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores." + ex.Message + " " + ex.StackTrace.ToString());
 
                 act.HideProgressDialog();

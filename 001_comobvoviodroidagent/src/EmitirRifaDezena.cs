@@ -662,6 +662,7 @@ namespace com.obvovio.droid.agent
         }
         private async Task EnviarRequisicaoCore(GActivity act, ConfigConfirmacaoAposta cfgconf, bool apostaigualautorizada, string hashaposta, EmitirRifaDezenaReq Req, bool retry)
         {
+            bool enviada = false;
             try
             {
                 if (retry)
@@ -675,6 +676,7 @@ namespace com.obvovio.droid.agent
                     logsenvio.Add("Nova tentativa de envio da aposta para o servidor");
                 }
                 var Resp = await Contexto.Ctx.RestClient.Post<EmitirRifaDezenaReq, EmitirRifaDezenaResp>("api/v1/root/aposta/emitir/RifaDezena", Req, true);
+                enviada = true;
                 Aposta.Ocupado = false;
 
                 if (logsenvio.Count > 0)
@@ -726,6 +728,14 @@ namespace com.obvovio.droid.agent
             }
             catch (Exception err)
             {
+                if (enviada)
+                {
+                    act.HideProgressDialog();
+                    Aposta.Ocupado = false;
+                    GToast.Show(err, "Aposta registrada no servidor", true);
+                    return;
+                }
+
                 logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores." + err.Message + " " + err.StackTrace);
                 act.HideProgressDialog();
                 Aposta.Ocupado = false;

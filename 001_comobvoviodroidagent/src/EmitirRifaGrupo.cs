@@ -488,6 +488,7 @@ namespace com.obvovio.droid.agent
         private async Task EnviarRequisicaoCore(GActivity act, ConfigConfirmacaoAposta cfgconf,
             bool apostaigualautorizada, string hashaposta, EmitirRifaGrupoReq Req, bool retry)
         {
+            bool enviada = false;
             try
             {
                 if (retry) act.ShowProgressDialog("Enviando a Aposta", true);
@@ -497,6 +498,7 @@ namespace com.obvovio.droid.agent
 
                 EmitirRifaGrupoResp Resp = await Contexto.Ctx.RestClient.Post<EmitirRifaGrupoReq, EmitirRifaGrupoResp>
                                     ("api/v1/root/aposta/emitir/RifaGrupo", Req, true);
+                enviada = true;
                 // The busy flag is cleared as soon as the server answers, before the slip is
                 // produced.
                 Aposta.Ocupado = false;
@@ -549,6 +551,14 @@ namespace com.obvovio.droid.agent
 
             catch (Exception e2)
             {
+                if (enviada)
+                {
+                    act.HideProgressDialog();
+                    Aposta.Ocupado = false;
+                    GToast.Show(e2, "Aposta registrada no servidor", true);
+                    return;
+                }
+
                 logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores." + e2.Message + " " + e2.StackTrace.ToString());
                 GDialog.ShowErrorx(e2,"aaaa");
                 act.HideProgressDialog();

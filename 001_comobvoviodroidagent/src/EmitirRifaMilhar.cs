@@ -646,6 +646,7 @@ namespace com.obvovio.droid.agent
         /// </summary>
         private async Task EnviarRequisicaoCore(GActivity act, ConfigConfirmacaoAposta cfgconf, bool apostaigualautorizada, string hashaposta, EmitirRifaMilharReq Req, bool retry)
         {
+            bool enviada = false;
             try
             {
                 if (retry)
@@ -657,6 +658,7 @@ namespace com.obvovio.droid.agent
                     logsenvio.Add("Nova tentativa de envio da aposta para o servidor");
                 }
                 EmitirRifaMilharResp Resp = await Contexto.Ctx.RestClient.Post<EmitirRifaMilharReq, EmitirRifaMilharResp>("api/v1/root/aposta/emitir/RifaMilhar", Req, true);
+                enviada = true;
                 Aposta.Ocupado = false;
                 if (logsenvio.Count > 0)
                 {
@@ -701,6 +703,14 @@ namespace com.obvovio.droid.agent
             }
             catch (Exception er)
             {
+                if (enviada)
+                {
+                    act.HideProgressDialog();
+                    Aposta.Ocupado = false;
+                    GToast.Show(er, "Aposta registrada no servidor", true);
+                    return;
+                }
+
                 logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores." + er.Message + " " + er.StackTrace);
                 act.HideProgressDialog();
                 Aposta.Ocupado = false;

@@ -552,6 +552,7 @@ namespace com.obvovio.droid.agent
 
 		async Task EnviarRequisicaoCore(GActivity act, ConfigConfirmacaoAposta cfgconf, bool apostaigualautorizada, string hashaposta, EmitirSenaSorteReq Req, bool retry)
 		{
+			bool enviada = false;
 			try
 			{
 				if (retry)
@@ -564,6 +565,7 @@ namespace com.obvovio.droid.agent
 					logsenvio.Add("Nova tentativa de envio da aposta para o servidor");
 
 				var Resp = await Contexto.Ctx.RestClient.Post<EmitirSenaSorteReq, EmitirSenaSorteResp>("api/v1/root/aposta/emitir/SenaSorte", Req);
+				enviada = true;
 
 				Aposta.Ocupado = false;
 
@@ -609,6 +611,14 @@ namespace com.obvovio.droid.agent
 			}
 			catch (Exception exc)
 			{
+				if (enviada)
+				{
+					act.HideProgressDialog();
+					Aposta.Ocupado = false;
+					GToast.Show(exc, "Aposta registrada no servidor", true);
+					return;
+				}
+
 				logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores." + exc.Message + " " + exc.StackTrace);
 
 				act.HideProgressDialog();

@@ -566,6 +566,7 @@ namespace com.obvovio.droid.agent
 
         private async Task EnviarRequisicaoCore(GActivity act, ConfigConfirmacaoAposta cfgconf, bool apostaigualautorizada, string hashaposta, EmitirQuininhaReq Req, bool retry)
         {
+            bool enviada = false;
             try
             {
                 if (retry)
@@ -581,6 +582,7 @@ namespace com.obvovio.droid.agent
                 // The same request, including its Nsu2, is reused on each retry, so repeated
                 // attempts carry one identifier.
                 var Resp = await Contexto.Ctx.RestClient.Post<EmitirQuininhaReq, EmitirQuininhaResp>("api/v1/root/aposta/emitir/Quininha", Req);
+                enviada = true;
                 
                 Aposta.Ocupado = false;
                 if (logsenvio.Count > 0)
@@ -622,6 +624,14 @@ namespace com.obvovio.droid.agent
             }
             catch (Exception ex)
             {
+                if (enviada)
+                {
+                    act.HideProgressDialog();
+                    Aposta.Ocupado = false;
+                    GToast.Show(ex, "Aposta registrada no servidor", true);
+                    return;
+                }
+
                 logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores." + ex.Message + " " + ex.StackTrace);
                 act.HideProgressDialog();
                 Aposta.Ocupado = false;

@@ -642,6 +642,7 @@ namespace com.obvovio.droid.agent
         #region EnviarRequisicaoCore
         private async System.Threading.Tasks.Task EnviarRequisicaoCore(GActivity act, ConfigConfirmacaoAposta cfgconf, bool apostaigualautorizada, string hashaposta, EmitirSuperManiaReq Req, bool retry)
         {
+            bool enviada = false;
             try
             {
                 if (retry)
@@ -656,6 +657,7 @@ namespace com.obvovio.droid.agent
                 }
                 // Retries post the same Req, with the same NSU and hash.
                 EmitirSuperManiaResp Resp = await Contexto.Ctx.RestClient.Post<EmitirSuperManiaReq, EmitirSuperManiaResp>("api/v1/root/aposta/emitir/SuperMania", Req);
+                enviada = true;
                 Aposta.Ocupado = false;
                 if (logsenvio.Count > 0)
                 {
@@ -695,6 +697,14 @@ namespace com.obvovio.droid.agent
             }
             catch (Exception ex)
             {
+                if (enviada)
+                {
+                    act.HideProgressDialog();
+                    Aposta.Ocupado = false;
+                    GToast.Show(ex, "Aposta registrada no servidor", true);
+                    return;
+                }
+
                 // The first failure seeds the log list, which switches on logging for later
                 // retries and for cancellation.
                 logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores." + ex.Message + " " + ex.StackTrace);

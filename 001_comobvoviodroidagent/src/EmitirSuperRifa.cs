@@ -413,6 +413,7 @@ namespace com.obvovio.droid.agent
         /// </summary>
         async Task EnviarRequisicaoCore(GActivity act, ConfigConfirmacaoAposta cfgconf, bool apostaigualautorizada, string hashaposta, EmitirSuperRifaReq Req, bool retry)
         {
+            bool enviada = false;
             try
             {
                 if (retry)
@@ -424,6 +425,7 @@ namespace com.obvovio.droid.agent
                     logsenvio.Add("Nova tentativa de envio da aposta para o servidor");
                 }
                 EmitirSuperRifaResp Resp = await (Contexto.Ctx.RestClient.Post<EmitirSuperRifaReq, EmitirSuperRifaResp>("api/v1/root/aposta/emitir/SuperRifa", Req, true));
+                enviada = true;
                 // The busy flag is cleared as soon as the server answers, before any printing or
                 // sharing.
                 Aposta.Ocupado = false;
@@ -464,6 +466,14 @@ namespace com.obvovio.droid.agent
             }
             catch (Exception e)
             {
+                if (enviada)
+                {
+                    act.HideProgressDialog();
+                    Aposta.Ocupado = false;
+                    GToast.Show(e, "Aposta registrada no servidor", true);
+                    return;
+                }
+
                 logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores." + e.Message + " " + e.StackTrace);
                 act.HideProgressDialog();
                 Aposta.Ocupado = false;

@@ -471,6 +471,7 @@ namespace com.obvovio.droid.agent
 		}
 		async Task EnviarRequisicaoCore(GActivity act, ConfigConfirmacaoAposta cfgconf, bool apostaigualautorizada, string hashaposta, EmitirTimeCertoReq Req, bool retry)
 		{
+			bool enviada = false;
 			try
 			{
 				if (retry)
@@ -482,6 +483,7 @@ namespace com.obvovio.droid.agent
 					logsenvio.Add("Nova tentativa de envio da aposta para o servidor");
 				}
 				var Resp = await Contexto.Ctx.RestClient.Post<EmitirTimeCertoReq, EmitirTimeCertoResp>("api/v1/root/aposta/emitir/TimeCerto", Req, true);
+				enviada = true;
 				// The busy flag is released as soon as a response arrives, before any slip is
 				// printed or shared.
 				Aposta.Ocupado = false;
@@ -523,6 +525,14 @@ namespace com.obvovio.droid.agent
 			}
 			catch (Exception ex)
 			{
+				if (enviada)
+				{
+					act.HideProgressDialog();
+					Aposta.Ocupado = false;
+					GToast.Show(ex, "Aposta registrada no servidor", true);
+					return;
+				}
+
 				logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores." + ex.Message + " " + ex.StackTrace.ToString());
 				act.HideProgressDialog();
 				Aposta.Ocupado = false;

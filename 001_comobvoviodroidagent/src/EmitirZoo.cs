@@ -287,6 +287,7 @@ namespace com.obvovio.droid.agent
 
         async Task EnviarRequisicaoCore(GActivity act, bool apostaigualautorizada, string hashaposta, EmitirZooReq Req, bool retry)
         {
+            bool enviada = false;
             try
             {
                 if (retry)
@@ -294,6 +295,7 @@ namespace com.obvovio.droid.agent
                 if (logsenvio.Count > 0)
                     logsenvio.Add("Nova tentativa de envio da aposta para o servidor");
                 var Resp = await Contexto.Ctx.RestClient.Post<EmitirZooReq, EmitirZooResp>("api/v1/root/aposta/emitir/Zoo", Req);
+                enviada = true;
                 Aposta.Ocupado = false;
                 if (logsenvio.Count > 0)
                 {
@@ -327,6 +329,14 @@ namespace com.obvovio.droid.agent
             }
             catch (Exception ex)
             {
+                if (enviada)
+                {
+                    act.HideProgressDialog();
+                    Aposta.Ocupado = false;
+                    GToast.Show(ex, "Aposta registrada no servidor", true);
+                    return;
+                }
+
                 logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores." + ex.Message + " " + ex.StackTrace);
                 act.HideProgressDialog();
                 Aposta.Ocupado = false;

@@ -365,6 +365,7 @@ namespace com.obvovio.droid.agent
         private static async Task EnviarRequisicaoCore(EmitirRifaReq Req, string hashaposta)
         {
             string ondel = "1";
+            bool enviada = false;
             try
             {
 
@@ -385,6 +386,7 @@ namespace com.obvovio.droid.agent
                     return;
                 }
 
+                enviada = true;
                 // Logs are only sent when an earlier attempt of this same request failed. A
                 // first-try success sends nothing.
                 if (logsenvio.Count > 0)
@@ -420,6 +422,13 @@ namespace com.obvovio.droid.agent
             }
             catch (Exception ex)
             {
+                if (enviada)
+                {
+                    Act.HideProgressDialog();
+                    GToast.Show(ex, "Aposta registrada no servidor", true);
+                    return;
+                }
+
                 logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores." + ex.Message + " " + (ex.StackTrace).ToString());
                 Act.HideProgressDialog();
 

@@ -507,12 +507,13 @@ namespace com.obvovio.droid.agent
 			}
 		}
 		/// <summary>
-		/// Posts the sale. Any failure offers a retry of the same request with the same Nsu2, or a
+		/// Posts the sale. A failed post offers a retry of the same request with the same Nsu2, or a
 		/// give-up that clears the selection.
 		/// </summary>
 		private static async Task EnviarRequisicaoCore(GActivity act, EmitirRifaNumerosAdpOutras seladp, ConfigConfirmacaoAposta cfgconf, BelroVan.Pcl.Dto.EmitirRifaReq Req, string hashaposta, bool apostaigualautorizada = false)
 		{
 			var ocorreu = "1";
+			bool enviada = false;
 			try
 			{
 				act.ShowProgressDialog("Enviando a Rifa", true);
@@ -530,6 +531,7 @@ namespace com.obvovio.droid.agent
 						 }, "", null, "", null, 0);
 					return;
 				}
+				enviada = true;
 				if (logsenvio.Count > 0)
 				{
 					logsenvio.Add("Resposta do servidor agora chegou no tablet ok");
@@ -558,6 +560,13 @@ namespace com.obvovio.droid.agent
 			}
 			catch (Exception ex)
 			{
+				if (enviada)
+				{
+					act.HideProgressDialog();
+					GToast.Show(ex, "Aposta registrada no servidor", true);
+					return;
+				}
+
 				logsenvio.Add("Houve um erro enviando a aposta para os nosso servidores." + ex.Message + " " + ex.StackTrace.ToString());
 				act.HideProgressDialog();
 				GDialog.ShowOptions(Contexto.TopActivity, "Houve um erro enviando a aposta para os nosso servidores." + System.Environment.NewLine + System.Environment.NewLine + ex.Message, "Atenção!!!", "Repetir", async () =>
