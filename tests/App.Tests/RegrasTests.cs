@@ -133,6 +133,7 @@ namespace App.Tests
 		[InlineData("12.345", "12.34")]
 		[InlineData("1234567890123", "1234567890")]
 		[InlineData("123456789.234", "123456789.23")]
+		[InlineData("1.2.3", "1.23")]
 		public void MoneyFieldTakesTenDigitsAndTwoDecimals(string digitado, string fica)
 		{
 			var et = new EditText(null);

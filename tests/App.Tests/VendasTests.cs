@@ -98,9 +98,19 @@ namespace App.Tests
 		[InlineData("supermania", 6, 0, "SM - Super Mania")]
 		public void Loterias(string icone, int dezenas, int primeira, string produto)
 		{
-			var slip = Vender(icone, Passos(Itens("gvdezenas", Enumerable.Range(0, dezenas).ToArray()), Itens("gvextracoes", 0, 1), "tap ivfinalizar", "type etvalor 2", "tap btok"));
+			var passos = Passos(Itens("gvdezenas", Enumerable.Range(0, dezenas).ToArray()), Itens("gvextracoes", 0, 1), "tap ivfinalizar", "type etvalor 2", "tap btok");
+			var slip = Vender(icone, passos);
 			Assert.Contains(produto, slip);
 			Assert.Equal(2, Regex.Matches(slip, "Jogo: " + string.Join(" ", Enumerable.Range(primeira, dezenas).Select(d => d.ToString("00"))) + "\nValor: 2,00").Count);
+			// The same bet again is taken for a repeat of the last one sent, and asked about.
+			Do("item mainact_gridviewmenu " + DeviceFixture.Row(fx.Device.Screen(), "@" + icone));
+			try
+			{
+				var s = "";
+				foreach (var p in passos) s = Do(p);
+				Assert.Contains("Esta aposta é igual à última enviada.", s);
+			}
+			finally { fx.Voltar(); }
 		}
 
 		[Fact]
