@@ -66,6 +66,10 @@ namespace App.Tests
 				var s = ResultadoDoSorteio("resbutj", "conresult_bt_extracao", "conresult_bt_apurar", "Zoo PT", "conresult_bt_periodo");
 				Assert.StartsWith("== ConsultaResultadosZooAct", s);
 				Assert.Contains("conresultitem_tv_extracao TextView \"" + DateTime.Today.AddDays(-2).ToString("dd/MM") + " 14:20\\n01º-6955-14\\n02º-0968-17\\n03º-9264-16\\n04º-2028-07", s);
+				// Opened again, the screen offers the draws of the period it shows, not of the one chosen before.
+				fx.Voltar();
+				s = Abrir("resbutj", "Consultar Resultados");
+				Assert.Contains("Zoo PT " + DateTime.Today.AddDays(-1).ToString("dd/MM/yy"), Do("tap conresult_bt_extracao"));
 			}
 			finally { fx.Voltar(); }
 		}
