@@ -28,14 +28,14 @@ namespace com.obvovio.droid.agent
 			{
 				st = "b1";
 				GDialog gd = new GDialog(act);
-				View view = act.LayoutInflater.Inflate(2131361973, null);
+				View view = act.LayoutInflater.Inflate(Resource.Layout.telax_retirada, null);
 				st = "b2";
-				TextView etv = view.FindViewById<TextView>(2131231370);
-				EditText etvl = view.FindViewById<EditText>(2131230960);
-				ImageView limparv = view.FindViewById<ImageView>(2131231036);
-				EditText etobs = view.FindViewById<EditText>(2131230946);
-				Button btok = view.FindViewById<Button>(2131230858);
-				Button btfechar = view.FindViewById<Button>(2131230828);
+				TextView etv = view.FindViewById<TextView>(Resource.Id.tvtitulo);
+				EditText etvl = view.FindViewById<EditText>(Resource.Id.etvl);
+				ImageView limparv = view.FindViewById<ImageView>(Resource.Id.ivcleartevb);
+				EditText etobs = view.FindViewById<EditText>(Resource.Id.etobs);
+				Button btok = view.FindViewById<Button>(Resource.Id.btok);
+				Button btfechar = view.FindViewById<Button>(Resource.Id.btfechar);
 				st = "b3";
 				etvl.Text = "";
 				etobs.Text = "";

@@ -31,17 +31,17 @@ namespace com.obvovio.droid.agent
 		public static void ShowResumoDiarioPopup(GActivity act, SupervisorBaseWorkForce sup)
 		{
 			GDialog gd = new GDialog(act);
-			View v = act.LayoutInflater.Inflate(2131361869, null);
-			TextView etv = v.FindViewById<TextView>(2131231370);
+			View v = act.LayoutInflater.Inflate(Resource.Layout.lt_supervisor_resumo, null);
+			TextView etv = v.FindViewById<TextView>(Resource.Id.tvtitulo);
 			etv.Text = "Res Sup " + sup.Nome;
-			LinearLayout llheader = v.FindViewById<LinearLayout>(2131231140);
-			Button saa = v.FindViewById<Button>(2131230860);
-			CheckBox cbpend = v.FindViewById<CheckBox>(2131230892);
-			ListView lv = (ListView)v.FindViewById<ListView>(2131231197);
+			LinearLayout llheader = v.FindViewById<LinearLayout>(Resource.Id.llheader);
+			Button saa = v.FindViewById<Button>(Resource.Id.btopcoes);
+			CheckBox cbpend = v.FindViewById<CheckBox>(Resource.Id.cbpend);
+			ListView lv = v.FindViewById<ListView>(Resource.Id.lv);
 			lv.Visibility = ViewStates.Gone;
-			Button btvisualizar = v.FindViewById<Button>(2131230883);
-			Button btimprimir = v.FindViewById<Button>(2131230830);
-			Button btfechar = v.FindViewById<Button>(2131230828);
+			Button btvisualizar = v.FindViewById<Button>(Resource.Id.btvisualizar);
+			Button btimprimir = v.FindViewById<Button>(Resource.Id.btimprimir);
+			Button btfechar = v.FindViewById<Button>(Resource.Id.btfechar);
 			lv.Visibility = ViewStates.Gone;
 			// The 1970 sentinel means not yet chosen, so the first opening defaults both ends to
 			// today.
@@ -69,7 +69,7 @@ namespace com.obvovio.droid.agent
 					lv.Visibility = ViewStates.Visible;
 					btimprimir.Visibility = ViewStates.Gone;
 					btvisualizar.Visibility = ViewStates.Gone;
-					lv.Adapter = new ArrayAdapter<string>(act, 2131362025, lines.ToArray<string>());
+					lv.Adapter = new ArrayAdapter<string>(act, Resource.Layout.simple_list_item_1, lines.ToArray<string>());
 				}
 				catch (Exception ex2)
 				{

@@ -117,7 +117,7 @@ namespace com.obvovio.droid.agent
                                                gview.FindViewById<ImageView>(Resource.Id.im3), btbusca);
                 gridview.Adapter = teadp;
 
-                ((Button)gview.FindViewById<Button>(Resource.Id.bt1)).Click += (s,e) => 
+                gview.FindViewById<Button>(Resource.Id.bt1).Click += (s,e) => 
                 {
 
                    try
@@ -137,7 +137,7 @@ namespace com.obvovio.droid.agent
                    SetLabel();
                    gd.Dismiss();
                  };
-                ((Button)gview.FindViewById<Button>(Resource.Id.bt2)).Click += (s,e) => {
+                gview.FindViewById<Button>(Resource.Id.bt2).Click += (s,e) => {
 
                     gd.Dismiss();
 
