@@ -1,5 +1,5 @@
 // Stand-in for the Pushwoosh push-notification SDK (Xamarin.Android binding: namespaces Pushwoosh,
-// Pushwoosh.Function, Pushwoosh.Notification, Pushwoosh.Tags), as MainActivity.cs and Contexto.6.cs call it.
+// Pushwoosh.Function, Pushwoosh.Notification, Pushwoosh.Tags), as MainActivity.cs and Contexto.Pracas.cs call it.
 // No push service is reached: registration yields a local token, tags are kept, and a message arrives only
 // when one is handed in through PushNotificationsManager.Deliver (e.g. by the device's `push <message>`).
 using System;
