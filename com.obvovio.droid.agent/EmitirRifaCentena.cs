@@ -230,7 +230,7 @@ namespace com.obvovio.droid.agent
                 // extraction. Otherwise they may repeat and their availability is not checked.
                 if (Contexto.Ctx.isGrupoRifaAgencia)
                 {
-                    if (!Enumerable.Range(1, 999).Any(n => !ContemCentena(n) && Extracoes.All(e => !Contexto.Ctx.GetRifaJBNumerosIndisponiveis(ENTipo.RC, e.EI).Contains(n))))
+                    if (!Enumerable.Range(1, 999).Except(Centenas).Except(Extracoes.SelectMany(e => Contexto.Ctx.GetRifaJBNumerosIndisponiveis(ENTipo.RC, e.EI))).Any())
                         break;
                     do
                     {

@@ -234,7 +234,7 @@ namespace com.obvovio.droid.agent
                 {
                     // The agency group needs distinct numbers that are free everywhere. If no free
                     // number remains, no further numbers are drawn.
-                    if (!Enumerable.Range(1, 99).Any(n => !ContemDezena(n) && Extracoes.All(e => !Contexto.Ctx.GetRifaJBNumerosIndisponiveis(ENTipo.RD, e.EI).Contains(n))))
+                    if (!Enumerable.Range(1, 99).Except(Dezenas).Except(Extracoes.SelectMany(e => Contexto.Ctx.GetRifaJBNumerosIndisponiveis(ENTipo.RD, e.EI))).Any())
                     {
                         break;
                     }

@@ -179,7 +179,7 @@ namespace com.obvovio.droid.agent
                 int sorteado = 0;
                 if (Contexto.Ctx.isGrupoRifaAgencia)
                 {
-                    if (!Enumerable.Range(1, 25).Any(n => !ContemGrupo(n) && Extracoes.All(ed => !Contexto.Ctx.GetRifaJBNumerosIndisponiveis(ENTipo.RG, ed.EI).Contains(n))))
+                    if (!Enumerable.Range(1, 25).Except(Grupos).Except(Extracoes.SelectMany(ed => Contexto.Ctx.GetRifaJBNumerosIndisponiveis(ENTipo.RG, ed.EI))).Any())
                         break;
                     do
                     {

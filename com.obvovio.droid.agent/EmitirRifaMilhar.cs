@@ -256,7 +256,7 @@ namespace com.obvovio.droid.agent
                 int d = 0;
                 if (Contexto.Ctx.isGrupoRifaAgencia)
                 {
-                    if (!Enumerable.Range(1, 9999).Any(n => !ContemMilhar(n) && Extracoes.All(ex => !Contexto.Ctx.GetRifaJBNumerosIndisponiveis(ENTipo.RM, ex.EI).Contains(n))))
+                    if (!Enumerable.Range(1, 9999).Except(Milhares).Except(Extracoes.SelectMany(ex => Contexto.Ctx.GetRifaJBNumerosIndisponiveis(ENTipo.RM, ex.EI))).Any())
                         break;
                     do
                     {
