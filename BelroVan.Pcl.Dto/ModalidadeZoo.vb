@@ -33,12 +33,12 @@ Public Class ModalidadeZoo
     End Sub
 
     ''' <summary>
-    ''' Returns False only for MM, CC and DZDZ, the modes GetSelecaoLista expands with
+    ''' Returns False only for MM, CC, MMCC and DZDZ, the modes GetSelecaoLista expands with
     ''' MakePermutations. Every other mode, including unlisted ones, returns True.
     ''' </summary>
     Public Shared Function DetalhaFracao(t As ENModalidadeZoo) As Boolean
         Select Case t
-            Case ENModalidadeZoo.MM
+            Case ENModalidadeZoo.MM, ENModalidadeZoo.MMCC
                 Return False
             Case ENModalidadeZoo.CC
                 Return False
@@ -453,7 +453,7 @@ Public Class ModalidadeZoo
     Public Shared Function GetComplementoLabel(m As ENModalidadeZoo, complem As String) As String
         '|aa|bb| |cc|dd-ss-cc|qq|rr| |vv|kk|tt|
         Select Case m
-            Case ENModalidadeZoo.DG, ENModalidadeZoo.TG, ENModalidadeZoo.DZ, ENModalidadeZoo.DDZ, ENModalidadeZoo.TDZ, ENModalidadeZoo.QUAG, ENModalidadeZoo.QUIG
+            Case ENModalidadeZoo.G, ENModalidadeZoo.DG, ENModalidadeZoo.DGC, ENModalidadeZoo.TG, ENModalidadeZoo.TGC, ENModalidadeZoo.DZ, ENModalidadeZoo.DDZ, ENModalidadeZoo.TDZ, ENModalidadeZoo.QUAG, ENModalidadeZoo.QUIG
                 ' Each token uses up both of its pipes, so when two tokens share one pipe
                 ' ("|N2|N1|") only the first is replaced. No token contains another, so the
                 ' replacement order does not change the result.
