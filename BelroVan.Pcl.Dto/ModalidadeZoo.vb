@@ -446,14 +446,14 @@ Public Class ModalidadeZoo
         Return s
     End Function
     ''' <summary>
-    ''' For group and dezena modes, the position tokens become labels: |N2| ESQ, |N1| DIR,
+    ''' For centena, group and dezena modes, the position tokens become labels: |N2| ESQ, |N1| DIR,
     ''' |N12N| MEIO, |N1N2| DE and |NTTN| DEM. After that, any pipes left become spaces and the
     ''' ends are trimmed.
     ''' </summary>
     Public Shared Function GetComplementoLabel(m As ENModalidadeZoo, complem As String) As String
         '|aa|bb| |cc|dd-ss-cc|qq|rr| |vv|kk|tt|
         Select Case m
-            Case ENModalidadeZoo.G, ENModalidadeZoo.DG, ENModalidadeZoo.DGC, ENModalidadeZoo.TG, ENModalidadeZoo.TGC, ENModalidadeZoo.DZ, ENModalidadeZoo.DDZ, ENModalidadeZoo.TDZ, ENModalidadeZoo.QUAG, ENModalidadeZoo.QUIG
+            Case ENModalidadeZoo.C, ENModalidadeZoo.P, ENModalidadeZoo.G, ENModalidadeZoo.DG, ENModalidadeZoo.DGC, ENModalidadeZoo.TG, ENModalidadeZoo.TGC, ENModalidadeZoo.DZ, ENModalidadeZoo.DDZ, ENModalidadeZoo.TDZ, ENModalidadeZoo.QUAG, ENModalidadeZoo.QUIG
                 ' Each token uses up both of its pipes, so when two tokens share one pipe
                 ' ("|N2|N1|") only the first is replaced. No token contains another, so the
                 ' replacement order does not change the result.
