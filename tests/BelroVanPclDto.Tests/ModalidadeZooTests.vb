@@ -94,6 +94,7 @@ Public Class ModalidadeZooTests
 
     <Theory>
     <InlineData(Mz.DG, "|N12N||VV|", "MEIO VV")>
+    <InlineData(Mz.G, "|N2|", "ESQ")>
     <InlineData(Mz.M, "|N2|", "N2")>
     Public Sub GetComplementoLabel_NamesPositionsForGroupModes(modo As Mz, complemento As String, esperado As String)
         Assert.Equal(esperado, ModalidadeZoo.GetComplementoLabel(modo, complemento))
