@@ -11,8 +11,8 @@ Public Class SolicitacaoDetailHistorico
 
     Public Property HistoricoSolicitacaoId As Integer
     Public Property Data As DateTime
-    Public Property AndamentoAntes As Solicitacao.ENStatus
-    Public Property AndamentoApos As Solicitacao.ENStatus
+    Public Property AndamentoAntes As Solicitacao.ENAndamento
+    Public Property AndamentoApos As Solicitacao.ENAndamento
     Public Property StatusAntes As Solicitacao.ENStatus
     Public Property StatusApos As Solicitacao.ENStatus
     Public Property TipoHistorico As String

@@ -292,16 +292,13 @@ namespace com.obvovio.droid.agent
                 throw Tratarerro3(ex);
             }
         }
-        /// <summary>
-        /// This sends a POST, not a PUT, despite the method name.
-        /// </summary>
         public async Task Put<Req>(String path, Req content, bool addsessaotoken = true, ENCompress compress = ENCompress.Default)
         {
             try
             {
                 using (var httpClient = CreateClient(addsessaotoken))
                 {
-                    var resp = await httpClient.PostAsync(GetFullPath(path), CriarContent(content, compress));
+                    var resp = await httpClient.PutAsync(GetFullPath(path), CriarContent(content, compress));
                     await TratarErrox(resp);
                 }
 

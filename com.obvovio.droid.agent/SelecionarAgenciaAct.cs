@@ -28,6 +28,7 @@ namespace com.obvovio.droid.agent
         TextView tvtstamp;
         ListView lvagencias, lvrecentes;
         RoteiroPicker rotepk;
+        GTimer gtx;
         SelecionarAgenciaAdp adpagencias, adprecentes;
 
         int SupervisorId;
@@ -205,7 +206,7 @@ namespace com.obvovio.droid.agent
                 li = "a18";
                 // The timer refreshes the age text periodically so it keeps aging without new
                 // data.
-                GTimer gtx = new GTimer("Timer Agentes", new Action(() => {
+                gtx = new GTimer("Timer Agentes", new Action(() => {
                     tvtstamp.Text = GetUpdateTStamp();
 
                 }), 0);
@@ -241,6 +242,7 @@ namespace com.obvovio.droid.agent
         protected override void OnDestroy()
         {
             Contexto.Ctx.AgenciasChanged -= OnAgenciasChanged;
+            gtx?.Stop();
             base.OnDestroy();
         }
 

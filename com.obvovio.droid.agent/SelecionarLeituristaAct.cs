@@ -29,6 +29,7 @@ namespace com.obvovio.droid.agent
 
 
 		SelecionarLeituristaAdp adprecentes;
+		GTimer gtimerinfo;
 
 		protected override void OnCreate(Bundle bundle)
 		{
@@ -178,7 +179,7 @@ namespace com.obvovio.droid.agent
 
 				cp = "a13";
 
-				GTimer gtimerinfo = new GTimer("Timer Leituristas", () => {
+				gtimerinfo = new GTimer("Timer Leituristas", () => {
 					
 					tvtstamp.Text = GetUpdateTStamp();
 
@@ -216,6 +217,7 @@ namespace com.obvovio.droid.agent
 		protected override void OnDestroy()
 		{
 			Contexto.Ctx.SupervisoresChanged -= OnSupervisoresChanged;
+			gtimerinfo?.Stop();
 			base.OnDestroy();
 		}
 

@@ -88,7 +88,7 @@ namespace com.obvovio.droid.agent {
 			if (ss.Contains (ENStatus.Aberta)) {
 				r.Add ("Aberta");
 			}
-			if (ss.Contains (ENStatus.Premiada)) {
+			if (ss.Contains (ENStatus.Premiada) || ss.Contains (ENStatus.Apurada)) {
 				r.Add ("Processada");
 			}
 			if (ss.Contains (ENStatus.Cancelada)) {
@@ -220,7 +220,7 @@ namespace com.obvovio.droid.agent {
 		}
 
 		public bool TodosSelecionados() {
-			return (Selecionados.Count == Itens.Count) && (Itens.Count > 0);
+			return (StatusE2StatusS (Selecionados).Count == Itens.Count) && (Itens.Count > 0);
         }
        
         public string GetIn(bool todosvazio, string campo, bool and = true) {

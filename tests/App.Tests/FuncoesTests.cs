@@ -556,7 +556,8 @@ namespace App.Tests
 			try
 			{
 				PainelSupervisor();
-				Tile("Apostas");
+				// Every status is chosen at first, and the picker says so.
+				Assert.Contains("btstatus Button \"Todos\"", Tile("Apostas"));
 				// The data file's bet of today, sold by Ana Agente in Agência Centro.
 				Assert.Contains(" LT 1000000000902 ", Do("tap btcons"));
 				var s = Do("tap btagente");
